@@ -1,0 +1,7 @@
+Namespace mdfeConsultaMDF
+    
+    '''<remarks/>
+    <System.CodeDom.Compiler.GeneratedCodeAttribute("System.Web.Services", "4.7.3062.0")>  _
+    Public Delegate Sub mdfeConsultaMDFCompletedEventHandler(ByVal sender As Object, ByVal e As mdfeConsultaMDFCompletedEventArgs)
+    
+End Namespace

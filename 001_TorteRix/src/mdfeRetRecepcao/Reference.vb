@@ -1,0 +1,7 @@
+Namespace mdfeRetRecepcao
+    
+    '''<remarks/>
+    <System.CodeDom.Compiler.GeneratedCodeAttribute("System.Web.Services", "4.7.3062.0")>  _
+    Public Delegate Sub mdfeRetRecepcaoCompletedEventHandler(ByVal sender As Object, ByVal e As mdfeRetRecepcaoCompletedEventArgs)
+    
+End Namespace
