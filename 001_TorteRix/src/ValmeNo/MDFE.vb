@@ -10,7 +10,7 @@ Namespace ValmeNo
 <System.Runtime.InteropServices.ClassInterface(System.Runtime.InteropServices.ClassInterfaceType.None)> _
 Public Class MDFE
     Inherits Variaveis
-    Implements TorteRix.ValmeNo.iMDFe
+    Implements Global.TorteRix.ValmeNo.iMDFe
 
     ''' <summary>
     ''' Every backing field except _versao is Shared, so all MDFE instances read and write the same

@@ -27,7 +27,7 @@ Namespace ValmeNo
             ''' return value. Like every other field here, it is shared by all instances.
             ''' </summary>
             Private Shared mvarRetorno As String 'local copy
-            Public Property Rertorno() As String
+            Public Property Rertorno() As String Implements iMDFeNFe.Rertorno
                 Get
                     Rertorno = mvarRetorno
                 End Get
@@ -37,7 +37,7 @@ Namespace ValmeNo
             End Property
 
             Private Shared mvarMDFeCodigo As Integer  'local copy
-            Public Property MDFeCodigo() As Integer
+            Public Property MDFeCodigo() As Integer Implements iMDFeNFe.MDFeCodigo
                 Get
                     MDFeCodigo = mvarMDFeCodigo
                 End Get
@@ -48,7 +48,7 @@ Namespace ValmeNo
 
             Private _versao As String
             Private Shared mvarMDFeVersaoProcesso As String   'local copy
-            Public Property MDFeVersaoProcesso() As String
+            Public Property MDFeVersaoProcesso() As String Implements iMDFeNFe.MDFeVersaoProcesso
                 Get
                     MDFeVersaoProcesso = mvarMDFeVersaoProcesso
                 End Get
@@ -74,7 +74,7 @@ Namespace ValmeNo
             End Property
 
             Private Shared mvarMDFeUFInicial As String  'local copy
-            Public Property MDFeUFInicial() As String
+            Public Property MDFeUFInicial() As String Implements iMDFeNFe.MDFeUFInicial
                 Get
                     MDFeUFInicial = mvarMDFeUFInicial
                 End Get
@@ -90,7 +90,7 @@ Namespace ValmeNo
             ''' previous manifest's value.
             ''' </summary>
             Private Shared mvarMDFeUFCodigoEncerramento As String  'local copy
-            Public Property MDFeUFCodigoEncerramento() As String
+            Public Property MDFeUFCodigoEncerramento() As String Implements iMDFeNFe.MDFeUFCodigoEncerramento
                 Get
                     MDFeUFCodigoEncerramento = mvarMDFeUFCodigoEncerramento
                 End Get
@@ -100,7 +100,7 @@ Namespace ValmeNo
             End Property
 
             Private Shared mvarMDFeUFFim As String  'local copy
-            Public Property MDFeUFFim() As String
+            Public Property MDFeUFFim() As String Implements iMDFeNFe.MDFeUFFim
                 Get
                     MDFeUFFim = mvarMDFeUFFim
                 End Get
@@ -110,7 +110,7 @@ Namespace ValmeNo
             End Property
 
             Private Shared mvarMDFeTipoEmitente As String 'local copy
-            Public Property MDFeTipoEmitente() As String
+            Public Property MDFeTipoEmitente() As String Implements iMDFeNFe.MDFeTipoEmitente
                 Get
                     MDFeTipoEmitente = mvarMDFeTipoEmitente
                 End Get
@@ -120,7 +120,7 @@ Namespace ValmeNo
             End Property
 
             Private Shared mvarMDFeTipoEmissao As String 'local copy
-            Public Property MDFeTipoEmissao() As String
+            Public Property MDFeTipoEmissao() As String Implements iMDFeNFe.MDFeTipoEmissao
                 Get
                     MDFeTipoEmissao = mvarMDFeTipoEmissao
                 End Get
@@ -130,7 +130,7 @@ Namespace ValmeNo
             End Property
 
             Private Shared mvarMDFeSerie As Integer 'local copy
-            Public Property MDFeSerie() As Integer
+            Public Property MDFeSerie() As Integer Implements iMDFeNFe.MDFeSerie
                 Get
                     MDFeSerie = mvarMDFeSerie
                 End Get
@@ -140,7 +140,7 @@ Namespace ValmeNo
             End Property
 
             Private Shared mvarMDFeNumero As Integer 'local copy
-            Public Property MDFeNumero() As Integer
+            Public Property MDFeNumero() As Integer Implements iMDFeNFe.MDFeNumero
                 Get
                     MDFeNumero = mvarMDFeNumero
                 End Get
@@ -150,7 +150,7 @@ Namespace ValmeNo
             End Property
 
             Private Shared mvarMDFeMunicipioCarregamento As String   'local copy
-            Public Property MDFeMunicipioCarregamento() As String
+            Public Property MDFeMunicipioCarregamento() As String Implements iMDFeNFe.MDFeMunicipioCarregamento
                 Get
                     MDFeMunicipioCarregamento = mvarMDFeMunicipioCarregamento
                 End Get
@@ -160,7 +160,7 @@ Namespace ValmeNo
             End Property
 
             Private Shared mvarMDFeMunicipioDestino As String  'local copy
-            Public Property MDFeMunicipioDestino() As String
+            Public Property MDFeMunicipioDestino() As String Implements iMDFeNFe.MDFeMunicipioDestino
                 Get
                     MDFeMunicipioDestino = mvarMDFeMunicipioDestino
                 End Get
@@ -170,7 +170,7 @@ Namespace ValmeNo
             End Property
 
             Private Shared mvarMDFeInfAdFisco As String   'local copy
-            Public Property MDFeInfAdFisco() As String
+            Public Property MDFeInfAdFisco() As String Implements iMDFeNFe.MDFeInfAdFisco
                 Get
                     MDFeInfAdFisco = mvarMDFeInfAdFisco
                 End Get
@@ -180,7 +180,7 @@ Namespace ValmeNo
             End Property
 
             Private Shared mvarMDFeModelo As String 'local copy
-            Public Property MDFeModelo() As String
+            Public Property MDFeModelo() As String Implements iMDFeNFe.MDFeModelo
                 Get
                     MDFeModelo = mvarMDFeModelo
                 End Get
@@ -190,7 +190,7 @@ Namespace ValmeNo
             End Property
 
             Private Shared mvarMDFeModal As String 'local copy
-            Public Property MDFeModal() As String
+            Public Property MDFeModal() As String Implements iMDFeNFe.MDFeModal
                 Get
                     MDFeModal = mvarMDFeModal
                 End Get
@@ -200,7 +200,7 @@ Namespace ValmeNo
             End Property
 
             Private Shared mvarMDFeDigitoVerificadorChave As Byte 'local copy
-            Public Property MDFeDigitoVerificadorChave() As Byte
+            Public Property MDFeDigitoVerificadorChave() As Byte Implements iMDFeNFe.MDFeDigitoVerificadorChave
                 Get
                     MDFeDigitoVerificadorChave = mvarMDFeDigitoVerificadorChave
                 End Get
@@ -210,7 +210,7 @@ Namespace ValmeNo
             End Property
 
             Private Shared mvarMDFeDataEmissao As Date 'local copy
-            Public Property MDFeDataEmissao() As Date
+            Public Property MDFeDataEmissao() As Date Implements iMDFeNFe.MDFeDataEmissao
                 Get
                     MDFeDataEmissao = mvarMDFeDataEmissao
                 End Get
@@ -220,7 +220,7 @@ Namespace ValmeNo
             End Property
 
             Private Shared mvarMDFeProcEmissao As String 'local copy
-            Public Property MDFeProcEmissao() As String
+            Public Property MDFeProcEmissao() As String Implements iMDFeNFe.MDFeProcEmissao
                 Get
                     MDFeProcEmissao = mvarMDFeProcEmissao
                 End Get
@@ -230,7 +230,7 @@ Namespace ValmeNo
             End Property
 
             Private Shared mvarMDFeCodigoMunicipioCarregamento As String 'local copy
-            Public Property MDFeCodigoMunicipioCarregamento() As String
+            Public Property MDFeCodigoMunicipioCarregamento() As String Implements iMDFeNFe.MDFeCodigoMunicipioCarregamento
                 Get
                     MDFeCodigoMunicipioCarregamento = mvarMDFeCodigoMunicipioCarregamento
                 End Get
@@ -240,7 +240,7 @@ Namespace ValmeNo
             End Property
 
             Private Shared mvarMDFeCodigoMunicipioDestino As String 'local copy
-            Public Property MDFeCodigoMunicipioDestino() As String
+            Public Property MDFeCodigoMunicipioDestino() As String Implements iMDFeNFe.MDFeCodigoMunicipioDestino
                 Get
                     MDFeCodigoMunicipioDestino = mvarMDFeCodigoMunicipioDestino
                 End Get
@@ -250,7 +250,7 @@ Namespace ValmeNo
             End Property
 
             Private Shared mvarMDFeChave As String  'local copy
-            Public Property MDFeChave() As String
+            Public Property MDFeChave() As String Implements iMDFeNFe.MDFeChave
                 Get
                     MDFeChave = mvarMDFeChave
                 End Get
@@ -260,7 +260,7 @@ Namespace ValmeNo
             End Property
 
             Private Shared mvarMDFeAmbiente As Integer  'local copy
-            Public Property MDFeAmbiente() As Integer
+            Public Property MDFeAmbiente() As Integer Implements iMDFeNFe.MDFeAmbiente
                 Get
                     MDFeAmbiente = mvarMDFeAmbiente
                 End Get
@@ -271,7 +271,7 @@ Namespace ValmeNo
 
 
             Private Shared mvarEmitenteCNPJ As String    'local copy
-            Public Property EmitenteCNPJ() As String
+            Public Property EmitenteCNPJ() As String Implements iMDFeNFe.EmitenteCNPJ
                 Get
                     EmitenteCNPJ = mvarEmitenteCNPJ
                 End Get
@@ -281,7 +281,7 @@ Namespace ValmeNo
             End Property
 
             Private Shared mvarEmitenteNome As String    'local copy
-            Public Property EmitenteNome() As String
+            Public Property EmitenteNome() As String Implements iMDFeNFe.EmitenteNome
                 Get
                     EmitenteNome = mvarEmitenteNome
                 End Get
@@ -291,7 +291,7 @@ Namespace ValmeNo
             End Property
 
             Private Shared mvarEmitenteFantasia As String    'local copy
-            Public Property EmitenteFantasia() As String
+            Public Property EmitenteFantasia() As String Implements iMDFeNFe.EmitenteFantasia
                 Get
                     EmitenteFantasia = mvarEmitenteFantasia
                 End Get
@@ -301,7 +301,7 @@ Namespace ValmeNo
             End Property
 
             Private Shared mvarEmitenteIE As String  'local copy
-            Public Property EmitenteIE() As String
+            Public Property EmitenteIE() As String Implements iMDFeNFe.EmitenteIE
                 Get
                     EmitenteIE = mvarEmitenteIE
                 End Get
@@ -311,7 +311,7 @@ Namespace ValmeNo
             End Property
 
             Private Shared mvarEmitenteEndereco As String    'local copy
-            Public Property EmitenteEndereco() As String
+            Public Property EmitenteEndereco() As String Implements iMDFeNFe.EmitenteEndereco
                 Get
                     EmitenteEndereco = mvarEmitenteEndereco
                 End Get
@@ -321,7 +321,7 @@ Namespace ValmeNo
             End Property
 
             Private Shared mvarEmitenteNumero As String  'local copy
-            Public Property EmitenteNumero() As String
+            Public Property EmitenteNumero() As String Implements iMDFeNFe.EmitenteNumero
                 Get
                     EmitenteNumero = mvarEmitenteNumero
                 End Get
@@ -331,7 +331,7 @@ Namespace ValmeNo
             End Property
 
             Private Shared mvarEmitenteComplemento As String 'local copy
-            Public Property EmitenteComplemento() As String
+            Public Property EmitenteComplemento() As String Implements iMDFeNFe.EmitenteComplemento
                 Get
                     EmitenteComplemento = mvarEmitenteComplemento
                 End Get
@@ -341,7 +341,7 @@ Namespace ValmeNo
             End Property
 
             Private Shared mvarEmitenteBairro As String  'local copy
-            Public Property EmitenteBairro() As String
+            Public Property EmitenteBairro() As String Implements iMDFeNFe.EmitenteBairro
                 Get
                     EmitenteBairro = mvarEmitenteBairro
                 End Get
@@ -351,7 +351,7 @@ Namespace ValmeNo
             End Property
 
             Private Shared mvarEmitenteCEP As String 'local copy
-            Public Property EmitenteCEP() As String
+            Public Property EmitenteCEP() As String Implements iMDFeNFe.EmitenteCEP
                 Get
                     EmitenteCEP = mvarEmitenteCEP
                 End Get
@@ -361,7 +361,7 @@ Namespace ValmeNo
             End Property
 
             Private Shared mvarEmitenteCidade As String  'local copy
-            Public Property EmitenteCidade() As String
+            Public Property EmitenteCidade() As String Implements iMDFeNFe.EmitenteCidade
                 Get
                     EmitenteCidade = mvarEmitenteCidade
                 End Get
@@ -370,7 +370,7 @@ Namespace ValmeNo
                 End Set
             End Property
             Private Shared mvarEmitenteCidadeIBGE As String  'local copy
-            Public Property EmitenteCidadeIBGE() As String
+            Public Property EmitenteCidadeIBGE() As String Implements iMDFeNFe.EmitenteCidadeIBGE
                 Get
                     EmitenteCidadeIBGE = mvarEmitenteCidadeIBGE
                 End Get
@@ -380,7 +380,7 @@ Namespace ValmeNo
             End Property
 
             Private Shared mvarEmitenteUF As String  'local copy
-            Public Property EmitenteUF() As String
+            Public Property EmitenteUF() As String Implements iMDFeNFe.EmitenteUF
                 Get
                     EmitenteUF = mvarEmitenteUF
                 End Get
@@ -389,7 +389,7 @@ Namespace ValmeNo
                 End Set
             End Property
             Private Shared mvarEmitenteUFIBGE As String  'local copy
-            Public Property EmitenteUFIBGE() As String
+            Public Property EmitenteUFIBGE() As String Implements iMDFeNFe.EmitenteUFIBGE
                 Get
                     EmitenteUFIBGE = mvarEmitenteUFIBGE
                 End Get
@@ -399,7 +399,7 @@ Namespace ValmeNo
             End Property
 
             Private Shared mvarEmitentePais As String    'local copy
-            Public Property EmitentePais() As String
+            Public Property EmitentePais() As String Implements iMDFeNFe.EmitentePais
                 Get
                     EmitentePais = mvarEmitentePais
                 End Get
@@ -409,7 +409,7 @@ Namespace ValmeNo
             End Property
 
             Private Shared mvarEmitentePaisIBGE As String    'local copy
-            Public Property EmitentePaisIBGE() As String
+            Public Property EmitentePaisIBGE() As String Implements iMDFeNFe.EmitentePaisIBGE
                 Get
                     EmitentePaisIBGE = mvarEmitentePaisIBGE
                 End Get
@@ -419,7 +419,7 @@ Namespace ValmeNo
             End Property
 
             Private Shared mvarEmitenteFone As String    'local copy
-            Public Property EmitenteFone() As String
+            Public Property EmitenteFone() As String Implements iMDFeNFe.EmitenteFone
                 Get
                     EmitenteFone = mvarEmitenteFone
                 End Get
@@ -429,7 +429,7 @@ Namespace ValmeNo
             End Property
 
             Private Shared mvarEmitenteEmail As String   'local copy
-            Public Property EmitenteEmail() As String
+            Public Property EmitenteEmail() As String Implements iMDFeNFe.EmitenteEmail
                 Get
                     EmitenteEmail = mvarEmitenteEmail
                 End Get
@@ -439,7 +439,7 @@ Namespace ValmeNo
             End Property
 
             Private Shared mvarEmitenteRNTRC As String   'local copy
-            Public Property EmitenteRNTRC() As String
+            Public Property EmitenteRNTRC() As String Implements iMDFeNFe.EmitenteRNTRC
                 Get
                     EmitenteRNTRC = mvarEmitenteRNTRC
                 End Get
@@ -449,7 +449,7 @@ Namespace ValmeNo
             End Property
 
             Private Shared mvarEmitenteCIOT As String    'local copy
-            Public Property EmitenteCIOT() As String
+            Public Property EmitenteCIOT() As String Implements iMDFeNFe.EmitenteCIOT
                 Get
                     EmitenteCIOT = mvarEmitenteCIOT
                 End Get
@@ -459,7 +459,7 @@ Namespace ValmeNo
             End Property
 
             Private Shared mvarEmitenteCertificado As String 'local copy
-            Public Property EmitenteCertificado() As String
+            Public Property EmitenteCertificado() As String Implements iMDFeNFe.EmitenteCertificado
                 Get
                     EmitenteCertificado = mvarEmitenteCertificado
                 End Get
@@ -473,7 +473,7 @@ Namespace ValmeNo
             ''' 1000.
             ''' </summary>
             Private Shared mvarCtes(0 To 2000) As String 'local copy
-            Public Property Ctes(ByVal index As Integer) As String
+            Public Property Ctes(ByVal index As Integer) As String Implements iMDFeNFe.Ctes
                 Get
                     Ctes = mvarCtes(index)
                 End Get
@@ -488,7 +488,7 @@ Namespace ValmeNo
             ''' written.
             ''' </summary>
             Private Shared mvarRodoVeiculoCodigo(0 To 3) As Integer  'local copy
-            Public Property RodoVeiculoCodigo(ByVal index As Integer) As Integer
+            Public Property RodoVeiculoCodigo(ByVal index As Integer) As Integer Implements iMDFeNFe.RodoVeiculoCodigo
                 Get
                     RodoVeiculoCodigo = mvarRodoVeiculoCodigo(index)
                 End Get
@@ -498,7 +498,7 @@ Namespace ValmeNo
             End Property
 
             Private Shared mvarRodoVeiculoPlaca(0 To 3) As String    'local copy
-            Public Property RodoVeiculoPlaca(ByVal index As Integer) As String
+            Public Property RodoVeiculoPlaca(ByVal index As Integer) As String Implements iMDFeNFe.RodoVeiculoPlaca
                 Get
                     RodoVeiculoPlaca = mvarRodoVeiculoPlaca(index)
                 End Get
@@ -508,7 +508,7 @@ Namespace ValmeNo
             End Property
 
             Private Shared mvarRodoVeiculoRenavam(0 To 3) As String  'local copy
-            Public Property RodoVeiculoRenavam(ByVal index As Integer) As String
+            Public Property RodoVeiculoRenavam(ByVal index As Integer) As String Implements iMDFeNFe.RodoVeiculoRenavam
                 Get
                     RodoVeiculoRenavam = mvarRodoVeiculoRenavam(index)
                 End Get
@@ -518,7 +518,7 @@ Namespace ValmeNo
             End Property
 
             Private Shared mvarRodoVeiculoTara(0 To 3) As Double 'local copy
-            Public Property RodoVeiculoTara(ByVal index As Integer) As Double
+            Public Property RodoVeiculoTara(ByVal index As Integer) As Double Implements iMDFeNFe.RodoVeiculoTara
                 Get
                     RodoVeiculoTara = mvarRodoVeiculoTara(index)
                 End Get
@@ -528,7 +528,7 @@ Namespace ValmeNo
             End Property
 
             Private Shared mvarRodoVeiculoCapacidadeKG(0 To 3) As Double 'local copy
-            Public Property RodoVeiculoCapacidadeKG(ByVal index As Integer) As Double
+            Public Property RodoVeiculoCapacidadeKG(ByVal index As Integer) As Double Implements iMDFeNFe.RodoVeiculoCapacidadeKG
                 Get
                     RodoVeiculoCapacidadeKG = mvarRodoVeiculoCapacidadeKG(index)
                 End Get
@@ -538,7 +538,7 @@ Namespace ValmeNo
             End Property
 
             Private Shared mvarRodoVeiculoCapacidadeM3(0 To 3) As Double 'local copy
-            Public Property RodoVeiculoCapacidadeM3(ByVal index As Integer) As Double
+            Public Property RodoVeiculoCapacidadeM3(ByVal index As Integer) As Double Implements iMDFeNFe.RodoVeiculoCapacidadeM3
                 Get
                     RodoVeiculoCapacidadeM3 = mvarRodoVeiculoCapacidadeM3(index)
                 End Get
@@ -548,7 +548,7 @@ Namespace ValmeNo
             End Property
 
             Private Shared mvarRodoVeiculoTipoProprietario(0 To 3) As String 'local copy
-            Public Property RodoVeiculoTipoProprietario(ByVal index As Integer) As String
+            Public Property RodoVeiculoTipoProprietario(ByVal index As Integer) As String Implements iMDFeNFe.RodoVeiculoTipoProprietario
                 Get
                     RodoVeiculoTipoProprietario = mvarRodoVeiculoTipoProprietario(index)
                 End Get
@@ -558,7 +558,7 @@ Namespace ValmeNo
             End Property
 
             Private Shared mvarRodoVeiculoTipoVeiculo(0 To 3) As Integer 'local copy
-            Public Property RodoVeiculoTipoVeiculo(ByVal index As Integer) As Integer
+            Public Property RodoVeiculoTipoVeiculo(ByVal index As Integer) As Integer Implements iMDFeNFe.RodoVeiculoTipoVeiculo
                 Get
                     RodoVeiculoTipoVeiculo = mvarRodoVeiculoTipoVeiculo(index)
                 End Get
@@ -568,7 +568,7 @@ Namespace ValmeNo
             End Property
 
             Private Shared mvarRodoVeiculoTipoRodado(0 To 3) As Integer  'local copy
-            Public Property RodoVeiculoTipoRodado(ByVal index As Integer) As Integer
+            Public Property RodoVeiculoTipoRodado(ByVal index As Integer) As Integer Implements iMDFeNFe.RodoVeiculoTipoRodado
                 Get
                     RodoVeiculoTipoRodado = mvarRodoVeiculoTipoRodado(index)
                 End Get
@@ -578,7 +578,7 @@ Namespace ValmeNo
             End Property
 
             Private Shared mvarRodoVeiculoTipoCarroceria(0 To 3) As Integer  'local copy
-            Public Property RodoVeiculoTipoCarroceria(ByVal index As Integer) As Integer
+            Public Property RodoVeiculoTipoCarroceria(ByVal index As Integer) As Integer Implements iMDFeNFe.RodoVeiculoTipoCarroceria
                 Get
                     RodoVeiculoTipoCarroceria = mvarRodoVeiculoTipoCarroceria(index)
                 End Get
@@ -588,7 +588,7 @@ Namespace ValmeNo
             End Property
 
             Private Shared mvarRodoVeiculoUF(0 To 3) As String  'local copy
-            Public Property RodoVeiculoUF(ByVal index As Integer) As String
+            Public Property RodoVeiculoUF(ByVal index As Integer) As String Implements iMDFeNFe.RodoVeiculoUF
                 Get
                     RodoVeiculoUF = mvarRodoVeiculoUF(index)
                 End Get
@@ -598,7 +598,7 @@ Namespace ValmeNo
             End Property
 
             Private Shared mvarRodoVeiculoProprietarioRNTRC(0 To 3) As String   'local copy
-            Public Property RodoVeiculoProprietarioRNTRC(ByVal index As Integer) As String
+            Public Property RodoVeiculoProprietarioRNTRC(ByVal index As Integer) As String Implements iMDFeNFe.RodoVeiculoProprietarioRNTRC
                 Get
                     RodoVeiculoProprietarioRNTRC = mvarRodoVeiculoProprietarioRNTRC(index)
                 End Get
@@ -608,7 +608,7 @@ Namespace ValmeNo
             End Property
 
             Private Shared mvarRodoVeiculoProprietarioNome(0 To 3) As String    'local copy
-            Public Property RodoVeiculoProprietarioNome(ByVal index As Integer) As String
+            Public Property RodoVeiculoProprietarioNome(ByVal index As Integer) As String Implements iMDFeNFe.RodoVeiculoProprietarioNome
                 Get
                     RodoVeiculoProprietarioNome = mvarRodoVeiculoProprietarioNome(index)
                 End Get
@@ -618,7 +618,7 @@ Namespace ValmeNo
             End Property
 
             Private Shared mvarRodoVeiculoProprietarioIE(0 To 3) As String  'local copy
-            Public Property RodoVeiculoProprietarioIE(ByVal index As Integer) As String
+            Public Property RodoVeiculoProprietarioIE(ByVal index As Integer) As String Implements iMDFeNFe.RodoVeiculoProprietarioIE
                 Get
                     RodoVeiculoProprietarioIE = mvarRodoVeiculoProprietarioIE(index)
                 End Get
@@ -628,7 +628,7 @@ Namespace ValmeNo
             End Property
 
             Private Shared mvarRodoVeiculoProprietarioUF(0 To 3) As String  'local copy
-            Public Property RodoVeiculoProprietarioUF(ByVal index As Integer) As String
+            Public Property RodoVeiculoProprietarioUF(ByVal index As Integer) As String Implements iMDFeNFe.RodoVeiculoProprietarioUF
                 Get
                     RodoVeiculoProprietarioUF = mvarRodoVeiculoProprietarioUF(index)
                 End Get
@@ -638,7 +638,7 @@ Namespace ValmeNo
             End Property
 
             Private Shared mvarRodoVeiculoProprietarioTipo(0 To 3) As String    'local copy
-            Public Property RodoVeiculoProprietarioTipo(ByVal index As Integer) As String
+            Public Property RodoVeiculoProprietarioTipo(ByVal index As Integer) As String Implements iMDFeNFe.RodoVeiculoProprietarioTipo
                 Get
                     RodoVeiculoProprietarioTipo = mvarRodoVeiculoProprietarioTipo(index)
                 End Get
@@ -648,7 +648,7 @@ Namespace ValmeNo
             End Property
 
             Private Shared mvarRodoVeiculoProprietarioCNPJ(0 To 3) As String 'local copy
-            Public Property RodoVeiculoProprietarioCNPJ(ByVal index As Integer) As String
+            Public Property RodoVeiculoProprietarioCNPJ(ByVal index As Integer) As String Implements iMDFeNFe.RodoVeiculoProprietarioCNPJ
                 Get
                     RodoVeiculoProprietarioCNPJ = mvarRodoVeiculoProprietarioCNPJ(index)
                 End Get
@@ -659,7 +659,7 @@ Namespace ValmeNo
 
 
             Private Shared mvarRodoVeiculoNroLacre As String 'local copy
-            Public Property RodoVeiculoNroLacre() As String
+            Public Property RodoVeiculoNroLacre() As String Implements iMDFeNFe.RodoVeiculoNroLacre
                 Get
                     RodoVeiculoNroLacre = mvarRodoVeiculoNroLacre
                 End Get
@@ -669,7 +669,7 @@ Namespace ValmeNo
             End Property
 
             Private Shared mvarRodoVeiculoMotorista As String    'local copy
-            Public Property RodoVeiculoMotorista() As String
+            Public Property RodoVeiculoMotorista() As String Implements iMDFeNFe.RodoVeiculoMotorista
                 Get
                     RodoVeiculoMotorista = mvarRodoVeiculoMotorista
                 End Get
@@ -679,7 +679,7 @@ Namespace ValmeNo
             End Property
 
             Private Shared mvarRodoVeiculoMotoristaCPF As String 'local copy
-            Public Property RodoVeiculoMotoristaCPF() As String
+            Public Property RodoVeiculoMotoristaCPF() As String Implements iMDFeNFe.RodoVeiculoMotoristaCPF
                 Get
                     RodoVeiculoMotoristaCPF = mvarRodoVeiculoMotoristaCPF
                 End Get
@@ -690,7 +690,7 @@ Namespace ValmeNo
 
 
             Private Shared mvarValorCarga As Double 'local copy
-            Public Property ValorCarga() As Double
+            Public Property ValorCarga() As Double Implements iMDFeNFe.ValorCarga
                 Get
                     ValorCarga = mvarValorCarga
                 End Get
@@ -700,7 +700,7 @@ Namespace ValmeNo
             End Property
 
             Private Shared mvarPesoTotal As Double 'local copy
-            Public Property PesoTotal() As Double
+            Public Property PesoTotal() As Double Implements iMDFeNFe.PesoTotal
                 Get
                     PesoTotal = mvarPesoTotal
                 End Get
@@ -710,7 +710,7 @@ Namespace ValmeNo
             End Property
 
             Private Shared mvarSefazStatus As String    'local copy
-            Public Property SefazStatus() As String
+            Public Property SefazStatus() As String Implements iMDFeNFe.SefazStatus
                 Get
                     SefazStatus = mvarSefazStatus
                 End Get
@@ -720,7 +720,7 @@ Namespace ValmeNo
             End Property
 
             Private Shared mvarSefazMotivo As String    'local copy
-            Public Property SefazMotivo() As String
+            Public Property SefazMotivo() As String Implements iMDFeNFe.SefazMotivo
                 Get
                     SefazMotivo = mvarSefazMotivo
                 End Get
@@ -730,7 +730,7 @@ Namespace ValmeNo
             End Property
 
             Private Shared mvarSefazDataHoraRecibo As String    'local copy
-            Public Property SefazDataHoraRecibo() As String
+            Public Property SefazDataHoraRecibo() As String Implements iMDFeNFe.SefazDataHoraRecibo
                 Get
                     SefazDataHoraRecibo = mvarSefazDataHoraRecibo
                 End Get
@@ -740,7 +740,7 @@ Namespace ValmeNo
             End Property
 
             Private Shared mvarSefazNumeroRecibo As String   'local copy
-            Public Property SefazNumeroRecibo() As String
+            Public Property SefazNumeroRecibo() As String Implements iMDFeNFe.SefazNumeroRecibo
                 Get
                     SefazNumeroRecibo = mvarSefazNumeroRecibo
                 End Get
@@ -750,7 +750,7 @@ Namespace ValmeNo
             End Property
 
             Private Shared mvarSefazNumeroProtocolo As String    'local copy
-            Public Property SefazNumeroProtocolo() As String
+            Public Property SefazNumeroProtocolo() As String Implements iMDFeNFe.SefazNumeroProtocolo
                 Get
                     SefazNumeroProtocolo = mvarSefazNumeroProtocolo
                 End Get

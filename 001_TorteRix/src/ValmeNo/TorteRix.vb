@@ -91,7 +91,7 @@ Public Class TorteRix
         End Set
     End Property
 
-    Public Property CTeCodigo() As Integer
+    Public Property CTeCodigo() As Integer Implements iCTe.CTeCodigo
         Get
             Return mvarCTeCodigo
         End Get
@@ -103,7 +103,7 @@ Public Class TorteRix
     ''' <summary>
     ''' CTeNumero appears unpadded as nCT, in 9 digits inside the key and in 8 digits as cCT.
     ''' </summary>
-    Public Property CTeNumero() As Integer
+    Public Property CTeNumero() As Integer Implements iCTe.CTeNumero
         Get
             Return mvarCTeNumero
         End Get
@@ -116,7 +116,7 @@ Public Class TorteRix
     ''' <summary>
     ''' The value 2 swaps party names for the homologation text, and the value is written as tpAmb.
     ''' </summary>
-    Public Property CTeAmbiente() As Integer
+    Public Property CTeAmbiente() As Integer Implements iCTe.CTeAmbiente
         Get
             Return mvarCTeAmbiente
         End Get
@@ -128,7 +128,7 @@ Public Class TorteRix
     ''' <summary>
     ''' The key holds the series in 3 digits, while ide writes it unpadded.
     ''' </summary>
-    Public Property CTeSerie() As Integer
+    Public Property CTeSerie() As Integer Implements iCTe.CTeSerie
         Get
             Return mvarCTeSerie
         End Get
@@ -137,7 +137,7 @@ Public Class TorteRix
         End Set
     End Property
 
-    Public Property CTeChave() As String
+    Public Property CTeChave() As String Implements iCTe.CTeChave
         Get
             Return mvarCTeChave
         End Get
@@ -146,7 +146,7 @@ Public Class TorteRix
         End Set
     End Property
 
-    Public Property CTeVersao() As String
+    Public Property CTeVersao() As String Implements iCTe.CTeVersao
         Get
             Return mvarCteVersao
         End Get
@@ -156,7 +156,7 @@ Public Class TorteRix
     End Property
 
 
-    Public Property CTeDigitoVerificadorChave() As Byte
+    Public Property CTeDigitoVerificadorChave() As Byte Implements iCTe.CTeDigitoVerificadorChave
         Get
             Return mvarCTeDigitoVerificadorChave
         End Get
@@ -168,7 +168,7 @@ Public Class TorteRix
     ''' <summary>
     ''' The value 4 selects toma4 with the full taker identity; any other value goes into toma3.
     ''' </summary>
-    Public Property TipoTomador() As Byte
+    Public Property TipoTomador() As Byte Implements iCTe.TipoTomador
         Get
             Return mvarTipoTomador
         End Get
@@ -177,7 +177,7 @@ Public Class TorteRix
         End Set
     End Property
 
-    Public Property CTeCFOP() As Integer
+    Public Property CTeCFOP() As Integer Implements iCTe.CTeCFOP
         Get
             Return mvarCTeCFOP
         End Get
@@ -186,7 +186,7 @@ Public Class TorteRix
         End Set
     End Property
 
-    Public Property CTeModelo() As String
+    Public Property CTeModelo() As String Implements iCTe.CTeModelo
         Get
             Return mvarCTeModelo
         End Get
@@ -195,7 +195,7 @@ Public Class TorteRix
         End Set
     End Property
 
-    Public Property CTeUF() As String
+    Public Property CTeUF() As String Implements iCTe.CTeUF
         Get
             Return mvarCTeUF
         End Get
@@ -204,7 +204,7 @@ Public Class TorteRix
         End Set
     End Property
 
-    Public Property CTeNatureza() As String
+    Public Property CTeNatureza() As String Implements iCTe.CTeNatureza
         Get
             Return mvarCTeNatureza
         End Get
@@ -213,7 +213,7 @@ Public Class TorteRix
         End Set
     End Property
 
-    Public Property CTeFormaPagamento() As String
+    Public Property CTeFormaPagamento() As String Implements iCTe.CTeFormaPagamento
         Get
             Return mvarCTeFormaPagamento
         End Get
@@ -225,7 +225,7 @@ Public Class TorteRix
     ''' <summary>
     ''' Only the year and month are used, in the key.
     ''' </summary>
-    Public Property CTeDataEmissao() As DateTime
+    Public Property CTeDataEmissao() As DateTime Implements iCTe.CTeDataEmissao
         Get
             Return mvarCTeDataEmissao
         End Get
@@ -234,7 +234,7 @@ Public Class TorteRix
         End Set
     End Property
 
-    Public Property CTeTipoImpressao() As String
+    Public Property CTeTipoImpressao() As String Implements iCTe.CTeTipoImpressao
         Get
             Return mvarCTeTipoImpressao
         End Get
@@ -243,7 +243,7 @@ Public Class TorteRix
         End Set
     End Property
 
-    Public Property CTeTipoCTe() As String
+    Public Property CTeTipoCTe() As String Implements iCTe.CTeTipoCTe
         Get
             Return mvarCTeTipoCTe
         End Get
@@ -255,7 +255,7 @@ Public Class TorteRix
     ''' <summary>
     ''' This must be one character: it fills both tpEmis and character 35 of the key.
     ''' </summary>
-    Public Property CTeTpEmiss() As String
+    Public Property CTeTpEmiss() As String Implements iCTe.CTeTpEmiss
         Get
             Return mvarCTeTpEmiss
         End Get
@@ -264,7 +264,7 @@ Public Class TorteRix
         End Set
     End Property
 
-    Public Property CTeTipoServ() As String
+    Public Property CTeTipoServ() As String Implements iCTe.CTeTipoServ
         Get
             Return mvarCteTipoServ
         End Get
@@ -273,7 +273,7 @@ Public Class TorteRix
         End Set
     End Property
 
-    Public Property CteTipoFilial() As String
+    Public Property CteTipoFilial() As String Implements iCTe.CteTipoFilial
         Get
             Return mvarCteTipoFilial
         End Get
@@ -282,7 +282,7 @@ Public Class TorteRix
         End Set
     End Property
 
-    Public Property CTEChaveReferenciado() As String
+    Public Property CTEChaveReferenciado() As String Implements iCTe.CTEChaveReferenciado
         Get
             Return mvarCTEChaveReferenciado
         End Get
@@ -291,7 +291,7 @@ Public Class TorteRix
         End Set
     End Property
 
-    Public Property CTEChaveOriginal() As String
+    Public Property CTEChaveOriginal() As String Implements iCTe.CTEChaveOriginal
         Get
             Return mvarCTEChaveOriginal
         End Get
@@ -300,7 +300,7 @@ Public Class TorteRix
         End Set
     End Property
 
-    Public Property NFEChaveAnulacao() As String
+    Public Property NFEChaveAnulacao() As String Implements iCTe.NFEChaveAnulacao
         Get
             Return mvarNFEChaveAnulacao
         End Get
@@ -309,7 +309,7 @@ Public Class TorteRix
         End Set
     End Property
 
-    Public Property CTeModal() As String
+    Public Property CTeModal() As String Implements iCTe.CTeModal
         Get
             Return mvarCTeModal
         End Get
@@ -318,7 +318,7 @@ Public Class TorteRix
         End Set
     End Property
 
-    Public Property CTeCidadeEnvioIBGE() As String
+    Public Property CTeCidadeEnvioIBGE() As String Implements iCTe.CTeCidadeEnvioIBGE
         Get
             Return mvarCTeCidadeEnvioIBGE
         End Get
@@ -328,7 +328,7 @@ Public Class TorteRix
     End Property
 
 
-    Public Property CTeCidadeEnvio() As String
+    Public Property CTeCidadeEnvio() As String Implements iCTe.CTeCidadeEnvio
         Get
             Return mvarCTeCidadeEnvio
         End Get
@@ -337,7 +337,7 @@ Public Class TorteRix
         End Set
     End Property
 
-    Public Property CTeUFEnvio() As String
+    Public Property CTeUFEnvio() As String Implements iCTe.CTeUFEnvio
         Get
             Return mvarCTeUFEnvio
         End Get
@@ -347,7 +347,7 @@ Public Class TorteRix
     End Property
 
 
-    Public Property CTeCidadeInicioIBGE() As String
+    Public Property CTeCidadeInicioIBGE() As String Implements iCTe.CTeCidadeInicioIBGE
         Get
             Return mvarCTeCidadeInicioIBGE
         End Get
@@ -356,7 +356,7 @@ Public Class TorteRix
         End Set
     End Property
 
-    Public Property CTeCidadeInicio() As String
+    Public Property CTeCidadeInicio() As String Implements iCTe.CTeCidadeInicio
         Get
             Return mvarCTeCidadeInicio
         End Get
@@ -365,7 +365,7 @@ Public Class TorteRix
         End Set
     End Property
 
-    Public Property CTeUFInicio() As String
+    Public Property CTeUFInicio() As String Implements iCTe.CTeUFInicio
         Get
             Return mvarCTeUFInicio
         End Get
@@ -374,7 +374,7 @@ Public Class TorteRix
         End Set
     End Property
 
-    Public Property CTeCidadeTerminoIBGE() As String
+    Public Property CTeCidadeTerminoIBGE() As String Implements iCTe.CTeCidadeTerminoIBGE
         Get
             Return mvarCTeCidadeTerminoIBGE
         End Get
@@ -383,7 +383,7 @@ Public Class TorteRix
         End Set
     End Property
 
-    Public Property CTeCidadeTermino() As String
+    Public Property CTeCidadeTermino() As String Implements iCTe.CTeCidadeTermino
         Get
             Return mvarCTeCidadeTermino
         End Get
@@ -392,7 +392,7 @@ Public Class TorteRix
         End Set
     End Property
 
-    Public Property CTeUFTermino() As String
+    Public Property CTeUFTermino() As String Implements iCTe.CTeUFTermino
         Get
             Return mvarCTeUFTermino
         End Get
@@ -402,7 +402,7 @@ Public Class TorteRix
     End Property
 
 
-    Public Property CTeObservacao() As String
+    Public Property CTeObservacao() As String Implements iCTe.CTeObservacao
         Get
             Return mvarCTeObservacao
         End Get
@@ -411,7 +411,7 @@ Public Class TorteRix
         End Set
     End Property
 
-    Public Property CTeComplementares() As String
+    Public Property CTeComplementares() As String Implements iCTe.CTeComplementares
         Get
             Return mvarCTeComplementares
         End Get
@@ -433,7 +433,7 @@ Public Class TorteRix
     End Property
 
     Private Shared mvarCteNFe(2000) As String
-    Public Property CteNFe(ByVal index As Integer) As String
+    Public Property CteNFe(ByVal index As Integer) As String Implements iCTe.CteNFe
         Get
             Return mvarCteNFe(index)
         End Get
@@ -447,7 +447,7 @@ Public Class TorteRix
     ''' the document.
     ''' </summary>
     Private Shared mvarCteComponentesValor(20) As Double
-    Public Property CteComponentesValor(ByVal index As Integer) As Double
+    Public Property CteComponentesValor(ByVal index As Integer) As Double Implements iCTe.CteComponentesValor
         Get
             Return mvarCteComponentesValor(index)
         End Get
@@ -462,7 +462,7 @@ Public Class TorteRix
     Private Shared mvarCteCompValorReceber As Double
     Private Shared mvarCteValorReceber As Double
 
-    Public Property CteCompTotalFrete() As Double
+    Public Property CteCompTotalFrete() As Double Implements iCTe.CteCompTotalFrete
         Get
             Return mvarCteCompTotalFrete
         End Get
@@ -471,7 +471,7 @@ Public Class TorteRix
         End Set
     End Property
 
-    Public Property CteValorReceber() As Double
+    Public Property CteValorReceber() As Double Implements iCTe.CteValorReceber
         Get
             Return mvarCteValorReceber
         End Get
@@ -480,7 +480,7 @@ Public Class TorteRix
         End Set
     End Property
 
-    Public Property CteCompValorReceber() As Double
+    Public Property CteCompValorReceber() As Double Implements iCTe.CteCompValorReceber
         Get
             Return mvarCteCompValorReceber
         End Get
@@ -501,7 +501,7 @@ Public Class TorteRix
     ''' <summary>
     ''' GerarXML may rewrite this from "99" to "90".
     ''' </summary>
-    Public Property CteICMSCST() As String
+    Public Property CteICMSCST() As String Implements iCTe.CteICMSCST
         Get
             Return mvarCteICMSCST
         End Get
@@ -510,7 +510,7 @@ Public Class TorteRix
         End Set
     End Property
 
-    Public Property CteICMSAliquota() As Double
+    Public Property CteICMSAliquota() As Double Implements iCTe.CteICMSAliquota
         Get
             Return mvarCteICMSAliquota
         End Get
@@ -519,7 +519,7 @@ Public Class TorteRix
         End Set
     End Property
 
-    Public Property CteICMSValor() As Double
+    Public Property CteICMSValor() As Double Implements iCTe.CteICMSValor
         Get
             Return mvarCteICMSValor
         End Get
@@ -528,7 +528,7 @@ Public Class TorteRix
         End Set
     End Property
 
-    Public Property CteICMSBaseCalculo() As Double
+    Public Property CteICMSBaseCalculo() As Double Implements iCTe.CteICMSBaseCalculo
         Get
             Return mvarCteICMSBaseCalculo
         End Get
@@ -537,7 +537,7 @@ Public Class TorteRix
         End Set
     End Property
 
-    Public Property CteICMSAliquotaOutroEstado() As Double
+    Public Property CteICMSAliquotaOutroEstado() As Double Implements iCTe.CteICMSAliquotaOutroEstado
         Get
             Return mvarCteICMSAliquotaOutroEstado
         End Get
@@ -546,7 +546,7 @@ Public Class TorteRix
         End Set
     End Property
 
-    Public Property CteICMSValorOutroEstado() As Double
+    Public Property CteICMSValorOutroEstado() As Double Implements iCTe.CteICMSValorOutroEstado
         Get
             Return mvarCteICMSValorOutroEstado
         End Get
@@ -555,7 +555,7 @@ Public Class TorteRix
         End Set
     End Property
 
-    Public Property CteICMSBaseCalculoOutroEstado() As Double
+    Public Property CteICMSBaseCalculoOutroEstado() As Double Implements iCTe.CteICMSBaseCalculoOutroEstado
         Get
             Return mvarCteICMSBaseCalculoOutroEstado
         End Get
@@ -564,7 +564,7 @@ Public Class TorteRix
         End Set
     End Property
 
-    Public Property CTepICMSUFFim() As Double
+    Public Property CTepICMSUFFim() As Double Implements iCTe.CTepICMSUFFim
         Get
             Return mvarCTepICMSUFFim
         End Get
@@ -573,7 +573,7 @@ Public Class TorteRix
         End Set
     End Property
 
-    Public Property CTevICMSUFFim() As Double
+    Public Property CTevICMSUFFim() As Double Implements iCTe.CTevICMSUFFim
         Get
             Return mvarCTevICMSUFFim
         End Get
@@ -582,7 +582,7 @@ Public Class TorteRix
         End Set
     End Property
 
-    Public Property CTevICMSUFIni() As Double
+    Public Property CTevICMSUFIni() As Double Implements iCTe.CTevICMSUFIni
         Get
             Return mvarCTevICMSUFIni
         End Get
@@ -596,7 +596,7 @@ Public Class TorteRix
     Private Shared mvarCteSeguroSeguradora, mvarCteSeguroApolice, mvarCteSeguroNroAverbacao As String
     Private Shared mvarCteSeguroValorCarga As Double
 
-    Public Property CteSeguroResponsavel() As Integer
+    Public Property CteSeguroResponsavel() As Integer Implements iCTe.CteSeguroResponsavel
         Get
             Return mvarCteSeguroResponsavel
         End Get
@@ -605,7 +605,7 @@ Public Class TorteRix
         End Set
     End Property
 
-    Public Property CteSeguroSeguradora() As String
+    Public Property CteSeguroSeguradora() As String Implements iCTe.CteSeguroSeguradora
         Get
             Return mvarCteSeguroSeguradora
         End Get
@@ -614,7 +614,7 @@ Public Class TorteRix
         End Set
     End Property
 
-    Public Property CteSeguroApolice() As String
+    Public Property CteSeguroApolice() As String Implements iCTe.CteSeguroApolice
         Get
             Return mvarCteSeguroApolice
         End Get
@@ -623,7 +623,7 @@ Public Class TorteRix
         End Set
     End Property
 
-    Public Property CteSeguroNroAverbacao() As String
+    Public Property CteSeguroNroAverbacao() As String Implements iCTe.CteSeguroNroAverbacao
         Get
             Return mvarCteSeguroNroAverbacao
         End Get
@@ -632,7 +632,7 @@ Public Class TorteRix
         End Set
     End Property
 
-    Public Property CteSeguroValorCarga() As Double
+    Public Property CteSeguroValorCarga() As Double Implements iCTe.CteSeguroValorCarga
         Get
             Return mvarCteSeguroValorCarga
         End Get
@@ -653,7 +653,7 @@ Public Class TorteRix
     Private Shared mvarCteCargaUnidadeMedidaDescricao(10) As String
     Private Shared mvarCteCargaQtde(10) As Double
 
-    Public Property CteCargaValorNota() As Double
+    Public Property CteCargaValorNota() As Double Implements iCTe.CteCargaValorNota
         Get
             Return mvarCteCargaValorNota
         End Get
@@ -662,7 +662,7 @@ Public Class TorteRix
         End Set
     End Property
 
-    Public Property CteCargaProdutoPredominante() As String
+    Public Property CteCargaProdutoPredominante() As String Implements iCTe.CteCargaProdutoPredominante
         Get
             Return mvarCteCargaProdutoPredominante
         End Get
@@ -671,7 +671,7 @@ Public Class TorteRix
         End Set
     End Property
 
-    Public Property CteCargaProdutoOutros() As String
+    Public Property CteCargaProdutoOutros() As String Implements iCTe.CteCargaProdutoOutros
         Get
             Return mvarCteCargaProdutoOutros
         End Get
@@ -680,7 +680,7 @@ Public Class TorteRix
         End Set
     End Property
 
-    Public Property CteCargaUnidadeMedidaDescricao(ByVal index As Integer) As String
+    Public Property CteCargaUnidadeMedidaDescricao(ByVal index As Integer) As String Implements iCTe.CteCargaUnidadeMedidaDescricao
         Get
             Return mvarCteCargaUnidadeMedidaDescricao(index)
         End Get
@@ -689,7 +689,7 @@ Public Class TorteRix
         End Set
     End Property
 
-    Public Property CteCargaUnidadeMedidaCodigo(ByVal index As Integer) As String
+    Public Property CteCargaUnidadeMedidaCodigo(ByVal index As Integer) As String Implements iCTe.CteCargaUnidadeMedidaCodigo
         Get
             Return mvarCteCargaUnidadeMedidaCodigo(index)
         End Get
@@ -698,7 +698,7 @@ Public Class TorteRix
         End Set
     End Property
 
-    Public Property CteCargaQtde(ByVal index As Integer) As Double
+    Public Property CteCargaQtde(ByVal index As Integer) As Double Implements iCTe.CteCargaQtde
         Get
             Return mvarCteCargaQtde(index)
         End Get
@@ -711,7 +711,7 @@ Public Class TorteRix
     Private Shared mvarCteRodoRNTRC As String
     Private Shared mvarCteRodoDataEntrega As Date
 
-    Public Property CteRodoRNTRC() As String
+    Public Property CteRodoRNTRC() As String Implements iCTe.CteRodoRNTRC
         Get
             Return mvarCteRodoRNTRC
         End Get
@@ -720,7 +720,7 @@ Public Class TorteRix
         End Set
     End Property
 
-    Public Property CteRodoDataEntrega() As Date
+    Public Property CteRodoDataEntrega() As Date Implements iCTe.CteRodoDataEntrega
         Get
             Return mvarCteRodoDataEntrega
         End Get
@@ -735,7 +735,7 @@ Public Class TorteRix
     Private Shared mvarCteDataVencimento As Date
     Private Shared mvarCteVencimentoXML As Integer
 
-    Public Property CteDataVencimento() As Date
+    Public Property CteDataVencimento() As Date Implements iCTe.CteDataVencimento
         Get
             Return mvarCteDataVencimento
         End Get
@@ -747,7 +747,7 @@ Public Class TorteRix
     ''' <summary>
     ''' The value 1 adds cobr, and only in the normal branch.
     ''' </summary>
-    Public Property CteVencimentoXML() As Integer
+    Public Property CteVencimentoXML() As Integer Implements iCTe.CteVencimentoXML
         Get
             Return mvarCteVencimentoXML
         End Get
@@ -786,7 +786,7 @@ Public Class TorteRix
     Private Shared mvarCteRodoVeiculoProprietarioTipo(2) As String
 
 
-    Public Property CteRodoLotacao() As Integer
+    Public Property CteRodoLotacao() As Integer Implements iCTe.CteRodoLotacao
         Get
             Return mvarCteRodoLotacao
         End Get
@@ -795,7 +795,7 @@ Public Class TorteRix
         End Set
     End Property
 
-    Public Property CteRodoCIOT() As String
+    Public Property CteRodoCIOT() As String Implements iCTe.CteRodoCIOT
         Get
             Return mvarCteRodoCIOT
         End Get
@@ -804,7 +804,7 @@ Public Class TorteRix
         End Set
     End Property
 
-    Public Property CteRodoVeiculoCodigo(ByVal index As Integer) As Integer
+    Public Property CteRodoVeiculoCodigo(ByVal index As Integer) As Integer Implements iCTe.CteRodoVeiculoCodigo
         Get
             Return mvarCteRodoVeiculoCodigo(index)
         End Get
@@ -813,7 +813,7 @@ Public Class TorteRix
         End Set
     End Property
 
-    Public Property CteRodoVeiculoRenavan(ByVal index As Integer) As String
+    Public Property CteRodoVeiculoRenavan(ByVal index As Integer) As String Implements iCTe.CteRodoVeiculoRenavan
         Get
             Return mvarCteRodoVeiculoRenavan(index)
         End Get
@@ -822,7 +822,7 @@ Public Class TorteRix
         End Set
     End Property
 
-    Public Property CteRodoVeiculoPlaca(ByVal index As Integer) As String
+    Public Property CteRodoVeiculoPlaca(ByVal index As Integer) As String Implements iCTe.CteRodoVeiculoPlaca
         Get
             Return mvarCteRodoVeiculoPlaca(index)
         End Get
@@ -831,7 +831,7 @@ Public Class TorteRix
         End Set
     End Property
 
-    Public Property CteRodoVeiculoTara(ByVal index As Integer) As Double
+    Public Property CteRodoVeiculoTara(ByVal index As Integer) As Double Implements iCTe.CteRodoVeiculoTara
         Get
             Return mvarCteRodoVeiculoTara(index)
         End Get
@@ -840,7 +840,7 @@ Public Class TorteRix
         End Set
     End Property
 
-    Public Property CteRodoVeiculoCapacidadeKG(ByVal index As Integer) As Double
+    Public Property CteRodoVeiculoCapacidadeKG(ByVal index As Integer) As Double Implements iCTe.CteRodoVeiculoCapacidadeKG
         Get
             Return mvarCteRodoVeiculoCapacidadeKG(index)
         End Get
@@ -849,7 +849,7 @@ Public Class TorteRix
         End Set
     End Property
 
-    Public Property CteRodoVeiculoCapacidadeM3(ByVal index As Integer) As Double
+    Public Property CteRodoVeiculoCapacidadeM3(ByVal index As Integer) As Double Implements iCTe.CteRodoVeiculoCapacidadeM3
         Get
             Return mvarCteRodoVeiculoCapacidadeM3(index)
         End Get
@@ -858,7 +858,7 @@ Public Class TorteRix
         End Set
     End Property
 
-    Public Property CteRodoVeiculoTipoProprietario(ByVal index As Integer) As String
+    Public Property CteRodoVeiculoTipoProprietario(ByVal index As Integer) As String Implements iCTe.CteRodoVeiculoTipoProprietario
         Get
             Return mvarCteRodoVeiculoTipoProprietario(index)
         End Get
@@ -868,7 +868,7 @@ Public Class TorteRix
     End Property
 
 
-    Public Property CteRodoVeiculoTipoVeiculo(ByVal index As Integer) As Integer
+    Public Property CteRodoVeiculoTipoVeiculo(ByVal index As Integer) As Integer Implements iCTe.CteRodoVeiculoTipoVeiculo
         Get
             Return mvarCteRodoVeiculoTipoVeiculo(index)
         End Get
@@ -877,7 +877,7 @@ Public Class TorteRix
         End Set
     End Property
 
-    Public Property CteRodoVeiculoTipoRodado(ByVal index As Integer) As Integer
+    Public Property CteRodoVeiculoTipoRodado(ByVal index As Integer) As Integer Implements iCTe.CteRodoVeiculoTipoRodado
         Get
             Return mvarCteRodoVeiculoTipoRodado(index)
         End Get
@@ -886,7 +886,7 @@ Public Class TorteRix
         End Set
     End Property
 
-    Public Property CteRodoVeiculoTipoCarroceria(ByVal index As Integer) As Integer
+    Public Property CteRodoVeiculoTipoCarroceria(ByVal index As Integer) As Integer Implements iCTe.CteRodoVeiculoTipoCarroceria
         Get
             Return mvarCteRodoVeiculoTipoCarroceria(index)
         End Get
@@ -895,7 +895,7 @@ Public Class TorteRix
         End Set
     End Property
 
-    Public Property CteRodoVeiculoUF(ByVal index As Integer) As String
+    Public Property CteRodoVeiculoUF(ByVal index As Integer) As String Implements iCTe.CteRodoVeiculoUF
         Get
             Return mvarCteRodoVeiculoUF(index)
         End Get
@@ -904,7 +904,7 @@ Public Class TorteRix
         End Set
     End Property
 
-    Public Property CteRodoVeiculoProprietarioNome(ByVal index As Integer) As String
+    Public Property CteRodoVeiculoProprietarioNome(ByVal index As Integer) As String Implements iCTe.CteRodoVeiculoProprietarioNome
         Get
             Return mvarCteRodoVeiculoProprietarioNome(index)
         End Get
@@ -913,7 +913,7 @@ Public Class TorteRix
         End Set
     End Property
 
-    Public Property CteRodoVeiculoProprietarioCNPJ(ByVal index As Integer) As String
+    Public Property CteRodoVeiculoProprietarioCNPJ(ByVal index As Integer) As String Implements iCTe.CteRodoVeiculoProprietarioCNPJ
         Get
             Return mvarCteRodoVeiculoProprietarioCNPJ(index)
         End Get
@@ -922,7 +922,7 @@ Public Class TorteRix
         End Set
     End Property
 
-    Public Property CteRodoVeiculoProprietarioRNTRC(ByVal index As Integer) As String
+    Public Property CteRodoVeiculoProprietarioRNTRC(ByVal index As Integer) As String Implements iCTe.CteRodoVeiculoProprietarioRNTRC
         Get
             Return mvarCteRodoVeiculoProprietarioRNTRC(index)
         End Get
@@ -931,7 +931,7 @@ Public Class TorteRix
         End Set
     End Property
 
-    Public Property CteRodoVeiculoProprietarioIE(ByVal index As Integer) As String
+    Public Property CteRodoVeiculoProprietarioIE(ByVal index As Integer) As String Implements iCTe.CteRodoVeiculoProprietarioIE
         Get
             Return mvarCteRodoVeiculoProprietarioIE(index)
         End Get
@@ -940,7 +940,7 @@ Public Class TorteRix
         End Set
     End Property
 
-    Public Property CteRodoVeiculoProprietarioUF(ByVal index As Integer) As String
+    Public Property CteRodoVeiculoProprietarioUF(ByVal index As Integer) As String Implements iCTe.CteRodoVeiculoProprietarioUF
         Get
             Return mvarCteRodoVeiculoProprietarioUF(index)
         End Get
@@ -949,7 +949,7 @@ Public Class TorteRix
         End Set
     End Property
 
-    Public Property CteRodoVeiculoProprietarioTipo(ByVal index As Integer) As String
+    Public Property CteRodoVeiculoProprietarioTipo(ByVal index As Integer) As String Implements iCTe.CteRodoVeiculoProprietarioTipo
         Get
             Return mvarCteRodoVeiculoProprietarioTipo(index)
         End Get
@@ -959,7 +959,7 @@ Public Class TorteRix
     End Property
 
     Private Shared mvarCteRodoVeiculoNroLacre As String
-    Public Property CteRodoVeiculoNroLacre() As String
+    Public Property CteRodoVeiculoNroLacre() As String Implements iCTe.CteRodoVeiculoNroLacre
         Get
             Return mvarCteRodoVeiculoNroLacre
         End Get
@@ -969,7 +969,7 @@ Public Class TorteRix
     End Property
 
     Private Shared mvarCteRodoVeiculoMotorista As String
-    Public Property CteRodoVeiculoMotorista() As String
+    Public Property CteRodoVeiculoMotorista() As String Implements iCTe.CteRodoVeiculoMotorista
         Get
             Return mvarCteRodoVeiculoMotorista
         End Get
@@ -979,7 +979,7 @@ Public Class TorteRix
     End Property
 
     Private Shared mvarCteRodoVeiculoMotoristaCPF As String
-    Public Property CteRodoVeiculoMotoristaCPF() As String
+    Public Property CteRodoVeiculoMotoristaCPF() As String Implements iCTe.CteRodoVeiculoMotoristaCPF
         Get
             Return mvarCteRodoVeiculoMotoristaCPF
         End Get
@@ -998,7 +998,7 @@ Public Class TorteRix
     ''' <summary>
     ''' Must be 14 characters to keep the access key at 44.
     ''' </summary>
-    Public Property EmitenteCNPJ() As String
+    Public Property EmitenteCNPJ() As String Implements iCTe.EmitenteCNPJ
         Get
             Return mvarEmitenteCNPJ
         End Get
@@ -1007,7 +1007,7 @@ Public Class TorteRix
         End Set
     End Property
 
-    Public Property EmitenteSimples() As String
+    Public Property EmitenteSimples() As String Implements iCTe.EmitenteSimples
         Get
             Return mvarEmitenteSimples
         End Get
@@ -1016,7 +1016,7 @@ Public Class TorteRix
         End Set
     End Property
 
-    Public Property EmitenteNome() As String
+    Public Property EmitenteNome() As String Implements iCTe.EmitenteNome
         Get
             Return mvarEmitenteNome
         End Get
@@ -1025,7 +1025,7 @@ Public Class TorteRix
         End Set
     End Property
 
-    Public Property EmitenteFantasia() As String
+    Public Property EmitenteFantasia() As String Implements iCTe.EmitenteFantasia
         Get
             Return mvarEmitenteFantasia
         End Get
@@ -1034,7 +1034,7 @@ Public Class TorteRix
         End Set
     End Property
 
-    Public Property EmitenteIE() As String
+    Public Property EmitenteIE() As String Implements iCTe.EmitenteIE
         Get
             Return mvarEmitenteIE
         End Get
@@ -1043,7 +1043,7 @@ Public Class TorteRix
         End Set
     End Property
 
-    Public Property EmitenteEndereco() As String
+    Public Property EmitenteEndereco() As String Implements iCTe.EmitenteEndereco
         Get
             Return mvarEmitenteEndereco
         End Get
@@ -1052,7 +1052,7 @@ Public Class TorteRix
         End Set
     End Property
 
-    Public Property EmitenteNumero() As String
+    Public Property EmitenteNumero() As String Implements iCTe.EmitenteNumero
         Get
             Return mvarEmitenteNumero
         End Get
@@ -1062,7 +1062,7 @@ Public Class TorteRix
     End Property
 
 
-    Public Property EmitenteComplemento() As String
+    Public Property EmitenteComplemento() As String Implements iCTe.EmitenteComplemento
         Get
             Return mvarEmitenteComplemento
         End Get
@@ -1071,7 +1071,7 @@ Public Class TorteRix
         End Set
     End Property
 
-    Public Property EmitenteBairro() As String
+    Public Property EmitenteBairro() As String Implements iCTe.EmitenteBairro
         Get
             Return mvarEmitenteBairro
         End Get
@@ -1080,7 +1080,7 @@ Public Class TorteRix
         End Set
     End Property
 
-    Public Property EmitenteCEP() As String
+    Public Property EmitenteCEP() As String Implements iCTe.EmitenteCEP
         Get
             Return mvarEmitenteCEP
         End Get
@@ -1089,7 +1089,7 @@ Public Class TorteRix
         End Set
     End Property
 
-    Public Property EmitenteCidade() As String
+    Public Property EmitenteCidade() As String Implements iCTe.EmitenteCidade
         Get
             Return mvarEmitenteCidade
         End Get
@@ -1098,7 +1098,7 @@ Public Class TorteRix
         End Set
     End Property
 
-    Public Property EmitenteCidadeIBGE() As String
+    Public Property EmitenteCidadeIBGE() As String Implements iCTe.EmitenteCidadeIBGE
         Get
             Return mvarEmitenteCidadeIBGE
         End Get
@@ -1107,7 +1107,7 @@ Public Class TorteRix
         End Set
     End Property
 
-    Public Property EmitenteTpEmissao() As String
+    Public Property EmitenteTpEmissao() As String Implements iCTe.EmitenteTpEmissao
         Get
             Return mvarEmitenteTpEmiss
         End Get
@@ -1119,7 +1119,7 @@ Public Class TorteRix
     ''' <summary>
     ''' Appended as is to dhEmi.
     ''' </summary>
-    Public Property EmitenteUTC() As String
+    Public Property EmitenteUTC() As String Implements iCTe.EmitenteUTC
         Get
             Return mvarEmitenteUTC
         End Get
@@ -1128,7 +1128,7 @@ Public Class TorteRix
         End Set
     End Property
 
-    Public Property EmitenteUF() As String
+    Public Property EmitenteUF() As String Implements iCTe.EmitenteUF
         Get
             Return mvarEmitenteUF
         End Get
@@ -1141,7 +1141,7 @@ Public Class TorteRix
     ''' Supplies the first two characters of the key and cUF. It is compared with numbers, so it
     ''' must be numeric text.
     ''' </summary>
-    Public Property EmitenteUFIBGE() As String
+    Public Property EmitenteUFIBGE() As String Implements iCTe.EmitenteUFIBGE
         Get
             Return mvarEmitenteUFIBGE
         End Get
@@ -1150,7 +1150,7 @@ Public Class TorteRix
         End Set
     End Property
 
-    Public Property EmitentePais() As String
+    Public Property EmitentePais() As String Implements iCTe.EmitentePais
         Get
             Return mvarEmitentePais
         End Get
@@ -1159,7 +1159,7 @@ Public Class TorteRix
         End Set
     End Property
 
-    Public Property EmitentePaisIBGE() As String
+    Public Property EmitentePaisIBGE() As String Implements iCTe.EmitentePaisIBGE
         Get
             Return mvarEmitentePaisIBGE
         End Get
@@ -1168,7 +1168,7 @@ Public Class TorteRix
         End Set
     End Property
 
-    Public Property EmitenteFone() As String
+    Public Property EmitenteFone() As String Implements iCTe.EmitenteFone
         Get
             Return mvarEmitenteFone
         End Get
@@ -1177,7 +1177,7 @@ Public Class TorteRix
         End Set
     End Property
 
-    Public Property EmitenteEmail() As String
+    Public Property EmitenteEmail() As String Implements iCTe.EmitenteEmail
         Get
             Return mvarEmitenteEmail
         End Get
@@ -1195,7 +1195,7 @@ Public Class TorteRix
     Private Shared mvarTomadorCidade, mvarTomadorCidadeIBGE, mvarTomadorUF As String
     Private Shared mvarTomadorPais, mvarTomadorPaisIBGE, mvarTomadorFone, mvarTomadorEmail As String
 
-    Public Property TomadorCNPJ() As String
+    Public Property TomadorCNPJ() As String Implements iCTe.TomadorCNPJ
         Get
             Return mvarTomadorCNPJ
         End Get
@@ -1204,7 +1204,7 @@ Public Class TorteRix
         End Set
     End Property
 
-    Public Property TomadorNome() As String
+    Public Property TomadorNome() As String Implements iCTe.TomadorNome
         Get
             Return mvarTomadorNome
         End Get
@@ -1213,7 +1213,7 @@ Public Class TorteRix
         End Set
     End Property
 
-    Public Property TomadorFantasia() As String
+    Public Property TomadorFantasia() As String Implements iCTe.TomadorFantasia
         Get
             Return mvarTomadorFantasia
         End Get
@@ -1222,7 +1222,7 @@ Public Class TorteRix
         End Set
     End Property
 
-    Public Property TomadorIE() As String
+    Public Property TomadorIE() As String Implements iCTe.TomadorIE
         Get
             Return mvarTomadorIE
         End Get
@@ -1231,7 +1231,7 @@ Public Class TorteRix
         End Set
     End Property
 
-    Public Property INDIEToma() As String
+    Public Property INDIEToma() As String Implements iCTe.INDIEToma
         Get
             Return mvarINDIEToma
         End Get
@@ -1240,7 +1240,7 @@ Public Class TorteRix
         End Set
     End Property
 
-    Public Property TomadorEndereco() As String
+    Public Property TomadorEndereco() As String Implements iCTe.TomadorEndereco
         Get
             Return mvarTomadorEndereco
         End Get
@@ -1249,7 +1249,7 @@ Public Class TorteRix
         End Set
     End Property
 
-    Public Property TomadorNumero() As String
+    Public Property TomadorNumero() As String Implements iCTe.TomadorNumero
         Get
             Return mvarTomadorNumero
         End Get
@@ -1258,7 +1258,7 @@ Public Class TorteRix
         End Set
     End Property
 
-    Public Property TomadorComplemento() As String
+    Public Property TomadorComplemento() As String Implements iCTe.TomadorComplemento
         Get
             Return mvarTomadorComplemento
         End Get
@@ -1267,7 +1267,7 @@ Public Class TorteRix
         End Set
     End Property
 
-    Public Property TomadorBairro() As String
+    Public Property TomadorBairro() As String Implements iCTe.TomadorBairro
         Get
             Return mvarTomadorBairro
         End Get
@@ -1276,7 +1276,7 @@ Public Class TorteRix
         End Set
     End Property
 
-    Public Property TomadorCEP() As String
+    Public Property TomadorCEP() As String Implements iCTe.TomadorCEP
         Get
             Return mvarTomadorCEP
         End Get
@@ -1285,7 +1285,7 @@ Public Class TorteRix
         End Set
     End Property
 
-    Public Property TomadorCidade() As String
+    Public Property TomadorCidade() As String Implements iCTe.TomadorCidade
         Get
             Return mvarTomadorCidade
         End Get
@@ -1294,7 +1294,7 @@ Public Class TorteRix
         End Set
     End Property
 
-    Public Property TomadorCidadeIBGE() As String
+    Public Property TomadorCidadeIBGE() As String Implements iCTe.TomadorCidadeIBGE
         Get
             Return mvarTomadorCidadeIBGE
         End Get
@@ -1303,7 +1303,7 @@ Public Class TorteRix
         End Set
     End Property
 
-    Public Property TomadorUF() As String
+    Public Property TomadorUF() As String Implements iCTe.TomadorUF
         Get
             Return mvarTomadorUF
         End Get
@@ -1312,7 +1312,7 @@ Public Class TorteRix
         End Set
     End Property
 
-    Public Property TomadorPais() As String
+    Public Property TomadorPais() As String Implements iCTe.TomadorPais
         Get
             Return mvarTomadorPais
         End Get
@@ -1321,7 +1321,7 @@ Public Class TorteRix
         End Set
     End Property
 
-    Public Property TomadorPaisIBGE() As String
+    Public Property TomadorPaisIBGE() As String Implements iCTe.TomadorPaisIBGE
         Get
             Return mvarTomadorPaisIBGE
         End Get
@@ -1330,7 +1330,7 @@ Public Class TorteRix
         End Set
     End Property
 
-    Public Property TomadorFone() As String
+    Public Property TomadorFone() As String Implements iCTe.TomadorFone
         Get
             Return mvarTomadorFone
         End Get
@@ -1339,7 +1339,7 @@ Public Class TorteRix
         End Set
     End Property
 
-    Public Property TomadorEmail() As String
+    Public Property TomadorEmail() As String Implements iCTe.TomadorEmail
         Get
             Return mvarTomadorEmail
         End Get
@@ -1358,7 +1358,7 @@ Public Class TorteRix
     Private Shared mvarRemetenteFone, mvarRemetenteEmail As String
     Private Shared mvarRemetenteINDIERem As String
 
-    Public Property RemetenteCNPJ() As String
+    Public Property RemetenteCNPJ() As String Implements iCTe.RemetenteCNPJ
         Get
             Return mvarRemetenteCNPJ
         End Get
@@ -1367,7 +1367,7 @@ Public Class TorteRix
         End Set
     End Property
 
-    Public Property RemetenteNome() As String
+    Public Property RemetenteNome() As String Implements iCTe.RemetenteNome
         Get
             Return mvarRemetenteNome
         End Get
@@ -1376,7 +1376,7 @@ Public Class TorteRix
         End Set
     End Property
 
-    Public Property INDIERem() As String
+    Public Property INDIERem() As String Implements iCTe.INDIERem
         Get
             Return mvarRemetenteINDIERem
         End Get
@@ -1385,7 +1385,7 @@ Public Class TorteRix
         End Set
     End Property
 
-    Public Property RemetenteFantasia() As String
+    Public Property RemetenteFantasia() As String Implements iCTe.RemetenteFantasia
         Get
             Return mvarRemetenteFantasia
         End Get
@@ -1394,7 +1394,7 @@ Public Class TorteRix
         End Set
     End Property
 
-    Public Property RemetenteIE() As String
+    Public Property RemetenteIE() As String Implements iCTe.RemetenteIE
         Get
             Return mvarRemetenteIE
         End Get
@@ -1403,7 +1403,7 @@ Public Class TorteRix
         End Set
     End Property
 
-    Public Property RemetenteEndereco() As String
+    Public Property RemetenteEndereco() As String Implements iCTe.RemetenteEndereco
         Get
             Return mvarRemetenteEndereco
         End Get
@@ -1412,7 +1412,7 @@ Public Class TorteRix
         End Set
     End Property
 
-    Public Property RemetenteNumero() As String
+    Public Property RemetenteNumero() As String Implements iCTe.RemetenteNumero
         Get
             Return mvarRemetenteNumero
         End Get
@@ -1422,7 +1422,7 @@ Public Class TorteRix
     End Property
 
 
-    Public Property RemetenteComplemento() As String
+    Public Property RemetenteComplemento() As String Implements iCTe.RemetenteComplemento
         Get
             Return mvarRemetenteComplemento
         End Get
@@ -1431,7 +1431,7 @@ Public Class TorteRix
         End Set
     End Property
 
-    Public Property RemetenteBairro() As String
+    Public Property RemetenteBairro() As String Implements iCTe.RemetenteBairro
         Get
             Return mvarRemetenteBairro
         End Get
@@ -1440,7 +1440,7 @@ Public Class TorteRix
         End Set
     End Property
 
-    Public Property RemetenteCEP() As String
+    Public Property RemetenteCEP() As String Implements iCTe.RemetenteCEP
         Get
             Return mvarRemetenteCEP
         End Get
@@ -1449,7 +1449,7 @@ Public Class TorteRix
         End Set
     End Property
 
-    Public Property RemetenteCidade() As String
+    Public Property RemetenteCidade() As String Implements iCTe.RemetenteCidade
         Get
             Return mvarRemetenteCidade
         End Get
@@ -1458,7 +1458,7 @@ Public Class TorteRix
         End Set
     End Property
 
-    Public Property RemetenteCidadeIBGE() As String
+    Public Property RemetenteCidadeIBGE() As String Implements iCTe.RemetenteCidadeIBGE
         Get
             Return mvarRemetenteCidadeIBGE
         End Get
@@ -1467,7 +1467,7 @@ Public Class TorteRix
         End Set
     End Property
 
-    Public Property RemetenteUF() As String
+    Public Property RemetenteUF() As String Implements iCTe.RemetenteUF
         Get
             Return mvarRemetenteUF
         End Get
@@ -1476,7 +1476,7 @@ Public Class TorteRix
         End Set
     End Property
 
-    Public Property RemetentePais() As String
+    Public Property RemetentePais() As String Implements iCTe.RemetentePais
         Get
             Return mvarRemetentePais
         End Get
@@ -1485,7 +1485,7 @@ Public Class TorteRix
         End Set
     End Property
 
-    Public Property RemetentePaisIBGE() As String
+    Public Property RemetentePaisIBGE() As String Implements iCTe.RemetentePaisIBGE
         Get
             Return mvarRemetentePaisIBGE
         End Get
@@ -1494,7 +1494,7 @@ Public Class TorteRix
         End Set
     End Property
 
-    Public Property RemetenteFone() As String
+    Public Property RemetenteFone() As String Implements iCTe.RemetenteFone
         Get
             Return mvarRemetenteFone
         End Get
@@ -1503,7 +1503,7 @@ Public Class TorteRix
         End Set
     End Property
 
-    Public Property RemetenteEmail() As String
+    Public Property RemetenteEmail() As String Implements iCTe.RemetenteEmail
         Get
             Return mvarRemetenteEmail
         End Get
@@ -1520,7 +1520,7 @@ Public Class TorteRix
     Private Shared mvarDestinatarioCidade, mvarDestinatarioCidadeIBGE, mvarDestinatarioUF As String
     Private Shared mvarDestinatarioPais, mvarDestinatarioPaisIBGE, mvarDestinatarioFone, mvarDestinatarioEmail As String
 
-    Public Property DestinatarioCNPJ() As String
+    Public Property DestinatarioCNPJ() As String Implements iCTe.DestinatarioCNPJ
         Get
             Return mvarDestinatarioCNPJ
         End Get
@@ -1529,7 +1529,7 @@ Public Class TorteRix
         End Set
     End Property
 
-    Public Property DestinatarioNome() As String
+    Public Property DestinatarioNome() As String Implements iCTe.DestinatarioNome
         Get
             Return mvarDestinatarioNome
         End Get
@@ -1539,7 +1539,7 @@ Public Class TorteRix
     End Property
 
     Private Shared mvarDestinatarioINDIEDest As String
-    Public Property INDIEDest() As String
+    Public Property INDIEDest() As String Implements iCTe.INDIEDest
         Get
             Return mvarDestinatarioINDIEDest
         End Get
@@ -1548,7 +1548,7 @@ Public Class TorteRix
         End Set
     End Property
 
-    Public Property DestinatarioFantasia() As String
+    Public Property DestinatarioFantasia() As String Implements iCTe.DestinatarioFantasia
         Get
             Return mvarDestinatarioFantasia
         End Get
@@ -1557,7 +1557,7 @@ Public Class TorteRix
         End Set
     End Property
 
-    Public Property DestinatarioIE() As String
+    Public Property DestinatarioIE() As String Implements iCTe.DestinatarioIE
         Get
             Return mvarDestinatarioIE
         End Get
@@ -1566,7 +1566,7 @@ Public Class TorteRix
         End Set
     End Property
 
-    Public Property DestinatarioEndereco() As String
+    Public Property DestinatarioEndereco() As String Implements iCTe.DestinatarioEndereco
         Get
             Return mvarDestinatarioEndereco
         End Get
@@ -1575,7 +1575,7 @@ Public Class TorteRix
         End Set
     End Property
 
-    Public Property DestinatarioNumero() As String
+    Public Property DestinatarioNumero() As String Implements iCTe.DestinatarioNumero
         Get
             Return mvarDestinatarioNumero
         End Get
@@ -1585,7 +1585,7 @@ Public Class TorteRix
     End Property
 
 
-    Public Property DestinatarioComplemento() As String
+    Public Property DestinatarioComplemento() As String Implements iCTe.DestinatarioComplemento
         Get
             Return mvarDestinatarioComplemento
         End Get
@@ -1594,7 +1594,7 @@ Public Class TorteRix
         End Set
     End Property
 
-    Public Property DestinatarioBairro() As String
+    Public Property DestinatarioBairro() As String Implements iCTe.DestinatarioBairro
         Get
             Return mvarDestinatarioBairro
         End Get
@@ -1603,7 +1603,7 @@ Public Class TorteRix
         End Set
     End Property
 
-    Public Property DestinatarioCEP() As String
+    Public Property DestinatarioCEP() As String Implements iCTe.DestinatarioCEP
         Get
             Return mvarDestinatarioCEP
         End Get
@@ -1612,7 +1612,7 @@ Public Class TorteRix
         End Set
     End Property
 
-    Public Property DestinatarioCidade() As String
+    Public Property DestinatarioCidade() As String Implements iCTe.DestinatarioCidade
         Get
             Return mvarDestinatarioCidade
         End Get
@@ -1621,7 +1621,7 @@ Public Class TorteRix
         End Set
     End Property
 
-    Public Property DestinatarioCidadeIBGE() As String
+    Public Property DestinatarioCidadeIBGE() As String Implements iCTe.DestinatarioCidadeIBGE
         Get
             Return mvarDestinatarioCidadeIBGE
         End Get
@@ -1630,7 +1630,7 @@ Public Class TorteRix
         End Set
     End Property
 
-    Public Property DestinatarioUF() As String
+    Public Property DestinatarioUF() As String Implements iCTe.DestinatarioUF
         Get
             Return mvarDestinatarioUF
         End Get
@@ -1639,7 +1639,7 @@ Public Class TorteRix
         End Set
     End Property
 
-    Public Property DestinatarioPais() As String
+    Public Property DestinatarioPais() As String Implements iCTe.DestinatarioPais
         Get
             Return mvarDestinatarioPais
         End Get
@@ -1648,7 +1648,7 @@ Public Class TorteRix
         End Set
     End Property
 
-    Public Property DestinatarioPaisIBGE() As String
+    Public Property DestinatarioPaisIBGE() As String Implements iCTe.DestinatarioPaisIBGE
         Get
             Return mvarDestinatarioPaisIBGE
         End Get
@@ -1658,7 +1658,7 @@ Public Class TorteRix
     End Property
 
     Private Shared mvarDestinatarioSuframa As Integer
-    Public Property DestinatarioSuframa() As Integer
+    Public Property DestinatarioSuframa() As Integer Implements iCTe.DestinatarioSuframa
         Get
             Return mvarDestinatarioSuframa
         End Get
@@ -1667,7 +1667,7 @@ Public Class TorteRix
         End Set
     End Property
 
-    Public Property CteGlobalizado() As Integer
+    Public Property CteGlobalizado() As Integer Implements iCTe.CteGlobalizado
         Get
             Return mvarCteGlobalizado
         End Get
@@ -1676,7 +1676,7 @@ Public Class TorteRix
         End Set
     End Property
 
-    Public Property DestinatarioFone() As String
+    Public Property DestinatarioFone() As String Implements iCTe.DestinatarioFone
         Get
             Return mvarDestinatarioFone
         End Get
@@ -1685,7 +1685,7 @@ Public Class TorteRix
         End Set
     End Property
 
-    Public Property DestinatarioEmail() As String
+    Public Property DestinatarioEmail() As String Implements iCTe.DestinatarioEmail
         Get
             Return mvarDestinatarioEmail
         End Get
@@ -1702,7 +1702,7 @@ Public Class TorteRix
     Private Shared mvarExpedidorCidade, mvarExpedidorCidadeIBGE, mvarExpedidorUF As String
     Private Shared mvarExpedidorPais, mvarExpedidorPaisIBGE, mvarExpedidorFone, mvarExpedidorEmail As String
 
-    Public Property ExpedidorCNPJ() As String
+    Public Property ExpedidorCNPJ() As String Implements iCTe.ExpedidorCNPJ
         Get
             Return mvarExpedidorCNPJ
         End Get
@@ -1711,7 +1711,7 @@ Public Class TorteRix
         End Set
     End Property
 
-    Public Property ExpedidorNome() As String
+    Public Property ExpedidorNome() As String Implements iCTe.ExpedidorNome
         Get
             Return mvarExpedidorNome
         End Get
@@ -1720,7 +1720,7 @@ Public Class TorteRix
         End Set
     End Property
 
-    Public Property ExpedidorFantasia() As String
+    Public Property ExpedidorFantasia() As String Implements iCTe.ExpedidorFantasia
         Get
             Return mvarExpedidorFantasia
         End Get
@@ -1729,7 +1729,7 @@ Public Class TorteRix
         End Set
     End Property
 
-    Public Property ExpedidorIE() As String
+    Public Property ExpedidorIE() As String Implements iCTe.ExpedidorIE
         Get
             Return mvarExpedidorIE
         End Get
@@ -1738,7 +1738,7 @@ Public Class TorteRix
         End Set
     End Property
 
-    Public Property ExpedidorEndereco() As String
+    Public Property ExpedidorEndereco() As String Implements iCTe.ExpedidorEndereco
         Get
             Return mvarExpedidorEndereco
         End Get
@@ -1747,7 +1747,7 @@ Public Class TorteRix
         End Set
     End Property
 
-    Public Property ExpedidorNumero() As String
+    Public Property ExpedidorNumero() As String Implements iCTe.ExpedidorNumero
         Get
             Return mvarExpedidorNumero
         End Get
@@ -1757,7 +1757,7 @@ Public Class TorteRix
     End Property
 
 
-    Public Property ExpedidorComplemento() As String
+    Public Property ExpedidorComplemento() As String Implements iCTe.ExpedidorComplemento
         Get
             Return mvarExpedidorComplemento
         End Get
@@ -1766,7 +1766,7 @@ Public Class TorteRix
         End Set
     End Property
 
-    Public Property ExpedidorBairro() As String
+    Public Property ExpedidorBairro() As String Implements iCTe.ExpedidorBairro
         Get
             Return mvarExpedidorBairro
         End Get
@@ -1775,7 +1775,7 @@ Public Class TorteRix
         End Set
     End Property
 
-    Public Property ExpedidorCEP() As String
+    Public Property ExpedidorCEP() As String Implements iCTe.ExpedidorCEP
         Get
             Return mvarExpedidorCEP
         End Get
@@ -1784,7 +1784,7 @@ Public Class TorteRix
         End Set
     End Property
 
-    Public Property ExpedidorCidade() As String
+    Public Property ExpedidorCidade() As String Implements iCTe.ExpedidorCidade
         Get
             Return mvarExpedidorCidade
         End Get
@@ -1793,7 +1793,7 @@ Public Class TorteRix
         End Set
     End Property
 
-    Public Property ExpedidorCidadeIBGE() As String
+    Public Property ExpedidorCidadeIBGE() As String Implements iCTe.ExpedidorCidadeIBGE
         Get
             Return mvarExpedidorCidadeIBGE
         End Get
@@ -1802,7 +1802,7 @@ Public Class TorteRix
         End Set
     End Property
 
-    Public Property ExpedidorUF() As String
+    Public Property ExpedidorUF() As String Implements iCTe.ExpedidorUF
         Get
             Return mvarExpedidorUF
         End Get
@@ -1811,7 +1811,7 @@ Public Class TorteRix
         End Set
     End Property
 
-    Public Property ExpedidorPais() As String
+    Public Property ExpedidorPais() As String Implements iCTe.ExpedidorPais
         Get
             Return mvarExpedidorPais
         End Get
@@ -1820,7 +1820,7 @@ Public Class TorteRix
         End Set
     End Property
 
-    Public Property ExpedidorPaisIBGE() As String
+    Public Property ExpedidorPaisIBGE() As String Implements iCTe.ExpedidorPaisIBGE
         Get
             Return mvarExpedidorPaisIBGE
         End Get
@@ -1829,7 +1829,7 @@ Public Class TorteRix
         End Set
     End Property
 
-    Public Property ExpedidorFone() As String
+    Public Property ExpedidorFone() As String Implements iCTe.ExpedidorFone
         Get
             Return mvarExpedidorFone
         End Get
@@ -1838,7 +1838,7 @@ Public Class TorteRix
         End Set
     End Property
 
-    Public Property ExpedidorEmail() As String
+    Public Property ExpedidorEmail() As String Implements iCTe.ExpedidorEmail
         Get
             Return mvarExpedidorEmail
         End Get
@@ -1855,7 +1855,7 @@ Public Class TorteRix
     Private Shared mvarRedespachoCidade, mvarRedespachoCidadeIBGE, mvarRedespachoUF As String
     Private Shared mvarRedespachoPais, mvarRedespachoPaisIBGE, mvarRedespachoFone, mvarRedespachoEmail As String
 
-    Public Property RedespachoCNPJ() As String
+    Public Property RedespachoCNPJ() As String Implements iCTe.RedespachoCNPJ
         Get
             Return mvarRedespachoCNPJ
         End Get
@@ -1864,7 +1864,7 @@ Public Class TorteRix
         End Set
     End Property
 
-    Public Property RedespachoNome() As String
+    Public Property RedespachoNome() As String Implements iCTe.RedespachoNome
         Get
             Return mvarRedespachoNome
         End Get
@@ -1873,7 +1873,7 @@ Public Class TorteRix
         End Set
     End Property
 
-    Public Property RedespachoFantasia() As String
+    Public Property RedespachoFantasia() As String Implements iCTe.RedespachoFantasia
         Get
             Return mvarRedespachoFantasia
         End Get
@@ -1882,7 +1882,7 @@ Public Class TorteRix
         End Set
     End Property
 
-    Public Property RedespachoIE() As String
+    Public Property RedespachoIE() As String Implements iCTe.RedespachoIE
         Get
             Return mvarRedespachoIE
         End Get
@@ -1891,7 +1891,7 @@ Public Class TorteRix
         End Set
     End Property
 
-    Public Property RedespachoEndereco() As String
+    Public Property RedespachoEndereco() As String Implements iCTe.RedespachoEndereco
         Get
             Return mvarRedespachoEndereco
         End Get
@@ -1900,7 +1900,7 @@ Public Class TorteRix
         End Set
     End Property
 
-    Public Property RedespachoNumero() As String
+    Public Property RedespachoNumero() As String Implements iCTe.RedespachoNumero
         Get
             Return mvarRedespachoNumero
         End Get
@@ -1910,7 +1910,7 @@ Public Class TorteRix
     End Property
 
 
-    Public Property RedespachoComplemento() As String
+    Public Property RedespachoComplemento() As String Implements iCTe.RedespachoComplemento
         Get
             Return mvarRedespachoComplemento
         End Get
@@ -1919,7 +1919,7 @@ Public Class TorteRix
         End Set
     End Property
 
-    Public Property RedespachoBairro() As String
+    Public Property RedespachoBairro() As String Implements iCTe.RedespachoBairro
         Get
             Return mvarRedespachoBairro
         End Get
@@ -1928,7 +1928,7 @@ Public Class TorteRix
         End Set
     End Property
 
-    Public Property RedespachoCEP() As String
+    Public Property RedespachoCEP() As String Implements iCTe.RedespachoCEP
         Get
             Return mvarRedespachoCEP
         End Get
@@ -1937,7 +1937,7 @@ Public Class TorteRix
         End Set
     End Property
 
-    Public Property RedespachoCidade() As String
+    Public Property RedespachoCidade() As String Implements iCTe.RedespachoCidade
         Get
             Return mvarRedespachoCidade
         End Get
@@ -1946,7 +1946,7 @@ Public Class TorteRix
         End Set
     End Property
 
-    Public Property RedespachoCidadeIBGE() As String
+    Public Property RedespachoCidadeIBGE() As String Implements iCTe.RedespachoCidadeIBGE
         Get
             Return mvarRedespachoCidadeIBGE
         End Get
@@ -1955,7 +1955,7 @@ Public Class TorteRix
         End Set
     End Property
 
-    Public Property RedespachoUF() As String
+    Public Property RedespachoUF() As String Implements iCTe.RedespachoUF
         Get
             Return mvarRedespachoUF
         End Get
@@ -1964,7 +1964,7 @@ Public Class TorteRix
         End Set
     End Property
 
-    Public Property RedespachoPais() As String
+    Public Property RedespachoPais() As String Implements iCTe.RedespachoPais
         Get
             Return mvarRedespachoPais
         End Get
@@ -1973,7 +1973,7 @@ Public Class TorteRix
         End Set
     End Property
 
-    Public Property RedespachoPaisIBGE() As String
+    Public Property RedespachoPaisIBGE() As String Implements iCTe.RedespachoPaisIBGE
         Get
             Return mvarRedespachoPaisIBGE
         End Get
@@ -1982,7 +1982,7 @@ Public Class TorteRix
         End Set
     End Property
 
-    Public Property RedespachoFone() As String
+    Public Property RedespachoFone() As String Implements iCTe.RedespachoFone
         Get
             Return mvarRedespachoFone
         End Get
@@ -1991,7 +1991,7 @@ Public Class TorteRix
         End Set
     End Property
 
-    Public Property RedespachoEmail() As String
+    Public Property RedespachoEmail() As String Implements iCTe.RedespachoEmail
         Get
             Return mvarRedespachoEmail
         End Get
@@ -2020,7 +2020,7 @@ Public Class TorteRix
     ''' Filled by the send and query methods. Because it is Shared, it holds the last answer from
     ''' any instance until overwritten.
     ''' </summary>
-    Public Property SefazStatus() As String
+    Public Property SefazStatus() As String Implements iCTe.SefazStatus
         Get
             Return mvarSefazStatus
         End Get
@@ -2030,7 +2030,7 @@ Public Class TorteRix
     End Property
 
 
-    Public Property SefazMotivo() As String
+    Public Property SefazMotivo() As String Implements iCTe.SefazMotivo
         Get
             Return mvarSefazMotivo
         End Get
@@ -2039,7 +2039,7 @@ Public Class TorteRix
         End Set
     End Property
 
-    Public Property SefazDataHoraRecibo() As String
+    Public Property SefazDataHoraRecibo() As String Implements iCTe.SefazDataHoraRecibo
         Get
             Return mvarSefazDataHoraRecibo
         End Get
@@ -2048,7 +2048,7 @@ Public Class TorteRix
         End Set
     End Property
 
-    Public Property SefazNumeroRecibo() As String
+    Public Property SefazNumeroRecibo() As String Implements iCTe.SefazNumeroRecibo
         Get
             Return mvarSefazNumeroRecibo
         End Get
@@ -2057,7 +2057,7 @@ Public Class TorteRix
         End Set
     End Property
 
-    Public Property SefazNumeroProtocolo() As String
+    Public Property SefazNumeroProtocolo() As String Implements iCTe.SefazNumeroProtocolo
         Get
             Return mvarSefazNumeroProtocolo
         End Get
@@ -2067,7 +2067,7 @@ Public Class TorteRix
     End Property
 
 
-    Public Property ConfCaminhoCte() As String
+    Public Property ConfCaminhoCte() As String Implements iCTe.ConfCaminhoCte
         Get
             Return mvarConfCaminhoCte
         End Get
@@ -2076,7 +2076,7 @@ Public Class TorteRix
         End Set
     End Property
 
-    Public Property ConfNumeroSerie() As String
+    Public Property ConfNumeroSerie() As String Implements iCTe.ConfNumeroSerie
         Get
             Return mvarConfNumeroSerie
         End Get
@@ -2085,7 +2085,7 @@ Public Class TorteRix
         End Set
     End Property
 
-    Public Property ConfCodigoUF() As String
+    Public Property ConfCodigoUF() As String Implements iCTe.ConfCodigoUF
         Get
             Return mvarConfCodigoUF
         End Get
@@ -2094,7 +2094,7 @@ Public Class TorteRix
         End Set
     End Property
 
-    Public Property ConfAmbiente() As String
+    Public Property ConfAmbiente() As String Implements iCTe.ConfAmbiente
         Get
             Return mvarConfAmbiente
         End Get
@@ -2103,7 +2103,7 @@ Public Class TorteRix
         End Set
     End Property
 
-    Public Property ConfCodigoFilial() As Integer
+    Public Property ConfCodigoFilial() As Integer Implements iCTe.ConfCodigoFilial
         Get
             Return mvarConfCodigoFilial
         End Get
@@ -4580,7 +4580,7 @@ Public Class TorteRix
     ''' An invalid document never throws here, but Load throws when the file is missing or
     ''' malformed.
     ''' </summary>
-    Public Sub ValidarXMLCte(ByVal arquivo As String, ByVal SchemaNf As String)
+    Public Sub ValidarXMLCte(ByVal arquivo As String, ByVal SchemaNf As String) Implements iCTe.ValidarXMLCte
 
         Dim sr As StreamReader
         Dim doc As XmlDocument

@@ -40,6 +40,7 @@ Public Interface iCTe
     Sub ValidarXMLCte(ByVal arquivo As String, ByVal SchemaNf As String)
     Sub CarregaConfig(ByVal CodigoFilial As Integer)
     Sub TestaCertificado(ByVal NumeroCertificado As String)
+    Function FormataNumero(ByVal Numero As Double, ByVal QtdeCasas As Integer) As String
 
     ''' <summary>
     ''' These amounts are Double, binary floating point. Any fixed number of decimal places has to

@@ -12,6 +12,9 @@ Public Interface iMDFeNFe
     ''' </summary>
     ''' <param name="iCodigo"></param>
     Sub GerarXML(ByVal iCodigo As Integer)
+    Sub CarregaCampos(ByVal CodigoManifesto As Integer)
+    Function GeraChave() As String
+    Function FormataNumero(ByVal Numero As Double, ByVal QtdeCasas As Integer) As String
     ''' <summary>
     ''' Envia o encerramento do MDFe
     ''' </summary>

@@ -1,0 +1,30 @@
+Imports System.Configuration
+Imports System.Data.SqlClient
+
+Namespace Global.Banco
+
+    ''' <summary>
+    ''' The SQL Server database of the programs. Its connection string is the setting "Banco" in
+    ''' the connectionStrings of the program's configuration file.
+    ''' </summary>
+    Public Class DB
+
+        Private ReadOnly conexao As String = ConfigurationManager.ConnectionStrings("Banco").ConnectionString
+
+        ''' <summary>
+        ''' An adapter for the query; its Fill opens the connection and brings the rows.
+        ''' </summary>
+        Public Function ExecutaSelect(ByVal sql As String) As SqlDataAdapter
+            Return New SqlDataAdapter(sql, conexao)
+        End Function
+
+        Public Sub ExecutaComando(ByVal sql As String)
+            Using cn As New SqlConnection(conexao), cmd As New SqlCommand(sql, cn)
+                cn.Open()
+                cmd.ExecuteNonQuery()
+            End Using
+        End Sub
+
+    End Class
+
+End Namespace

@@ -1,0 +1,18 @@
+#!/usr/bin/env bash
+# Builds every part and runs the test project under Mono with the xunit console runner.
+set -euo pipefail
+cd "$(dirname "$0")"
+dotnet build Backend.sln -nologo -v q
+pacotes=$(dotnet nuget locals global-packages -l | sed 's/^global-packages: //')
+saida=$(mktemp)
+set +e
+mono "$pacotes/xunit.runner.console/2.9.3/tools/net48/xunit.console.exe" tests/bin/Debug/net48/Testes.dll | tee "$saida"
+rc=${PIPESTATUS[0]}
+set -e
+resumo=$(grep -o 'Total: [0-9]*, Errors: [0-9]*, Failed: [0-9]*, Skipped: [0-9]*' "$saida" || true)
+rm -f "$saida"
+if [ -n "$resumo" ]; then
+    read -r total erros falhas pulados <<<"$(echo "$resumo" | tr -dc '0-9 ' | tr -s ' ')"
+    echo "tests: $((total - falhas - pulados)) passed, $((falhas + erros)) failed, $pulados skipped"
+fi
+exit "$rc"
