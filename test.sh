@@ -3,10 +3,13 @@
 set -euo pipefail
 cd "$(dirname "$0")"
 dotnet build Backend.sln -nologo -v q
+# The stand-ins (stubs/) that the tests reach: certificates, SQL Server, tax authority.
+./run.sh --iniciar
+trap './run.sh --parar' EXIT
 pacotes=$(dotnet nuget locals global-packages -l | sed 's/^global-packages: //')
 saida=$(mktemp)
 set +e
-mono "$pacotes/xunit.runner.console/2.9.3/tools/net48/xunit.console.exe" tests/bin/Debug/net48/Testes.dll | tee "$saida"
+(cd "$(./run.sh --preparar tests tests/bin/Debug/net48)" && mono "$pacotes/xunit.runner.console/2.9.3/tools/net48/xunit.console.exe" Testes.dll) | tee "$saida"
 rc=${PIPESTATUS[0]}
 set -e
 resumo=$(grep -o 'Total: [0-9]*, Errors: [0-9]*, Failed: [0-9]*, Skipped: [0-9]*' "$saida" || true)

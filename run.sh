@@ -1,0 +1,64 @@
+#!/usr/bin/env bash
+# Start command of the programs:
+#   ./run.sh TesteComponentes      ./run.sh Emissor [argument]
+# It installs the test certificates, starts the stand-ins of stubs/ (SQL Server, tax authority),
+# lays out the run folder run/<program>/ and runs the program there under Mono (under Xvfb when
+# there is no display); the stand-ins stop when the program ends.
+# Also: --iniciar / --parar (stand-ins only), --preparar NAME BINDIR (lays out run/NAME, prints it).
+set -euo pipefail
+raiz=$(cd "$(dirname "$0")" && pwd)
+cd "$raiz"
+
+iniciar() {
+    if [ -x stubs/certificados/instalar.sh ]; then stubs/certificados/instalar.sh; fi
+    for s in stubs/*/iniciar.sh; do if [ -x "$s" ]; then "$s"; fi; done
+}
+
+parar() {
+    for s in stubs/*/parar.sh; do if [ -x "$s" ]; then "$s" || true; fi; done
+}
+
+# The Windows paths of the code are one literal file name each under Mono: the shipped XSD files
+# go into the run folder under those names.
+preparar() {
+    local pasta="$raiz/run/$1"
+    mkdir -p "$pasta"
+    cp -r "$raiz/$2"/. "$pasta"/
+    if [ -d "$raiz/schemas" ]; then
+        (cd "$raiz/schemas" && find . -type f -name '*.xsd') | while read -r f; do
+            local nome=${f#./}
+            nome=${nome//\//\\}
+            cp "$raiz/schemas/${f#./}" "$pasta/C:\\Program Files\\Valmeno\\$nome"
+            cp "$raiz/schemas/${f#./}" "$pasta/C:\\Program Files\\VALMENO\\$nome"
+        done
+    fi
+    echo "$pasta"
+}
+
+case "${1:-}" in
+    --iniciar) iniciar ;;
+    --parar) parar ;;
+    --preparar) preparar "$2" "$3" ;;
+    TesteComponentes|Emissor)
+        programa=$1
+        shift
+        case "$programa" in
+            TesteComponentes) projeto=003_TesteComponentes/src ;;
+            Emissor) projeto=002_Emissor/src ;;
+        esac
+        dotnet build "$projeto" -nologo -v q
+        iniciar
+        trap parar EXIT
+        pasta=$(preparar "$programa" "$projeto/bin/Debug/net48")
+        cd "$pasta"
+        if [ -n "${DISPLAY:-}" ]; then
+            mono "$programa.exe" "$@"
+        else
+            xvfb-run -a -s "-screen 0 1280x1024x24" mono "$programa.exe" "$@"
+        fi
+        ;;
+    *)
+        echo "uso: ./run.sh TesteComponentes | ./run.sh Emissor [argumento]" >&2
+        exit 2
+        ;;
+esac
