@@ -9,7 +9,11 @@ trap './run.sh --parar' EXIT
 pacotes=$(dotnet nuget locals global-packages -l | sed 's/^global-packages: //')
 saida=$(mktemp)
 set +e
-(cd "$(./run.sh --preparar tests tests/bin/Debug/net48)" && mono "$pacotes/xunit.runner.console/2.9.3/tools/net48/xunit.console.exe" Testes.dll) | tee "$saida"
+# Under Mono the first SOAP client made in a second AppDomain (System.Web's HttpRuntime) swaps the
+# configuration system there and the test settings vanish; so the runner sits in the run folder with
+# the tests' configuration as its own and runs them in its own domain (-noappdomain).
+runner="$pacotes/xunit.runner.console/2.9.3/tools/net48"
+(cd "$(./run.sh --preparar tests tests/bin/Debug/net48)" && cp "$runner"/xunit.console.exe "$runner"/xunit.runner.*.dll . && cp Testes.dll.config xunit.console.exe.config && mono xunit.console.exe Testes.dll -noappdomain) | tee "$saida"
 rc=${PIPESTATUS[0]}
 set -e
 resumo=$(grep -o 'Total: [0-9]*, Errors: [0-9]*, Failed: [0-9]*, Skipped: [0-9]*' "$saida" || true)
