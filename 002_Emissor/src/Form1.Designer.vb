@@ -661,7 +661,6 @@ Partial Class Form1
         Me.btnDistribuicao.TabIndex = 58
         Me.btnDistribuicao.Text = "Distri"
         Me.btnDistribuicao.UseVisualStyleBackColor = True
-        Me.btnDistribuicao.Visible = False
         '
         'Form1
         '

@@ -776,6 +776,7 @@ Public Class Form1
 
         ElseIf Mid(txtCodigo.Text, 1, 9) = "CLIENTECA" Then
             txtCodigo.Text = Replace(txtCodigo.Text, "CLIENTECA", "")
+            Geral.CodFilial = Val(txtCodigo.Text)
             MostraFilial()
 
             If Geral.CodFilial > 0 Then

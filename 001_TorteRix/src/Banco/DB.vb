@@ -25,6 +25,23 @@ Namespace Global.Banco
             End Using
         End Sub
 
+        ''' <summary>
+        ''' The same with the values of the statement as parameters (@name).
+        ''' </summary>
+        Public Function ExecutaSelect(ByVal sql As String, ByVal ParamArray parametros() As SqlParameter) As SqlDataAdapter
+            Dim da As New SqlDataAdapter(sql, conexao)
+            da.SelectCommand.Parameters.AddRange(parametros)
+            Return da
+        End Function
+
+        Public Sub ExecutaComando(ByVal sql As String, ByVal ParamArray parametros() As SqlParameter)
+            Using cn As New SqlConnection(conexao), cmd As New SqlCommand(sql, cn)
+                cmd.Parameters.AddRange(parametros)
+                cn.Open()
+                cmd.ExecuteNonQuery()
+            End Using
+        End Sub
+
     End Class
 
 End Namespace

@@ -3,6 +3,41 @@ Option Explicit On
 
 Namespace Cancelamento2
     
+    ''' <summary>
+    ''' SOAP 1.2 client for the NF-e 2.00 cancellation.
+    ''' </summary>
+    <System.CodeDom.Compiler.GeneratedCodeAttribute("System.Web.Services", "4.7.3062.0"),  _
+     System.Diagnostics.DebuggerStepThroughAttribute(),  _
+     System.ComponentModel.DesignerCategoryAttribute("code"),  _
+     System.Web.Services.WebServiceBindingAttribute(Name:="NfeCancelamento2Soap12", [Namespace]:="http://www.portalfiscal.inf.br/nfe/wsdl/NfeCancelamento2")>  _
+    Public Class NfeCancelamento2
+        Inherits System.Web.Services.Protocols.SoapHttpClientProtocol
+        
+        Private nfeCabecMsgValueField As nfeCabecMsg
+        
+        Public Sub New()
+            MyBase.New
+            Me.SoapVersion = System.Web.Services.Protocols.SoapProtocolVersion.Soap12
+            Me.Url = My.MySettings.Default.TorteRix_Cancelamento2_NfeCancelamento2
+        End Sub
+        
+        Public Property nfeCabecMsgValue() As nfeCabecMsg
+            Get
+                Return Me.nfeCabecMsgValueField
+            End Get
+            Set
+                Me.nfeCabecMsgValueField = value
+            End Set
+        End Property
+        
+        <System.Web.Services.Protocols.SoapHeaderAttribute("nfeCabecMsgValue", Direction:=System.Web.Services.Protocols.SoapHeaderDirection.InOut),  _
+         System.Web.Services.Protocols.SoapDocumentMethodAttribute("http://www.portalfiscal.inf.br/nfe/wsdl/NfeCancelamento2/nfeCancelamentoNF2", Use:=System.Web.Services.Description.SoapBindingUse.Literal, ParameterStyle:=System.Web.Services.Protocols.SoapParameterStyle.Bare)>  _
+        Public Function nfeCancelamentoNF2(<System.Xml.Serialization.XmlElementAttribute(Namespace:="http://www.portalfiscal.inf.br/nfe/wsdl/NfeCancelamento2")> ByVal nfeDadosMsg As System.Xml.XmlNode) As <System.Xml.Serialization.XmlElementAttribute(Namespace:="http://www.portalfiscal.inf.br/nfe/wsdl/NfeCancelamento2")> System.Xml.XmlNode
+            Dim results() As Object = Me.Invoke("nfeCancelamentoNF2", New Object() {nfeDadosMsg})
+            Return CType(results(0),System.Xml.XmlNode)
+        End Function
+    End Class
+    
     <System.CodeDom.Compiler.GeneratedCodeAttribute("System.Web.Services", "4.7.3062.0"),  _
      System.Diagnostics.DebuggerStepThroughAttribute(),  _
      System.ComponentModel.DesignerCategoryAttribute("code")>  _
@@ -21,6 +56,39 @@ Namespace Cancelamento2
                 Me.RaiseExceptionIfNecessary
                 Return CType(Me.results(0),System.Xml.XmlNode)
             End Get
+        End Property
+    End Class
+    
+    ''' <summary>
+    ''' SOAP header of every call: the state code and the layout version of the message.
+    ''' </summary>
+    <System.CodeDom.Compiler.GeneratedCodeAttribute("System.Web.Services", "4.7.3062.0"),  _
+     System.ComponentModel.DesignerCategoryAttribute("code"),  _
+     System.Xml.Serialization.XmlTypeAttribute([Namespace]:="http://www.portalfiscal.inf.br/nfe/wsdl/NfeCancelamento2"),  _
+     System.Xml.Serialization.XmlRootAttribute([Namespace]:="http://www.portalfiscal.inf.br/nfe/wsdl/NfeCancelamento2", IsNullable:=false)>  _
+    Partial Public Class nfeCabecMsg
+        Inherits System.Web.Services.Protocols.SoapHeader
+        
+        Private cUFField As String
+        
+        Private versaoDadosField As String
+        
+        Public Property cUF() As String
+            Get
+                Return Me.cUFField
+            End Get
+            Set
+                Me.cUFField = value
+            End Set
+        End Property
+        
+        Public Property versaoDados() As String
+            Get
+                Return Me.versaoDadosField
+            End Get
+            Set
+                Me.versaoDadosField = value
+            End Set
         End Property
     End Class
 End Namespace
