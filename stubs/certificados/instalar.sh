@@ -6,12 +6,12 @@
 #   - one signing certificate (RSA 2048, digitalSignature) per serial number that the code names,
 #     imported with its private key into Mono's current-user store "My" (the code opens "MY",
 #     hence the link MY -> My);
-#   - the CA key stays in gerados/, where the tax-authority stand-in (stubs/sefaz) reads it to
+#   - the CA key stays in that folder, where the tax-authority stand-in (stubs/sefaz) reads it to
 #     issue its per-host TLS certificates.
-# Keys and certificates go to stubs/certificados/gerados/ (ignored by git).
+# Keys and certificates go to $CERTIFICADOS_PASTA (~/.local/share/backend-certificados), kept for
+# every checkout on this machine, so the CA that Mono trusts stays the same.
 set -euo pipefail
-pasta=$(cd "$(dirname "$0")" && pwd)
-gerados="$pasta/gerados"
+gerados=${CERTIFICADOS_PASTA:-$HOME/.local/share/backend-certificados}
 senha=teste
 seriais="3E051702244BD8A6 1A1C075D322378B0 4EE02FC400E7DF5C 63A7273C2356605B 01AF53E2212E8BDA"
 # One CNPJ (with valid check digits) per serial, in the same order, for the subject's CN.
@@ -29,6 +29,11 @@ fi
 destino=/usr/local/share/ca-certificates/backend-teste-ca.crt
 if ! cmp -s ca.crt "$destino"; then
     cp ca.crt "$destino"
+    # Mono's trust stores keep every root they were once given: drop an earlier test CA first.
+    for f in /usr/share/.mono/certs/Trust/*.cer /usr/share/.mono/new-certs/Trust/*.0; do
+        [ -e "$f" ] || continue
+        if { openssl x509 -inform DER -in "$f" -noout -subject 2>/dev/null || openssl x509 -in "$f" -noout -subject 2>/dev/null; } | grep -q "Back end AC de teste"; then rm -f "$f"; fi
+    done
     update-ca-certificates >/dev/null 2>&1
 fi
 

@@ -16,7 +16,7 @@ Module Proxy
 
     ' Arguments: the folder holding ca.crt and ca.key of the test CA. Port: SEFAZ_PORT (8888).
     Sub Main(args As String())
-        Dim pasta As String = If(args.Length > 0, args(0), Path.Combine(AppContext.BaseDirectory, "..", "..", "..", "..", "certificados", "gerados"))
+        Dim pasta As String = args(0)
         ca = X509Certificate2.CreateFromPemFile(Path.Combine(pasta, "ca.crt"), Path.Combine(pasta, "ca.key"))
         Dim porta As Integer = CInt(If(Environment.GetEnvironmentVariable("SEFAZ_PORT"), "8888"))
         Dim ouvinte As New TcpListener(IPAddress.Loopback, porta)

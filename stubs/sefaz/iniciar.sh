@@ -4,7 +4,7 @@
 set -euo pipefail
 pasta=$(cd "$(dirname "$0")" && pwd)
 porta=${SEFAZ_PORT:-8888}
-certificados="$pasta/../certificados/gerados"
+certificados=${CERTIFICADOS_PASTA:-$HOME/.local/share/backend-certificados}
 pidfile="$pasta/bin/sefaz.pid"
 
 ouvindo() { (exec 3<>"/dev/tcp/127.0.0.1/$porta") 2>/dev/null; }
