@@ -12,21 +12,8 @@ Namespace Global.Banco
         Private ReadOnly conexao As String = ConfigurationManager.ConnectionStrings("Banco").ConnectionString
 
         ''' <summary>
-        ''' An adapter for the query; its Fill opens the connection and brings the rows.
-        ''' </summary>
-        Public Function ExecutaSelect(ByVal sql As String) As SqlDataAdapter
-            Return New SqlDataAdapter(sql, conexao)
-        End Function
-
-        Public Sub ExecutaComando(ByVal sql As String)
-            Using cn As New SqlConnection(conexao), cmd As New SqlCommand(sql, cn)
-                cn.Open()
-                cmd.ExecuteNonQuery()
-            End Using
-        End Sub
-
-        ''' <summary>
-        ''' The same with the values of the statement as parameters (@name).
+        ''' An adapter for the query, with its values as parameters (@name); its Fill opens the
+        ''' connection and brings the rows.
         ''' </summary>
         Public Function ExecutaSelect(ByVal sql As String, ByVal ParamArray parametros() As SqlParameter) As SqlDataAdapter
             Dim da As New SqlDataAdapter(sql, conexao)
