@@ -1,6 +1,6 @@
 #!/usr/bin/env bash
 # Start command of the programs:
-#   ./run.sh TesteComponentes      ./run.sh Emissor [argument]
+#   ./run.sh TesteComponentes      ./run.sh Emissor [argument]      ./run.sh Exemplo (console)
 # It installs the test certificates, starts the stand-ins of stubs/ (SQL Server, tax authority),
 # lays out the run folder run/<program>/ and runs the program there under Mono (under Xvfb when
 # there is no display); the stand-ins stop when the program ends.
@@ -15,14 +15,16 @@ iniciar() {
 }
 
 parar() {
+    cd "$raiz"
     for s in stubs/*/parar.sh; do if [ -x "$s" ]; then "$s" || true; fi; done
 }
 
 # The Windows paths of the code are one literal file name each under Mono: the shipped XSD files
-# go into the run folder under those names.
+# go into the run folder under those names; the install folder itself is made too, since
+# TesteComponentes looks for it before it reads the schemas.
 preparar() {
     local pasta="$raiz/run/$1"
-    mkdir -p "$pasta"
+    mkdir -p "$pasta" "$pasta/C:\\Program Files\\Valmeno"
     cp -r "$raiz/$2"/. "$pasta"/
     if [ -d "$raiz/schemas" ]; then
         (cd "$raiz/schemas" && find . -type f -name '*.xsd') | while read -r f; do
@@ -43,7 +45,7 @@ case "${1:-}" in
         programa=$1
         shift
         case "$programa" in
-            TesteComponentes) projeto=003_TesteComponentes/src ;;
+            TesteComponentes) projeto=003_TesteComponentes/src; export LANG=pt_BR.UTF-8 ;;
             Emissor) projeto=002_Emissor/src ;;
         esac
         dotnet build "$projeto" -nologo -v q
@@ -57,8 +59,14 @@ case "${1:-}" in
             xvfb-run -a -s "-screen 0 1280x1024x24" mono "$programa.exe" "$@"
         fi
         ;;
+    Exemplo)
+        dotnet build examples/ExemploMDFeNFe -nologo -v q
+        iniciar
+        trap parar EXIT
+        (cd "$(preparar Exemplo examples/ExemploMDFeNFe/bin/Debug/net48)" && mono ExemploMDFeNFe.exe)
+        ;;
     *)
-        echo "uso: ./run.sh TesteComponentes | ./run.sh Emissor [argumento]" >&2
+        echo "uso: ./run.sh TesteComponentes | ./run.sh Emissor [argumento] | ./run.sh Exemplo" >&2
         exit 2
         ;;
 esac

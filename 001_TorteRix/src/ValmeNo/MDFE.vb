@@ -1782,7 +1782,6 @@ Public Class MDFE
                 ' XmlValidatingReader is obsolete in .NET but still validates against the schema
                 ' collection added below.
                 Dim validatingReader As New Xml.XmlValidatingReader(readerTexto)
-                validatingReader.XmlResolver = Nothing
                 Dim collectionSchemasNf As New Schema.XmlSchemaCollection
                 collectionSchemasNf.Add("http://www.portalfiscal.inf.br/mdfe", SchemaNf)
                 validatingReader.Schemas.Add(collectionSchemasNf)

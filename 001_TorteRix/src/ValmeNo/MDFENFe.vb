@@ -1396,7 +1396,7 @@ Namespace ValmeNo
                         writer.WriteElementString("tpRod", "0" & RodoVeiculoTipoRodado(1).ToString)
                     End If
 
-                    writer.WriteElementString("tpCar", Format(RodoVeiculoTipoCarroceria(1).ToString, "00"))
+                    writer.WriteElementString("tpCar", Format(RodoVeiculoTipoCarroceria(1), "00"))
                     writer.WriteElementString("UF", RodoVeiculoUF(1).ToString)
 
 
@@ -1437,7 +1437,7 @@ Namespace ValmeNo
                             writer.WriteEndElement()
                         End If
 
-                        writer.WriteElementString("tpCar", Format(RodoVeiculoTipoCarroceria(2).ToString, "00"))
+                        writer.WriteElementString("tpCar", Format(RodoVeiculoTipoCarroceria(2), "00"))
                         writer.WriteElementString("UF", RodoVeiculoUF(2).ToString)
                         writer.WriteEndElement()
 
@@ -1474,7 +1474,7 @@ Namespace ValmeNo
                             writer.WriteEndElement()
                         End If
 
-                        writer.WriteElementString("tpCar", Format(RodoVeiculoTipoCarroceria(3).ToString, "00"))
+                        writer.WriteElementString("tpCar", Format(RodoVeiculoTipoCarroceria(3), "00"))
                         writer.WriteElementString("UF", RodoVeiculoUF(3).ToString)
                         ' Closes this veicReboque.
                         writer.WriteEndElement()
@@ -1567,7 +1567,7 @@ Namespace ValmeNo
                     ' reports through the Catch.
                     MsgErro = String.Empty
 
-                    Rertorno = MDFeChave + MDFeDigitoVerificadorChave
+                    Rertorno = MDFeChave
 
                     'pega o outerxml do document para gravar no banco
                     Dim doc As XmlDocument = New XmlDocument()

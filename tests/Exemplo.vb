@@ -1,0 +1,75 @@
+Imports System.Data
+Imports TorteRix.ValmeNo
+
+''' <summary>
+''' The jobs of examples/ExemploMDFeNFe through the library, with the stand-ins that test.sh starts
+''' (manifests 701 to 703 of stubs/sqlserver/dados_mdfenfe.sql).
+''' </summary>
+Public Class Exemplo
+
+    Private Const Certificado As String = "4EE02FC400E7DF5C"
+
+    ' GerarXML, Assinar, ValidarMDFe, EnviaLote and ConsultarLote, as the example calls them.
+    Private Function Autorizar(ByVal mdfe As MDFENFe, ByVal codigo As Integer) As String
+        mdfe.GerarXML(codigo)
+        Assert.Equal(mdfe.MDFeChave, mdfe.Rertorno)
+        Dim arquivo As String = "C:\Program Files\VALMENO\MDFe\NFe\xmlgerados\MDFe" & mdfe.MDFeChave & ".xml"
+        mdfe.Assinar(arquivo, Certificado, "infMDFe", codigo)
+        arquivo = Replace(arquivo, ".xml", "_Assinado.xml")
+        mdfe.ValidarMDFe(arquivo, "C:\Program Files\Valmeno\MDFe\Schemas\mdfe_v3.00.xsd")
+        Assert.Equal("Arquivo Validado Com Sucesso!", mdfe.Rertorno)
+        mdfe.EnviaLote(arquivo, mdfe.EmitenteUFIBGE, Certificado, codigo)
+        Assert.Equal("103", mdfe.SefazStatus)
+        mdfe.ConsultarLote(mdfe.EmitenteUFIBGE, "1", Certificado, 1, 0, codigo)
+        Assert.Equal("100", mdfe.SefazStatus)
+        Return mdfe.MDFeChave
+    End Function
+
+    Private Function Situacao(ByVal codigo As Integer) As Integer
+        Dim ds As New DataSet
+        Dim db As New Banco.DB
+        db.ExecutaSelect("SELECT StatusMDFE FROM cManifestoNFe WHERE manCodigo = " & codigo).Fill(ds)
+        Return ds.Tables(0).Rows(0)("StatusMDFE")
+    End Function
+
+    <Fact>
+    Public Sub ManifestoDeNFeAutorizadoEncerradoEOutroCancelado()
+        Dim mdfe As New MDFENFe
+        Dim chave As String = Autorizar(mdfe, 701)
+        Dim protocolo As String = mdfe.SefazNumeroProtocolo
+        Assert.Equal(3, Situacao(701))
+        ' The trailer's body type (tpcCodigo 2) keeps its two digits.
+        Assert.Contains("<tpCar>02</tpCar>", IO.File.ReadAllText("C:\Program Files\VALMENO\MDFe\NFe\xmlgerados\MDFe" & chave & ".xml"))
+
+        mdfe.ConsultaSituacao(chave, mdfe.EmitenteUFIBGE, "1", Certificado, 701)
+        Assert.Equal("Situação Atual: Autorizado", mdfe.SefazMotivo)
+        Assert.Equal(protocolo, mdfe.SefazNumeroProtocolo)
+
+        mdfe.Encerramento(Certificado, 701, protocolo, chave)
+        Assert.Equal("", mdfe.MsgErro)
+        Assert.Equal("135", mdfe.SefazStatus)
+        Assert.Equal(5, Situacao(701))
+        mdfe.ConsultaSituacao(chave, mdfe.EmitenteUFIBGE, "1", Certificado, 701)
+        Assert.Equal("Situação Atual: Encerrado", mdfe.SefazMotivo)
+
+        chave = Autorizar(mdfe, 702)
+        mdfe.CancelarMDFe(Certificado, 702, mdfe.SefazNumeroProtocolo, chave)
+        Assert.Equal("MDFe Cancelado Evento registrado e vinculado a MDF-e", mdfe.Rertorno)
+        Assert.Equal(4, Situacao(702))
+    End Sub
+
+    <Fact>
+    Public Sub EncerramentoPelosCodigos()
+        Dim mdfe As New MDFENFe
+        Dim chave As String = Autorizar(mdfe, 703)
+        Dim encerra As New MDFE
+        encerra.SefazStatus = ""
+        encerra.Encerramento2(Certificado, mdfe.EmitenteCNPJ, mdfe.MDFeUFCodigoEncerramento, mdfe.EmitenteUFIBGE,
+                              mdfe.MDFeCodigoMunicipioDestino, mdfe.SefazNumeroProtocolo, chave)
+        Assert.Equal("", encerra.MsgErro)
+        Assert.Equal("MDFe Encerrado", encerra.Rertorno)
+        Assert.Equal("135", encerra.SefazStatus)
+        Assert.Equal("Evento registrado e vinculado a MDF-e", encerra.SefazMotivo)
+    End Sub
+
+End Class
