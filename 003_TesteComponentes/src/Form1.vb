@@ -14,7 +14,6 @@ Public Class Form1
         ' Implicit String-to-Integer conversion throws InvalidCastException on empty or
         ' non-numeric text, before any XML is produced.
         cod = txtCodigo.Text
-        cte.GerarXML(cod)
 
         With cte
             qtde = txtQtde.Text
@@ -35,6 +34,7 @@ Public Class Form1
             .CTeSerie = "0"
             .CTeDataEmissao = Date.Now
             .CTeAmbiente = "2"
+            .CTeTpEmiss = "1"
 
             .CTeCidadeEnvioIBGE = "3530300"
             .CTeCidadeEnvio = "MIRASSOL"
@@ -214,7 +214,7 @@ Public Class Form1
             .CteRodoVeiculoMotoristaCPF = "12345678909"
 
 
-            cte.GerarXML(49)
+            cte.GerarXML(cod)
 
             Next
         End With
@@ -238,7 +238,7 @@ Public Class Form1
     End Sub
 
     Private Sub btnAssinar_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnAssinar.Click
-        Dim Cert As String
+        Dim Cert As System.Security.Cryptography.X509Certificates.X509Certificate2
 
         Cert = TorteRix.CertificadoDigital.SelecionarCertificado("3E051702244BD8A6")
 
@@ -301,7 +301,7 @@ Public Class Form1
 
         With cte
             ' Reads lot 87.xml from the ctev2\lotes directory under the resolved folder.
-            .ConsultarLote(localizacao & "\ctev2\lotes\87.xml", "351000456729621", "SP", "HOMOLOGACAO", "4EE02FC400E7DF5C", 1, 13187, 1)
+            .ConsultarLote(localizacao & "\ctev2\lotes\87.xml", txtNumeroRecibo.Text, "SP", "HOMOLOGACAO", "4EE02FC400E7DF5C", 1, 13187, 1)
             txtResultado.Text = "Protocolo: " & .SefazNumeroProtocolo
 
         End With
@@ -319,7 +319,7 @@ Public Class Form1
         Dim cte As New TorteRix.ValmeNo.TorteRix
 
         With cte
-            .InutilizaCTE("SP", "HOMOLOGAÇAO", "01AF53E2212E8BDA", "29", "29", 1)
+            .InutilizaCTE(1, "SP", "HOMOLOGAÇAO", "01AF53E2212E8BDA", "29", "29", 1)
         End With
     End Sub
 
@@ -357,7 +357,7 @@ Public Class Form1
 
         With MDFe
         .ValidarMDFe(txtArquivo.Text, localizacao & "\MDFe\Schemas\mdfe_v3.00.xsd")
-            txtResultado.Text = .Retorno
+            txtResultado.Text = .Rertorno
         End With
 
     End Sub
@@ -387,7 +387,7 @@ Public Class Form1
         ' Protocol and key come from the text boxes. btnConsMDFe writes txtProtocolo, so running
         ' Consulta first fills in the protocol used here.
         mdfe.Encerramento(txtCertificado.Text, txtManCodigo.Text, txtProtocolo.Text, txtChaveMDFe.Text)
-        txtResultado.Text = mdfe.Retorno & " Protocolo: " & mdfe.SefazNumeroProtocolo
+        txtResultado.Text = mdfe.Rertorno & " Protocolo: " & mdfe.SefazNumeroProtocolo
     End Sub
 
     Private Sub Button5_Click(sender As System.Object, e As System.EventArgs) Handles Button5.Click
@@ -395,13 +395,13 @@ Public Class Form1
 
         ' Reads the same protocol and key boxes as Encerrar.
         mdfe.CancelarMDFE(txtCertificado.Text, txtManCodigo.Text, txtProtocolo.Text, txtChaveMDFe.Text)
-        txtResultado.Text = mdfe.Retorno & " Protocolo: " & mdfe.SefazNumeroProtocolo
+        txtResultado.Text = mdfe.Rertorno & " Protocolo: " & mdfe.SefazNumeroProtocolo
     End Sub
 
     Private Sub btnConsMDFe_Click(sender As System.Object, e As System.EventArgs) Handles btnConsMDFe.Click
         Dim mdfe As New TorteRix.ValmeNo.MDFE
         mdfe.ConsultaSituacao(txtChaveMDFe.Text, "35", "1", txtCertificado.Text, txtManCodigo.Text)
-        txtResultado.Text = mdfe.Retorno & " Protocolo: " & mdfe.SefazNumeroProtocolo
+        txtResultado.Text = mdfe.Rertorno & " Protocolo: " & mdfe.SefazNumeroProtocolo
         txtProtocolo.Text = mdfe.SefazNumeroProtocolo
     End Sub
 

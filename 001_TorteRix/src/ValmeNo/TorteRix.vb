@@ -3306,7 +3306,6 @@ Public Class TorteRix
             ' Closes CTe.
             myXmlTextWriter.WriteEndElement()
 
-            myXmlTextWriter.WriteEndElement()
             ' Close flushes and releases the file so the Load below can read it back.
             myXmlTextWriter.Close()
 
