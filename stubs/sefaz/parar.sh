@@ -1,8 +1,7 @@
 #!/usr/bin/env bash
 # Stops the tax-authority (SEFAZ) stand-in started by iniciar.sh and waits until it has exited.
 set -euo pipefail
-pasta=$(cd "$(dirname "$0")" && pwd)
-pidfile="$pasta/bin/sefaz.pid"
+pidfile="${SEFAZ_PASTA:-/tmp/backend-sefaz}/sefaz.pid"
 if [ -s "$pidfile" ]; then
     pid=$(cat "$pidfile")
     kill "$pid" 2>/dev/null || true
