@@ -44,6 +44,7 @@ Public Class TesteComponentes
         End With
         cte.GerarXML(14571)
         Assert.Equal("", cte.MsgErro)
+        Assert.Equal(ChaveCTe, cte.Retorno)
         Return "C:\Program Files\VALMENO\CTEv2\xmlgerados\Cte" & ChaveCTe & ".xml"
     End Function
 
@@ -142,9 +143,12 @@ Public Class TesteComponentes
         Dim mdfe As New MDFE
         mdfe.GerarXML(3354)
         Assert.Equal("", mdfe.MsgErro)
+        Assert.Equal(ChaveMDFe, mdfe.Rertorno)
         Assert.Equal(ChaveMDFe, Valor("SELECT chaveMDFe FROM cManifesto WHERE manCodigo = @codigo", 3354).ToString)
 
         Dim arquivo As String = "C:\Program Files\VALMENO\MDFe\xmlgerados\MDFe" & ChaveMDFe & ".xml"
+        ' The trailer's body type (tpcCodigo 2) keeps its two digits.
+        Assert.Contains("<tpCar>02</tpCar>", File.ReadAllText(arquivo))
         Dim assina As New MDFENFe
         assina.Assinar(arquivo, "4EE02FC400E7DF5C", "infMDFe", 3354)
         Assert.Equal("MDFe Assinado", assina.Rertorno)

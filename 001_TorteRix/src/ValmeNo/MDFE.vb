@@ -1472,7 +1472,7 @@ Public Class MDFE
                 objGravaXML.WriteElementString("tpRod", "0" & Me.RodoVeiculoTipoRodado(1).ToString)
             End If
 
-            objGravaXML.WriteElementString("tpCar", Format(Me.RodoVeiculoTipoCarroceria(1).ToString, "00"))
+            objGravaXML.WriteElementString("tpCar", Format(Me.RodoVeiculoTipoCarroceria(1), "00"))
             objGravaXML.WriteElementString("UF", Me.RodoVeiculoUF(1).ToString)
             objGravaXML.WriteEndElement()
             ' With no first trailer this call closes rodo. The balance of start and end calls
@@ -1505,7 +1505,7 @@ Public Class MDFE
                     objGravaXML.WriteEndElement()
                 End If
 
-                objGravaXML.WriteElementString("tpCar", Format(Me.RodoVeiculoTipoCarroceria(2).ToString, "00"))
+                objGravaXML.WriteElementString("tpCar", Format(Me.RodoVeiculoTipoCarroceria(2), "00"))
                 objGravaXML.WriteElementString("UF", Me.RodoVeiculoUF(2).ToString)
                 objGravaXML.WriteEndElement()
 
@@ -1540,7 +1540,7 @@ Public Class MDFE
                     objGravaXML.WriteEndElement()
                 End If
 
-                objGravaXML.WriteElementString("tpCar", Format(Me.RodoVeiculoTipoCarroceria(3).ToString, "00"))
+                objGravaXML.WriteElementString("tpCar", Format(Me.RodoVeiculoTipoCarroceria(3), "00"))
                 objGravaXML.WriteElementString("UF", Me.RodoVeiculoUF(3).ToString)
                 objGravaXML.WriteEndElement()
                 objGravaXML.WriteEndElement()
@@ -1667,7 +1667,7 @@ Public Class MDFE
             objGravaXML.Close()
 
             Me.MsgErro = String.Empty
-            Me.Rertorno = Me.MDFeChave + Me.MDFeDigitoVerificadorChave
+            Me.Rertorno = Me.MDFeChave
             Dim objmdfe As New Xml.XmlDocument
             ' The file is read back, so the database gets exactly what was written to disk.
             objmdfe.Load(endArquivoAssinado & "\MDFe" & chave & ".xml")

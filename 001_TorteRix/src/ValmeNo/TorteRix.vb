@@ -3311,7 +3311,7 @@ Public Class TorteRix
 
 
             MsgErro = String.Empty
-            Retorno = CTeChave + CTeDigitoVerificadorChave
+            Retorno = CTeChave
             Dim xmlGerado As New XmlDocument
             ' The document is reloaded from disk, so the database holds exactly what was written
             ' to the file.
