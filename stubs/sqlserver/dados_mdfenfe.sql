@@ -1,4 +1,4 @@
--- Stand-in for SQL Server: sample rows of the MDF-e of NF-e (ValmeNo.MDFENFe) for the example
+-- Stand-in for SQL Server: sample rows of the MDF-e of NF-e (MDFENFe) for the example
 -- program examples/ExemploMDFeNFe and tests/Exemplo.vb, loaded after dados.sql (its filiais,
 -- cities, states, vehicles, driver and route by their codes).
 -- Manifests of filial 1: Mirassol (SP) to Belo Horizonte (MG) through RJ. 701 (closed) and 703

@@ -1,4 +1,4 @@
--- Sample items of the sample invoices of cNFE.
+-- Stand-in for SQL Server: sample items of the sample invoices of cNFE.
 
 INSERT INTO cNFeItens (iteCodigo, nfeCodigo, iteCodigoProduto, iteDescricao, iteNCM, iteCFOP, iteUnidade,
     iteQuantidade, iteValorUnitario, iteValorTotal) VALUES
