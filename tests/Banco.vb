@@ -7,13 +7,6 @@ Imports System.Data.SqlClient
 ''' </summary>
 Public Class BancoDeDados
 
-    Private Function Linhas(ByVal sql As String) As DataTable
-        Dim ds As New DataSet
-        Dim db As New Banco.DB
-        db.ExecutaSelect(sql).Fill(ds)
-        Return ds.Tables(0)
-    End Function
-
     <Fact>
     Public Sub ConsultaDoEmissorComIsnullConcatenacaoECase()
         ' The invoice query of Emissor's MostraCliente, for an authorised invoice and for one
@@ -28,7 +21,7 @@ Public Class BancoDeDados
         sql += " nfeCidade + ' - ' + SiglaUF as Cidade FROM cNFE "
         sql += " INNER JOIN cCliente on cNFE.cliCodigo = cCliente.cliCodigo WHERE nfeCodigo="
 
-        With Linhas(sql & 2).Rows(0)
+        With Linha(sql & 2)
             Assert.Equal("MARIA APARECIDA DOS SANTOS", .Item("cliRazaoSocial"))
             Assert.Equal(1520, CInt(.Item("nfeNumero")))
             Assert.Equal("35261211222333000181550010000015201000015209", .Item("nfeChave"))
@@ -36,7 +29,7 @@ Public Class BancoDeDados
             Assert.Equal("RUA DAS PALMEIRAS, 12", .Item("Endereco"))
             Assert.Equal("MIRASSOL - SP", .Item("Cidade"))
         End With
-        With Linhas(sql & 1).Rows(0)
+        With Linha(sql & 1)
             Assert.Equal("0", .Item("nfeChave"))
             Assert.Equal("Em digitação", .Item("Status"))
         End With
@@ -45,11 +38,11 @@ Public Class BancoDeDados
     <Fact>
     Public Sub DataMaisNumeroSomaDiasEAgregadoSemLinhasDaZero()
         ' The CT-e's "other documents" query and the MDF-e totals query of a manifest without CT-e.
-        With Linhas("Select notNumero,notEmissao, notEmissao+7 as NotPrevisao,notValor  From dConhecimentoNota WHERE notTIPO='OUTROS' AND ctrCodigo=14571").Rows(0)
+        With Linha("Select notNumero,notEmissao, notEmissao+7 as NotPrevisao,notValor  From dConhecimentoNota WHERE notTIPO='OUTROS' AND ctrCodigo=14571")
             Assert.Equal(New Date(2017, 8, 11), CDate(.Item("notPrevisao")))
             Assert.Equal(150D, CDec(.Item("notValor")))
         End With
-        With Linhas("SELECT  isnull(SUM(ctrPeso),0) As Peso, isnull(SUM(ctrValorNf),0) As ValorNota FROM cConhecimento INNER JOIN dManifestoCTE ON dManifestoCTE.cteCodigo = cConhecimento.ctrCodigo WHERE dManifestoCTE.manCodigo = 1").Rows(0)
+        With Linha("SELECT  isnull(SUM(ctrPeso),0) As Peso, isnull(SUM(ctrValorNf),0) As ValorNota FROM cConhecimento INNER JOIN dManifestoCTE ON dManifestoCTE.cteCodigo = cConhecimento.ctrCodigo WHERE dManifestoCTE.manCodigo = 1")
             Assert.Equal(0D, CDec(.Item("Peso")))
         End With
     End Sub
@@ -58,7 +51,7 @@ Public Class BancoDeDados
     Public Sub ComandoAlteraOQueOSelectSeguinteLe()
         Dim db As New Banco.DB
         db.ExecutaComando("UPDATE cInutilizar Set inuAutorizado = 1, msgRetorno = 'Inutilizacao de numero homologado', inuData = getdate() WHERE inuCodigo = 2")
-        With Linhas("SELECT inuCodigo as Cod, Case when inuAutorizado=1 then 'Sim' Else 'Não' End as Transmitida, msgRetorno, inuData FROM cInutilizar WHERE inuCodigo = 2").Rows(0)
+        With Linha("SELECT inuCodigo as Cod, Case when inuAutorizado=1 then 'Sim' Else 'Não' End as Transmitida, msgRetorno, inuData FROM cInutilizar WHERE inuCodigo = 2")
             Assert.Equal("Sim", .Item("Transmitida"))
             Assert.Equal("Inutilizacao de numero homologado", .Item("msgRetorno"))
             Assert.InRange(CDate(.Item("inuData")), Now.AddMinutes(-5), Now.AddMinutes(5))

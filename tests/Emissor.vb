@@ -13,12 +13,6 @@ Public Class Emissor
     Private Shared ReadOnly db As New Banco.DB
     Private Shared ReadOnly sorteio As New Random()
 
-    Private Shared Function Linha(ByVal sql As String, ByVal codigo As Integer) As DataRow
-        Dim ds As New DataSet
-        db.ExecutaSelect(sql, New SqlParameter("@codigo", codigo)).Fill(ds)
-        Return ds.Tables(0).Rows(0)
-    End Function
-
     ''' <summary>
     ''' A new invoice in digitação like invoice 1, with its items, for the filial.
     ''' </summary>

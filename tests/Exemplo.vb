@@ -1,4 +1,3 @@
-Imports System.Data
 Imports TorteRix.ValmeNo
 
 ''' <summary>
@@ -26,10 +25,7 @@ Public Class Exemplo
     End Function
 
     Private Function Situacao(ByVal codigo As Integer) As Integer
-        Dim ds As New DataSet
-        Dim db As New Banco.DB
-        db.ExecutaSelect("SELECT StatusMDFE FROM cManifestoNFe WHERE manCodigo = " & codigo).Fill(ds)
-        Return ds.Tables(0).Rows(0)("StatusMDFE")
+        Return Linha("SELECT StatusMDFE FROM cManifestoNFe WHERE manCodigo = @codigo", codigo)(0)
     End Function
 
     <Fact>

@@ -1,5 +1,3 @@
-Imports System.Data.SqlClient
-Imports System.Configuration
 Imports System.IO
 Imports TorteRix
 Imports TorteRix.ValmeNo
@@ -15,14 +13,6 @@ Public Class TesteComponentes
     ' The key that CT-e 14571 carries in the sample rows (filial 1, series 1, August 2017).
     Private Const ChaveCTe As String = "35170811222333000181570010000145711000145710"
     Private Const ChaveMDFe As String = "35170811222333000181580000000000301000000300"
-
-    Private Shared Function Valor(ByVal sql As String, ByVal codigo As Integer) As Object
-        Using cn As New SqlConnection(ConfigurationManager.ConnectionStrings("Banco").ConnectionString), cmd As New SqlCommand(sql, cn)
-            cmd.Parameters.AddWithValue("@codigo", codigo)
-            cn.Open()
-            Return cmd.ExecuteScalar()
-        End Using
-    End Function
 
     ' Gera XMLs: the sample values of the form for CT-e 14571, then GerarXML. Returns the file.
     Private Shared Function GerarCTe() As String
@@ -70,7 +60,7 @@ Public Class TesteComponentes
     Public Sub GeraXMLsGravaOCTeNoArquivoENoBanco()
         Dim arquivo As String = GerarCTe()
         Assert.Contains("Id=""CTe" & ChaveCTe & """", File.ReadAllText(arquivo))
-        Assert.Contains(ChaveCTe, Valor("SELECT xmlgerado FROM cConhecimento WHERE ctrCodigo = @codigo", 14571).ToString)
+        Assert.Contains(ChaveCTe, Linha("SELECT xmlgerado FROM cConhecimento WHERE ctrCodigo = @codigo", 14571)(0).ToString)
     End Sub
 
     <Fact>
@@ -87,7 +77,7 @@ Public Class TesteComponentes
     <Fact>
     Public Sub AssinarEGerarLoteGuardamOCTeAssinadoNoLote()
         Dim lote As String = GerarLote()
-        Dim assinado As String = Valor("SELECT XMLAssinado FROM cConhecimento WHERE ctrCodigo = @codigo", 28934).ToString
+        Dim assinado As String = Linha("SELECT XMLAssinado FROM cConhecimento WHERE ctrCodigo = @codigo", 28934)(0).ToString
         Assert.Contains("<Signature xmlns=""http://www.w3.org/2000/09/xmldsig#"">", assinado)
         Assert.Contains("<idLote>000000000000595</idLote>" & assinado, File.ReadAllText(lote))
         Dim cte As New TorteRix.ValmeNo.TorteRix
@@ -103,7 +93,7 @@ Public Class TesteComponentes
 
         cte.CartaCTE(33)
         Assert.Equal("135", cte.SefazStatus)
-        Assert.True(CBool(Valor("SELECT Transmitida FROM cCartaCorrecao WHERE carCodigo = @codigo", 33)))
+        Assert.True(CBool(Linha("SELECT Transmitida FROM cCartaCorrecao WHERE carCodigo = @codigo", 33)(0)))
         Assert.Equal("Arquivo Validado Com Sucesso!", cte.Retorno)
     End Sub
 
@@ -125,7 +115,7 @@ Public Class TesteComponentes
         cte.InutilizaCTE(1, "SP", "HOMOLOGAÇAO", "01AF53E2212E8BDA", "29", "29", 1)
         Assert.Equal("Arquivo Validado Com Sucesso!", cte.Retorno)
         Assert.Equal("102", cte.SefazStatus)
-        Assert.True(CBool(Valor("SELECT inuAutorizado FROM cInutilizarCTe WHERE inuCodigo = @codigo", 1)))
+        Assert.True(CBool(Linha("SELECT inuAutorizado FROM cInutilizarCTe WHERE inuCodigo = @codigo", 1)(0)))
 
         ' The form's key fails its check digit, so the event is refused.
         cte.CancelaCTE("SP", "PRODUCAO", "01AF53E2212E8BDA", "ERRRO DE DIGITACAO", "351000406930410", "11222333000181", "35161096690070001705700100006039811000603981", "2016-10-14 10:23:00.710", 1)
@@ -144,7 +134,7 @@ Public Class TesteComponentes
         mdfe.GerarXML(3354)
         Assert.Equal("", mdfe.MsgErro)
         Assert.Equal(ChaveMDFe, mdfe.Rertorno)
-        Assert.Equal(ChaveMDFe, Valor("SELECT chaveMDFe FROM cManifesto WHERE manCodigo = @codigo", 3354).ToString)
+        Assert.Equal(ChaveMDFe, Linha("SELECT chaveMDFe FROM cManifesto WHERE manCodigo = @codigo", 3354)(0).ToString)
 
         Dim arquivo As String = "C:\Program Files\VALMENO\MDFe\xmlgerados\MDFe" & ChaveMDFe & ".xml"
         ' The trailer's body type (tpcCodigo 2) keeps its two digits.
@@ -162,7 +152,7 @@ Public Class TesteComponentes
         mdfe.EnviaLote(arquivo, "35", "4EE02FC400E7DF5C", 3354)
         Assert.Equal("103", mdfe.SefazStatus)
         mdfe.ConsultarLote("35", "1", "4EE02FC400E7DF5C", 1, 0, 3354)
-        Assert.Equal(3, CInt(Valor("SELECT StatusMDFE FROM cManifesto WHERE manCodigo = @codigo", 3354)))
+        Assert.Equal(3, CInt(Linha("SELECT StatusMDFE FROM cManifesto WHERE manCodigo = @codigo", 3354)(0)))
 
         mdfe.ConsultaSituacao(ChaveMDFe, "35", "1", "4EE02FC400E7DF5C", 3354)
         Dim protocolo As String = mdfe.SefazNumeroProtocolo
@@ -171,7 +161,7 @@ Public Class TesteComponentes
         mdfe.Encerramento("4EE02FC400E7DF5C", 3354, protocolo, ChaveMDFe)
         Assert.Equal("MDFe Encerrado", mdfe.Rertorno)
         Assert.Equal("135", mdfe.SefazStatus)
-        Assert.Equal(5, CInt(Valor("SELECT StatusMDFE FROM cManifesto WHERE manCodigo = @codigo", 3354)))
+        Assert.Equal(5, CInt(Linha("SELECT StatusMDFE FROM cManifesto WHERE manCodigo = @codigo", 3354)(0)))
 
         ' A closed manifest can no longer be cancelled: the event goes out and is refused.
         mdfe.CancelarMDFe("4EE02FC400E7DF5C", 3354, protocolo, ChaveMDFe)
