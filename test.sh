@@ -13,8 +13,11 @@ set +e
 # configuration system there and the test settings vanish; so the runner sits in the run folder with
 # the tests' configuration as its own and runs them in its own domain (-noappdomain), one at a
 # time, since the document classes keep their fields Shared (-parallel none).
+# Emissor's tests open its Form1, so without a display the runner goes under Xvfb.
 runner="$pacotes/xunit.runner.console/2.9.3/tools/net48"
-(cd "$(./run.sh --preparar tests tests/bin/Debug/net48)" && cp "$runner"/xunit.console.exe "$runner"/xunit.runner.*.dll . && cp Testes.dll.config xunit.console.exe.config && mono xunit.console.exe Testes.dll -noappdomain -parallel none) | tee "$saida"
+tela=()
+if [ -z "${DISPLAY:-}" ]; then tela=(xvfb-run -a -s "-screen 0 1280x1024x24"); fi
+(cd "$(./run.sh --preparar tests tests/bin/Debug/net48)" && cp "$runner"/xunit.console.exe "$runner"/xunit.runner.*.dll . && cp Testes.dll.config xunit.console.exe.config && "${tela[@]}" mono xunit.console.exe Testes.dll -noappdomain -parallel none) | tee "$saida"
 rc=${PIPESTATUS[0]}
 set -e
 resumo=$(grep -o 'Total: [0-9]*, Errors: [0-9]*, Failed: [0-9]*, Skipped: [0-9]*' "$saida" || true)

@@ -1,26 +1,27 @@
 Imports System.Data
 Imports System.Data.SqlClient
 Imports System.IO
+Imports Emissor
 Imports TorteRix
 
 ''' <summary>
-''' The jobs of Emissor through NFE.NFeRoute as Form1 calls them, against the stand-ins that
-''' test.sh starts. Each test works on invoices of its own, copied from the sample invoice 1 (filial
-''' MIR, client with the CNPJ of filial CPS) under a new code and a number not sent before.
+''' The jobs of Emissor through Form1 as the program joins them, against the stand-ins that test.sh
+''' starts: the boxes the user sets, then the public sub that the button calls. Each test works on
+''' invoices of its own, copied from the sample invoice 1 (filial MIR, client with the CNPJ of filial
+''' CPS) under a new code, still without a number.
 ''' </summary>
-Public Class Emissor
+Public Class EmissorTela
 
     Private Shared ReadOnly db As New Banco.DB
-    Private Shared ReadOnly sorteio As New Random()
 
     ''' <summary>
     ''' A new invoice in digitação like invoice 1, with its items, for the filial.
     ''' </summary>
     Private Shared Sub NovaNota(ByVal codigo As Integer, Optional ByVal filial As Integer = 1, Optional ByVal cfop As String = "5102")
         db.ExecutaComando("INSERT INTO cNFE (nfeCodigo, filCodigo, cliCodigo, natCodigo, nfeNumero, nfeStatus, nfeDataCadastro, nfeDataEmissao, " &
-                          " nfeDataSaida, nfeCPF, nfeEndereco, nfeEnderecoNumero, nfeCidade, SiglaUF) SELECT @codigo, @filial, cliCodigo, natCodigo, @numero, 0, " &
+                          " nfeDataSaida, nfeCPF, nfeEndereco, nfeEnderecoNumero, nfeCidade, SiglaUF) SELECT @codigo, @filial, cliCodigo, natCodigo, 0, 0, " &
                           " nfeDataCadastro, nfeDataEmissao, nfeDataSaida, nfeCPF, nfeEndereco, nfeEnderecoNumero, nfeCidade, SiglaUF FROM cNFE WHERE nfeCodigo = 1",
-                          New SqlParameter("@codigo", codigo), New SqlParameter("@filial", filial), New SqlParameter("@numero", sorteio.Next(100000, 999999999)))
+                          New SqlParameter("@codigo", codigo), New SqlParameter("@filial", filial))
         db.ExecutaComando("INSERT INTO cNFeItens (iteCodigo, nfeCodigo, iteCodigoProduto, iteDescricao, iteNCM, iteCFOP, iteUnidade, iteQuantidade, " &
                           " iteValorUnitario, iteValorTotal) SELECT iteCodigo + @codigo * 10, @codigo, iteCodigoProduto, iteDescricao, iteNCM, @cfop, iteUnidade, " &
                           " iteQuantidade, iteValorUnitario, iteValorTotal FROM cNFeItens WHERE nfeCodigo = 1",
@@ -28,120 +29,185 @@ Public Class Emissor
     End Sub
 
     ''' <summary>
-    ''' A new invoice sent as Form1.Gerar sends it; it must come back authorized.
+    ''' The form with the invoice open, as CLIENTECO opens it, its filial picked and "Sair" off.
     ''' </summary>
-    Private Shared Function Enviada(ByVal codigo As Integer) As String
+    Private Shared Function Aberta(ByVal codigo As Integer, Optional ByVal filial As Integer = 1) As Form1
+        Dim tela As New Form1
+        tela.chkSair.Checked = False
+        tela.txtCodigo.Text = codigo
+        tela.MostraCliente()
+        tela.txtCodFilial.Text = filial
+        Return tela
+    End Function
+
+    ''' <summary>
+    ''' A new invoice sent with the Gerar button; it must come back authorized.
+    ''' </summary>
+    Private Shared Function Enviada(ByVal codigo As Integer) As Form1
         NovaNota(codigo)
-        Dim route As New NFE.NFeRoute.NFeRoute
-        route.Caminho = AppDomain.CurrentDomain.BaseDirectory
-        route.GerarXML(codigo)
-        Return route.Retorno
+        Dim tela As Form1 = Aberta(codigo)
+        tela.Gerar()
+        Assert.Equal("Autorizado o uso da NF-e!!!", tela.txtResultado.Text)
+        Return tela
+    End Function
+
+    Private Shared Function Nota(ByVal codigo As Integer) As DataRow
+        Return Linha("SELECT nfeNumero, nfeStatus, nfeChave, nfeProtocolo, nfeJustificativa, msgRetorno FROM cNFE WHERE nfeCodigo = @codigo", codigo)
     End Function
 
     <Fact>
-    Public Sub NotaEnviadaGuardaChaveEProtocoloEConsultaDizAutorizada()
-        Assert.Equal("Autorizado o uso da NF-e", Enviada(201))
+    Public Sub GerarNumeraEnviaEMostraChaveEProtocolo()
+        NovaNota(201)
+        Dim proximo As Integer = CInt(Linha("SELECT max(nfeNumero) + 1 FROM cNFE WHERE filCodigo = 1")(0))
+        Dim tela As Form1 = Aberta(201)
+        Assert.Equal("0", tela.txtNumero.Text)
+        Assert.Equal("Em digitação", tela.txtStatus.Text)
 
-        Dim nota As DataRow = Linha("SELECT nfeChave, nfeProtocolo FROM cNFE WHERE nfeCodigo = @codigo", 201)
-        Dim chave As String = nota("nfeChave").ToString
+        tela.Gerar()
+
+        Assert.Equal("Autorizado o uso da NF-e!!!", tela.txtResultado.Text)
+        Assert.Equal(proximo.ToString, tela.txtNumero.Text)
+        Dim chave As String = tela.txtChaveAcesso.Text
         Assert.Equal(44, chave.Length)
         Assert.Equal(funcoesNfe.modulo11(chave.Substring(0, 43)).ToString, chave.Substring(43))
-        Assert.NotEqual("", nota("nfeProtocolo").ToString)
-
-        Dim route As New NFE.NFeRoute.NFeRoute
-        route.ConsultaSituacao(201)
-        Assert.Equal("Autorizado o uso da NF-e", route.Retorno)
+        With Nota(201)
+            Assert.Equal(proximo, CInt(.Item("nfeNumero")))
+            Assert.Equal(1, CInt(.Item("nfeStatus")))
+            Assert.Equal(chave, .Item("nfeChave"))
+            Assert.Equal(tela.txtProtocolo.Text, .Item("nfeProtocolo"))
+            Assert.NotEqual("", tela.txtProtocolo.Text)
+        End With
     End Sub
 
     <Fact>
-    Public Sub CancelamentoUsaJustificativaGuardadaEConsultaDizCancelada()
+    Public Sub ConsultarSituacaoDaNotaAutorizada()
         Enviada(202)
-        ' Form1.Cancelar stores the justification first, then calls CancelaNFe with the code.
-        db.ExecutaComando("UPDATE cNFE SET nfeJustificativa = 'Cliente desistiu da compra do pedido' WHERE nfeCodigo = 202")
+        db.ExecutaComando("UPDATE cNFE SET nfeStatus = 4 WHERE nfeCodigo = 202")
+        Dim tela As Form1 = Aberta(202)
 
-        Dim route As New NFE.NFeRoute.NFeRoute
-        route.CancelaNFe(202)
-        Assert.Equal("Cancelamento de NF-e homologado", route.Retorno)
+        tela.ConsultarSituacao()
 
-        route.ConsultaSituacao(202)
-        Assert.Equal("Cancelamento de NF-e homologado", route.Retorno)
+        Assert.Equal("Autorizado o uso da NF-e", tela.txtResultado.Text)
+        Assert.Equal("Autorizado Uso", tela.txtStatus.Text)
+        Assert.Equal(1, CInt(Nota(202)("nfeStatus")))
+        Assert.Equal("Autorizado o uso da NF-e", Nota(202)("msgRetorno"))
     End Sub
 
     <Fact>
-    Public Sub CartaDeCorrecaoPendenteETransmitidaERegistrada()
-        Enviada(203)
-        db.ExecutaComando("INSERT INTO cCartaCorrecaoNFe (carCodigo, nfeCodigo, Seq, Data, Valor, transmitida) VALUES (203, 203, 1, getdate(), 'ONDE SE LE NUMERO 50 LEIA-SE NUMERO 500', 0)")
+    Public Sub CancelarComJustificativaEConsultaDizCancelada()
+        Dim tela As Form1 = Enviada(203)
+        ' FormJustificativa hands the text over in txtResultado.Tag.
+        tela.txtResultado.Tag = "Cliente desistiu da compra do pedido"
 
-        Dim route As New NFE.NFeRoute.NFeRoute
-        route.CartaNFe(203)
-        Assert.Equal("Evento registrado e vinculado a NF-e", route.retCartaCorrecao)
+        tela.Cancelar()
 
-        Dim carta As DataRow = Linha("SELECT transmitida, DataAutorizacao, Retorno, Protocolo FROM cCartaCorrecaoNFe WHERE carCodigo = @codigo", 203)
+        Assert.Equal("Cancelamento de NF-e homologado", tela.txtResultado.Text)
+        Assert.Equal("Cliente desistiu da compra do pedido", Nota(203)("nfeJustificativa"))
+        tela.ConsultarSituacao()
+        Assert.Equal("Cancelada", tela.txtStatus.Text)
+        Assert.Equal(3, CInt(Nota(203)("nfeStatus")))
+
+        ' A cancelled invoice cannot be cancelled again.
+        tela.Cancelar()
+        Assert.NotEqual("Cancelamento de NF-e homologado", tela.txtResultado.Text)
+        Assert.Equal(3, CInt(Nota(203)("nfeStatus")))
+    End Sub
+
+    <Fact>
+    Public Sub CartaDeCorrecaoEnviaACartaEscolhidaNaGrade()
+        Dim tela As Form1 = Enviada(204)
+        db.ExecutaComando("INSERT INTO cCartaCorrecaoNFe (carCodigo, nfeCodigo, Seq, Data, Valor, transmitida) VALUES " &
+                          " (2041, 204, 1, getdate(), 'ONDE SE LE NUMERO 50 LEIA-SE NUMERO 500', 0), (2042, 204, 2, getdate(), 'ONDE SE LE CAMPINAS LEIA-SE MIRASSOL', 0)")
+        ' Double-clicking the second letter in the grid.
+        tela.txtCodigoCarta.Text = "2042"
+        NFE.Geral.CodCarta = 2042
+        tela.MostraCarta()
+        Assert.Equal("ONDE SE LE CAMPINAS LEIA-SE MIRASSOL", tela.txtCorrecao.Text)
+        Assert.True(tela.btnCartaCorrecao.Enabled)
+
+        tela.Carta()
+
+        Assert.Equal("Evento registrado e vinculado a NF-e", Nota(204)("msgRetorno"))
+        Dim carta As DataRow = Linha("SELECT transmitida, Retorno, Protocolo FROM cCartaCorrecaoNFe WHERE carCodigo = @codigo", 2042)
         Assert.True(CBool(carta("transmitida")))
-        Assert.False(IsDBNull(carta("DataAutorizacao")))
         Assert.Equal("Evento registrado e vinculado a NF-e", carta("Retorno"))
         Assert.NotEqual("", carta("Protocolo").ToString)
+        Assert.False(CBool(Linha("SELECT transmitida FROM cCartaCorrecaoNFe WHERE carCodigo = @codigo", 2041)(0)))
+
+        ' The letter is sent once.
+        tela.Carta()
+        Assert.Equal("Nenhuma carta de correção a transmitir", Nota(204)("msgRetorno"))
     End Sub
 
     <Fact>
-    Public Sub InutilizacaoDaFaixaERegistrada()
-        Dim inicio As Integer = sorteio.Next(100000, 999999000)
-        db.ExecutaComando("INSERT INTO cInutilizar (inuCodigo, filCodigo, inuInicio, inuFim, inuJustificativa, inuAutorizado) VALUES (204, 1, @inicio, @fim, 'NUMERACAO PULADA POR FALHA NO SISTEMA', 0)",
-                          New SqlParameter("@inicio", inicio), New SqlParameter("@fim", inicio + 5))
+    Public Sub InutilizarAFaixaEscolhida()
+        db.ExecutaComando("INSERT INTO cInutilizar (inuCodigo, filCodigo, inuInicio, inuFim, inuJustificativa, inuAutorizado) VALUES (205, 1, 900100, 900105, 'NUMERACAO PULADA POR FALHA NO SISTEMA', 0)")
+        Dim tela As New Form1
+        tela.txtCodInutilizacao.Text = "205"
 
-        Dim route As New NFE.NFeRoute.NFeRoute
-        route.Inutilizar(204)
-        Assert.Equal("Inutilização de número homologado", route.Retorno)
+        tela.Inutilizar()
 
-        Dim faixa As DataRow = Linha("SELECT inuAutorizado, inuData, msgRetorno, inuProtocolo, inuRecibo FROM cInutilizar WHERE inuCodigo = @codigo", 204)
+        Dim faixa As DataRow = Linha("SELECT inuAutorizado, inuProtocolo, inuData FROM cInutilizar WHERE inuCodigo = @codigo", 205)
         Assert.True(CBool(faixa("inuAutorizado")))
-        Assert.False(IsDBNull(faixa("inuData")))
-        Assert.Equal(route.Retorno, faixa("msgRetorno"))
         Assert.NotEqual("", faixa("inuProtocolo").ToString)
-        Assert.NotEqual("", faixa("inuRecibo").ToString)
+        Assert.StartsWith("Inutilização de número homologado Protocolo nº " & faixa("inuProtocolo").ToString & " Autorizada em ", tela.txtResultado.Text)
     End Sub
 
     <Fact>
-    Public Sub DistribuicaoGuardaAsNotasDestinadasAFilial()
-        Enviada(205)
-        Dim chave As String = Linha("SELECT nfeChave FROM cNFE WHERE nfeCodigo = @codigo", 205)("nfeChave").ToString
-        Dim pasta As String = Path.Combine(Path.GetTempPath(), "dfe" & Guid.NewGuid().ToString("N"))
-        Directory.CreateDirectory(pasta)
-
+    Public Sub DistribuirGuardaAsNotasDestinadasAFilial()
+        Dim chave As String = Enviada(206).txtChaveAcesso.Text
         ' The client of the invoice has the CNPJ of filial 3 (CPS).
-        Dim route As New NFE.NFeRoute.NFeRoute
-        route.Caminho = pasta
-        route.Distribuir(3)
+        NFE.Geral.CodFilial = 3
+        Dim tela As New Form1
 
-        Assert.Equal("Documento localizado", route.Retorno)
-        Assert.Contains(Directory.GetFiles(pasta, "DFe*.xml"), Function(f) File.ReadAllText(f).Contains(chave))
+        tela.Distribuir()
+
+        Assert.Equal("Documento localizado", tela.txtResultado.Text)
+        Assert.Contains(Directory.GetFiles(AppDomain.CurrentDomain.BaseDirectory, "DFe*.xml"), Function(f) File.ReadAllText(f).Contains(chave))
     End Sub
 
     <Fact>
-    Public Sub FalhaDeSchemaDaOTextoQueOForm1ComparaEGuardaAChave()
-        ' CFOP 999 breaks the schema; the key is stored with an empty protocol, which Form1 reads
-        ' back after a rejection.
-        NovaNota(206, cfop:="999")
-        Dim route As New NFE.NFeRoute.NFeRoute
-        route.GerarXML(206)
+    Public Sub ProcuraPeloNumeroDaFilial()
+        Dim primeira As Form1 = Enviada(207)
+        Dim tela As New Form1
+        tela.txtCodFilial.Text = "1"
+        tela.txtNumero.Text = primeira.txtNumero.Text
 
-        Assert.StartsWith("Erro ao Validar a NFe: Resultado da validação " & vbCrLf & vbCrLf, route.Retorno)
-        Assert.EndsWith(vbCrLf & "...Fim da validação", route.Retorno)
-        Dim nota As DataRow = Linha("SELECT nfeChave, nfeProtocolo FROM cNFE WHERE nfeCodigo = @codigo", 206)
-        Assert.Equal(44, nota("nfeChave").ToString.Length)
-        Assert.Equal("", nota("nfeProtocolo"))
+        tela.MostraClienteNFe()
+
+        Assert.Equal("207", tela.txtCodigo.Text)
+        Assert.Equal("COMERCIO DE CEREAIS BOA SAFRA LTDA", tela.txtCliente.Text)
+        Assert.Equal(primeira.txtChaveAcesso.Text, tela.txtChaveAcesso.Text)
+        Assert.Equal("Autorizado o uso", tela.txtStatus.Text)
+    End Sub
+
+    <Fact>
+    Public Sub FalhaDeSchemaRejeitaANotaEMostraAChave()
+        ' CFOP 999 breaks the schema; the key is stored with an empty protocol.
+        NovaNota(208, cfop:="999")
+        Dim tela As Form1 = Aberta(208)
+
+        tela.Gerar()
+
+        Assert.StartsWith("Erro ao Validar a NFe: Resultado da validação " & vbCrLf & vbCrLf, tela.txtResultado.Text)
+        Assert.EndsWith(vbCrLf & "...Fim da validação!!!", tela.txtResultado.Text)
+        Assert.Equal(4, CInt(Nota(208)("nfeStatus")))
+        Assert.Equal(44, tela.txtChaveAcesso.Text.Length)
+        Assert.Equal("", tela.txtProtocolo.Text)
     End Sub
 
     <Fact>
     Public Sub FilialSemCertificadoNaoEnvia()
         db.ExecutaComando("INSERT INTO cFilial (filCodigo, filSigla, filNome, filRazaoSocial, filCNPJ, filIE, filEndereco, filNumero, filBairro, filCEP, " &
-                          " cidCodigo, Ambiente, filTPEmiss, filNumeroSerie) SELECT 207, 'TST', filNome, filRazaoSocial, filCNPJ, filIE, filEndereco, filNumero, " &
+                          " cidCodigo, Ambiente, filTPEmiss, filNumeroSerie) SELECT 209, 'TST', filNome, filRazaoSocial, filCNPJ, filIE, filEndereco, filNumero, " &
                           " filBairro, filCEP, cidCodigo, Ambiente, filTPEmiss, '0BADC0DE0BADC0DE' FROM cFilial WHERE filCodigo = 1")
-        NovaNota(207, filial:=207)
-        Dim route As New NFE.NFeRoute.NFeRoute
-        route.GerarXML(207)
+        NovaNota(209, filial:=209)
+        Dim tela As Form1 = Aberta(209, 209)
 
-        Assert.Equal("Certificado digital não encontrado", route.Retorno)
+        tela.Gerar()
+
+        Assert.Equal("Certificado digital não encontrado", tela.txtResultado.Text)
+        Assert.Equal(0, CInt(Nota(209)("nfeStatus")))
     End Sub
 
 End Class

@@ -274,15 +274,15 @@ Namespace Global.NFE.NFeRoute
         End Sub
 
         ''' <summary>
-        ''' Sends the invoice's first correction letter not yet transmitted as a CC-e event and
-        ''' records the reply on the letter.
+        ''' Sends the invoice's correction letter picked in the grid (Geral.CodCarta), when not yet
+        ''' transmitted, as a CC-e event and records the reply on the letter.
         ''' </summary>
         Public Sub CartaNFe(ByVal nfeCodigo As Integer)
             retCartaCorrecao = ""
             Try
                 Dim n As DataRow = Nota(nfeCodigo)
-                Dim carta As DataRow = Linha("SELECT carCodigo, Seq, Valor FROM cCartaCorrecaoNFe WHERE nfeCodigo = @nfeCodigo AND isnull(transmitida, 0) = 0 ORDER BY Seq",
-                                             New SqlParameter("@nfeCodigo", nfeCodigo))
+                Dim carta As DataRow = Linha("SELECT carCodigo, Seq, Valor FROM cCartaCorrecaoNFe WHERE nfeCodigo = @nfeCodigo AND carCodigo = @carCodigo AND isnull(transmitida, 0) = 0",
+                                             New SqlParameter("@nfeCodigo", nfeCodigo), New SqlParameter("@carCodigo", CInt(Geral.CodCarta)))
                 If carta Is Nothing Then
                     retCartaCorrecao = "Nenhuma carta de correção a transmitir"
                     Exit Sub
