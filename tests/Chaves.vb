@@ -28,7 +28,7 @@ Public Class Chaves
     End Sub
 
     <Fact>
-    Public Sub RestoZeroOuUmDaDigitoZero()
+    Public Sub DigitoEOnzeMenosORestoEZeroComRestoZero()
         ' 42 zeros and a 1 weighted 2: the sum 2 leaves 2, and 43 zeros leave 0.
         Assert.Equal(9, funcoesNfe.modulo11(New String("0"c, 42) & "1"))
         Assert.Equal(0, funcoesNfe.modulo11(New String("0"c, 43)))

@@ -29,7 +29,7 @@ Public Class Exemplo
     End Function
 
     <Fact>
-    Public Sub ManifestoDeNFeAutorizadoEncerradoEOutroCancelado()
+    Public Sub ManifestoDeNFeAutorizadoConsultadoEEncerrado()
         Dim mdfe As New MDFENFe
         Dim chave As String = Autorizar(mdfe, 701)
         Dim protocolo As String = mdfe.SefazNumeroProtocolo
@@ -47,8 +47,12 @@ Public Class Exemplo
         Assert.Equal(5, Situacao(701))
         mdfe.ConsultaSituacao(chave, mdfe.EmitenteUFIBGE, "1", Certificado, 701)
         Assert.Equal("Situação Atual: Encerrado", mdfe.SefazMotivo)
+    End Sub
 
-        chave = Autorizar(mdfe, 702)
+    <Fact>
+    Public Sub ManifestoDeNFeCancelado()
+        Dim mdfe As New MDFENFe
+        Dim chave As String = Autorizar(mdfe, 702)
         mdfe.CancelarMDFe(Certificado, 702, mdfe.SefazNumeroProtocolo, chave)
         Assert.Equal("MDFe Cancelado Evento registrado e vinculado a MDF-e", mdfe.Rertorno)
         Assert.Equal(4, Situacao(702))

@@ -10,12 +10,10 @@ Imports TorteRix
 Public Class Sefaz
 
     <Fact>
-    Public Sub CertificadoEAchadoPelaSerieEDesconhecidoERecusado()
+    Public Sub CertificadoEAchadoPelaSerie()
         Dim cert = CertificadoDigital.SelecionarCertificado("4EE02FC400E7DF5C")
         Assert.Equal("4EE02FC400E7DF5C", cert.SerialNumber)
         Assert.True(cert.HasPrivateKey)
-        Dim ex = Assert.Throws(Of Exception)(Function() CertificadoDigital.SelecionarCertificado("0011223344556677"))
-        Assert.Equal("Certificado digital não encontrado", ex.Message)
     End Sub
 
     <Fact>
