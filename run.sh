@@ -3,11 +3,13 @@
 #   ./run.sh TesteComponentes      ./run.sh Emissor [argument]      ./run.sh Exemplo (console)
 # It installs the test certificates, starts the stand-ins of stubs/ (SQL Server, tax authority),
 # lays out the run folder run/<program>/ and runs the program there under Mono (under Xvfb when
-# there is no display); the stand-ins stop when the program ends.
+# there is no display); the stand-ins stop when the program ends. Stand-ins that --iniciar started
+# serve the program as they are (same database, same documents received) and stay up after it.
 # Also: --iniciar / --parar (stand-ins only), --preparar NAME BINDIR (lays out run/NAME, prints it).
 set -euo pipefail
 raiz=$(cd "$(dirname "$0")" && pwd)
 cd "$raiz"
+marca="$raiz/run/.iniciados"
 
 iniciar() {
     if [ -x stubs/certificados/instalar.sh ]; then stubs/certificados/instalar.sh; fi
@@ -17,6 +19,17 @@ iniciar() {
 parar() {
     cd "$raiz"
     for s in stubs/*/parar.sh; do if [ -x "$s" ]; then "$s" || true; fi; done
+    rm -f "$marca"
+}
+
+# A program starts the stand-ins afresh and stops them at its end, unless --iniciar left them running.
+servicos() {
+    if [ -f "$marca" ] && (exec 3<>"/dev/tcp/127.0.0.1/${SQLSERVER_PORT:-14330}") 2>/dev/null &&
+        (exec 3<>"/dev/tcp/127.0.0.1/${SEFAZ_PORT:-8888}") 2>/dev/null; then
+        return
+    fi
+    iniciar
+    trap parar EXIT
 }
 
 # The Windows paths of the code are one literal file name each under Mono: the shipped XSD files
@@ -38,7 +51,7 @@ preparar() {
 }
 
 case "${1:-}" in
-    --iniciar) iniciar ;;
+    --iniciar) iniciar; mkdir -p run; touch "$marca" ;;
     --parar) parar ;;
     --preparar) preparar "$2" "$3" ;;
     TesteComponentes|Emissor)
@@ -49,8 +62,7 @@ case "${1:-}" in
             Emissor) projeto=002_Emissor/src ;;
         esac
         dotnet build "$projeto" -nologo -v q
-        iniciar
-        trap parar EXIT
+        servicos
         pasta=$(preparar "$programa" "$projeto/bin/Debug/net48")
         cd "$pasta"
         if [ -n "${DISPLAY:-}" ]; then
@@ -61,8 +73,7 @@ case "${1:-}" in
         ;;
     Exemplo)
         dotnet build examples/ExemploMDFeNFe -nologo -v q
-        iniciar
-        trap parar EXIT
+        servicos
         (cd "$(preparar Exemplo examples/ExemploMDFeNFe/bin/Debug/net48)" && mono ExemploMDFeNFe.exe)
         ;;
     *)
