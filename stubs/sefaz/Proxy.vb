@@ -35,7 +35,7 @@ Module Proxy
                 Dim leitor As New LeitorHttp(rede)
                 Dim linha As String = leitor.LerLinha()
                 If linha Is Nothing Then Return
-                Dim cabecalhos = leitor.LerCabecalhos()
+                leitor.LerCabecalhos()
                 Dim partes = linha.Split(" "c)
                 If partes(0) = "CONNECT" Then
                     Dim host As String = partes(1).Split(":"c)(0)
@@ -59,13 +59,7 @@ Module Proxy
                         AtenderHttp(leitorTls, tls, host, primeira, leitorTls.LerCabecalhos())
                     End Using
                 Else
-                    ' A plain proxied request (absolute http:// address) to a tax-authority host.
-                    Dim uri As Uri = Nothing
-                    If partes.Length < 2 OrElse Not Uri.TryCreate(partes(1), UriKind.Absolute, uri) OrElse Not uri.Host.EndsWith(".gov.br", StringComparison.OrdinalIgnoreCase) Then
-                        Escrever(rede, "HTTP/1.1 403 Forbidden" & vbCrLf & "Content-Length: 0" & vbCrLf & vbCrLf)
-                        Return
-                    End If
-                    AtenderHttp(leitor, rede, uri.Host, linha, cabecalhos)
+                    Escrever(rede, "HTTP/1.1 403 Forbidden" & vbCrLf & "Content-Length: 0" & vbCrLf & vbCrLf)
                 End If
             End Using
         Catch ex As Exception
@@ -85,9 +79,9 @@ Module Proxy
                 status = "405 Method Not Allowed"
                 resposta = Encoding.UTF8.GetBytes("Only SOAP POSTs are served here.")
             Else
-                Dim r = Soap.Responder(corpo, If(Valor(cabecalhos, "content-type"), ""))
+                Dim r = Soap.Responder(corpo)
                 status = If(r.Falha, "500 Internal Server Error", "200 OK")
-                tipo = r.Tipo
+                tipo = "application/soap+xml; charset=utf-8"
                 resposta = r.Corpo
             End If
             Console.WriteLine(host & " " & partes(0) & " " & If(partes.Length > 1, partes(1), "") & " -> " & status)
@@ -105,19 +99,6 @@ Module Proxy
     Private Function LerCorpo(leitor As LeitorHttp, saida As Stream, cabecalhos As Dictionary(Of String, String)) As Byte()
         If String.Equals(Valor(cabecalhos, "expect"), "100-continue", StringComparison.OrdinalIgnoreCase) Then
             Escrever(saida, "HTTP/1.1 100 Continue" & vbCrLf & vbCrLf)
-        End If
-        If If(Valor(cabecalhos, "transfer-encoding"), "").ToLowerInvariant().Contains("chunked") Then
-            Dim corpo As New MemoryStream()
-            Do
-                Dim tamanho As Integer = Convert.ToInt32(leitor.LerLinha().Split(";"c)(0).Trim(), 16)
-                If tamanho = 0 Then Exit Do
-                Dim pedaco = leitor.LerBytes(tamanho)
-                corpo.Write(pedaco, 0, pedaco.Length)
-                leitor.LerLinha()
-            Loop
-            Do While leitor.LerLinha() <> ""
-            Loop
-            Return corpo.ToArray()
         End If
         Dim comprimento As String = Valor(cabecalhos, "content-length")
         Return leitor.LerBytes(If(comprimento Is Nothing, 0, CInt(comprimento)))

@@ -66,9 +66,7 @@ Public Module Servicos
                 Case "cteConsultaCT" : Return Consulta(CTe, dados, cUF)
                 Case "mdfeConsultaMDF" : Return Consulta(MDFe, dados, cUF)
                 Case "nfeConsultaNF2" : Return Consulta(NFe, dados, cUF)
-                Case "cteStatusServicoCT" : Return Status(CTe, dados, cUF)
-                Case "mdfeStatusServicoMDF" : Return Status(MDFe, dados, cUF)
-                Case "nfeStatusServicoNF2" : Return Status(NFe, dados, cUF)
+                Case "cteStatusServicoCT" : Return Status(dados, cUF)
                 Case "cteInutilizacaoCT" : Return Inutilizacao(CTe, dados, cUF)
                 Case "nfeInutilizacaoNF2" : Return Inutilizacao(NFe, dados, cUF)
                 Case "cteRecepcaoEvento" : Return "<retEventoCTe xmlns=""" & CTe.Ns & """ versao=""3.00"">" & Evento(CTe, dados) & "</retEventoCTe>"
@@ -199,11 +197,11 @@ Public Module Servicos
         End Select
     End Function
 
-    Private Function Status(m As Modelo, cons As XmlElement, cUF As String) As String
-        Dim nome As String = If(m Is CTe, "retConsStatServCte", If(m Is MDFe, "retConsStatServMDFe", "retConsStatServ"))
+    ' CT-e status service: consStatServCte answered by retConsStatServCte.
+    Private Function Status(cons As XmlElement, cUF As String) As String
         Dim uf As String = If(cUF, Texto(cons, "cUF"))
-        Return Raiz(nome, m) & E("tpAmb", Texto(cons, "tpAmb")) & E("verAplic", VerAplic) & E("cStat", "107") & E("xMotivo", "Serviço em Operação") &
-            E("cUF", uf) & E("dhRecbto", Agora()) & E("tMed", "1") & "</" & nome & ">"
+        Return Raiz("retConsStatServCte", CTe) & E("tpAmb", Texto(cons, "tpAmb")) & E("verAplic", VerAplic) & E("cStat", "107") & E("xMotivo", "Serviço em Operação") &
+            E("cUF", uf) & E("dhRecbto", Agora()) & E("tMed", "1") & "</retConsStatServCte>"
     End Function
 #End Region
 
@@ -220,7 +218,7 @@ Public Module Servicos
         Dim cStat, xMotivo As String, nProt As String = Nothing
         Dim xEvento As String = Nothing
         Select Case tpEvento
-            Case "110110" : xEvento = "Carta de Correção"
+            Case "110110" : If m IsNot MDFe Then xEvento = "Carta de Correção"
             Case "110111" : xEvento = "Cancelamento"
             Case "110112" : If m Is MDFe Then xEvento = "Encerramento"
         End Select
@@ -335,20 +333,14 @@ Public Module Servicos
 
 #Region "DF-e distribution"
     ' distDFeInt: the authorized NF-e of the run whose dest/CNPJ is the asking CNPJ, after ultNSU
-    ' (distNSU) or the one NSU asked (consNSU), each as docZip = base64(gzip(nfeProc)).
+    ' (distNSU), each as docZip = base64(gzip(nfeProc)).
     Private Function Distribuicao(dist As XmlElement) As String
-        Dim cnpj As String = If(Texto(dist, "CNPJ"), Texto(dist, "CPF"))
-        Dim nsuPedido As String = Texto(dist, "NSU")
+        Dim cnpj As String = Texto(dist, "CNPJ")
         Dim ultPedido As Long = CLng(Val(If(Texto(dist, "ultNSU"), "0")))
         Dim doInteressado = recebidosDFe.Where(Function(x) x.CNPJ = cnpj).ToList()
-        Dim achados As List(Of DFe)
-        If nsuPedido IsNot Nothing Then
-            achados = doInteressado.Where(Function(x) x.NSU = CLng(Val(nsuPedido))).ToList()
-        Else
-            achados = doInteressado.Where(Function(x) x.NSU > ultPedido).Take(50).ToList()
-        End If
+        Dim achados = doInteressado.Where(Function(x) x.NSU > ultPedido).Take(50).ToList()
         Dim maxNSU As Long = If(doInteressado.Count = 0, 0, doInteressado.Max(Function(x) x.NSU))
-        Dim ultNSU As Long = If(achados.Count = 0, Math.Max(ultPedido, If(nsuPedido Is Nothing, 0, CLng(Val(nsuPedido)))), achados.Last().NSU)
+        Dim ultNSU As Long = If(achados.Count = 0, ultPedido, achados.Last().NSU)
         Dim lote As New StringBuilder()
         For Each a In achados
             Dim zip As New MemoryStream()

@@ -1,13 +1,12 @@
 ' Stand-in for the tax authority's (SEFAZ) web services for this project's runs and tests: the SOAP
-' layer. The body's element is the data parameter (cteDadosMsg, mdfeDadosMsg, nfeDadosMsg) in the
-' service's WSDL namespace; the answer is <operation>Result in that namespace, with the request's
-' header (cteCabecMsg, ...) echoed back.
+' layer, SOAP 1.2 in the bare style of the programs' clients. The body's element is the data
+' parameter (cteDadosMsg, mdfeDadosMsg, nfeDadosMsg) in the service's WSDL namespace; the answer is
+' <operation>Result in that namespace, with the request's header (cteCabecMsg, ...) echoed back.
 
 Public Module Soap
 
     Public Class Resposta
         Public Falha As Boolean
-        Public Tipo As String
         Public Corpo As Byte()
     End Class
 
@@ -16,29 +15,21 @@ Public Module Soap
         {"CteRecepcao", "cteRecepcaoLote"}, {"CteRetRecepcao", "cteRetRecepcao"}, {"CteConsulta", "cteConsultaCT"},
         {"CteStatusServico", "cteStatusServicoCT"}, {"CteInutilizacao", "cteInutilizacaoCT"}, {"CteRecepcaoEvento", "cteRecepcaoEvento"},
         {"MDFeRecepcao", "mdfeRecepcaoLote"}, {"MDFeRetRecepcao", "mdfeRetRecepcao"}, {"MDFeConsulta", "mdfeConsultaMDF"},
-        {"MDFeStatusServico", "mdfeStatusServicoMDF"}, {"MDFeRecepcaoEvento", "mdfeRecepcaoEvento"},
+        {"MDFeRecepcaoEvento", "mdfeRecepcaoEvento"},
         {"NfeRecepcao2", "nfeRecepcaoLote2"}, {"NfeRetRecepcao2", "nfeRetRecepcao2"}, {"NfeConsulta2", "nfeConsultaNF2"},
-        {"NfeStatusServico2", "nfeStatusServicoNF2"}, {"NfeCancelamento2", "nfeCancelamentoNF2"}, {"NfeInutilizacao2", "nfeInutilizacaoNF2"},
+        {"NfeCancelamento2", "nfeCancelamentoNF2"}, {"NfeInutilizacao2", "nfeInutilizacaoNF2"},
         {"RecepcaoEvento", "nfeRecepcaoEvento"}, {"NFeDistribuicaoDFe", "nfeDistDFeInteresse"}}
 
     Private Const Soap12 As String = "http://www.w3.org/2003/05/soap-envelope"
 
-    Public Function Responder(corpo As Byte(), contentType As String) As Resposta
-        Dim envelopeNs As String = Soap12
+    Public Function Responder(corpo As Byte()) As Resposta
         Try
             Dim pedido As New XmlDocument With {.PreserveWhitespace = True}
             pedido.Load(New MemoryStream(corpo))
             Dim envelope As XmlElement = pedido.DocumentElement
-            envelopeNs = envelope.NamespaceURI
             Dim corpoSoap As XmlElement = Filho(envelope, "Body")
             Dim cabecalhoSoap As XmlElement = Filho(envelope, "Header")
             Dim dados As XmlElement = PrimeiroElemento(corpoSoap)
-            ' A wrapped call (<operation><nfeDadosMsg>) is answered wrapped too.
-            Dim embrulho As XmlElement = Nothing
-            If Not dados.LocalName.EndsWith("DadosMsg", StringComparison.Ordinal) Then
-                embrulho = dados
-                dados = PrimeiroElemento(embrulho)
-            End If
             Dim ns As String = dados.NamespaceURI
             Dim servico As String = ns.Substring(ns.LastIndexOf("/"c) + 1)
             Dim operacao As String = Nothing
@@ -50,26 +41,16 @@ Public Module Soap
             Dim retorno As String = Servicos.Atender(operacao, PrimeiroElemento(dados), cUF)
 
             Dim resultado As String = "<" & operacao & "Result xmlns=""" & ns & """>" & retorno & "</" & operacao & "Result>"
-            If embrulho IsNot Nothing Then resultado = "<" & operacao & "Response xmlns=""" & ns & """>" & resultado & "</" & operacao & "Response>"
-            Dim texto As String = "<?xml version=""1.0"" encoding=""utf-8""?><soap:Envelope xmlns:soap=""" & envelopeNs & """>" &
+            Dim texto As String = "<?xml version=""1.0"" encoding=""utf-8""?><soap:Envelope xmlns:soap=""" & Soap12 & """>" &
                 If(cabecMsg Is Nothing, "", "<soap:Header>" & cabecMsg.OuterXml & "</soap:Header>") &
                 "<soap:Body>" & resultado & "</soap:Body></soap:Envelope>"
-            Return New Resposta With {.Tipo = TipoDe(envelopeNs), .Corpo = Encoding.UTF8.GetBytes(texto)}
+            Return New Resposta With {.Corpo = Encoding.UTF8.GetBytes(texto)}
         Catch ex As Exception
             Console.Error.WriteLine("fault: " & ex.ToString())
-            Dim falha As String
-            If envelopeNs = Soap12 Then
-                falha = "<soap:Fault><soap:Code><soap:Value>soap:Receiver</soap:Value></soap:Code><soap:Reason><soap:Text xml:lang=""en"">" & Security.SecurityElement.Escape(ex.Message) & "</soap:Text></soap:Reason></soap:Fault>"
-            Else
-                falha = "<soap:Fault><faultcode>soap:Server</faultcode><faultstring>" & Security.SecurityElement.Escape(ex.Message) & "</faultstring></soap:Fault>"
-            End If
-            Dim texto As String = "<?xml version=""1.0"" encoding=""utf-8""?><soap:Envelope xmlns:soap=""" & envelopeNs & """><soap:Body>" & falha & "</soap:Body></soap:Envelope>"
-            Return New Resposta With {.Falha = True, .Tipo = TipoDe(envelopeNs), .Corpo = Encoding.UTF8.GetBytes(texto)}
+            Dim falha As String = "<soap:Fault><soap:Code><soap:Value>soap:Receiver</soap:Value></soap:Code><soap:Reason><soap:Text xml:lang=""en"">" & Security.SecurityElement.Escape(ex.Message) & "</soap:Text></soap:Reason></soap:Fault>"
+            Dim texto As String = "<?xml version=""1.0"" encoding=""utf-8""?><soap:Envelope xmlns:soap=""" & Soap12 & """><soap:Body>" & falha & "</soap:Body></soap:Envelope>"
+            Return New Resposta With {.Falha = True, .Corpo = Encoding.UTF8.GetBytes(texto)}
         End Try
-    End Function
-
-    Private Function TipoDe(envelopeNs As String) As String
-        Return If(envelopeNs = Soap12, "application/soap+xml; charset=utf-8", "text/xml; charset=utf-8")
     End Function
 
     Private Function Filho(pai As XmlElement, nome As String) As XmlElement
