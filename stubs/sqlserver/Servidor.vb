@@ -62,13 +62,11 @@ Module Servidor
                             Enviar(s, Executar(pg, sql, New List(Of NpgsqlParameter)), &H4, tamanhoPacote)
                         Case &H3
                             Enviar(s, ExecutarRpc(pg, msg), &H4, tamanhoPacote)
-                        Case &H6
-                            Dim r As New MemoryStream
-                            Done(r, &H20, 0)
-                            Enviar(s, r.ToArray(), &H4, tamanhoPacote)
                         Case Else
+                            ' No other message (attention, transaction request, ...) comes from the programs.
                             Dim r As New MemoryStream
-                            Done(r, 0, 0)
+                            Erro(r, 50000, "TDS message type 0x" & tipo.ToString("X2") & " is not served by the SQL Server stand-in.")
+                            Done(r, 2, 0)
                             Enviar(s, r.ToArray(), &H4, tamanhoPacote)
                     End Select
                 Loop
@@ -246,126 +244,27 @@ Module Servidor
         Return Executar(pg, CStr(valores(0).Value), parametros)
     End Function
 
+    ' The parameter types that the programs' SqlParameter values give: Integer (INTN of 4 bytes),
+    ' String (NVARCHAR) and Date (DATETIMN of 8 bytes).
     Private Function LerValor(m As Byte(), ByRef p As Integer) As Object
         Dim tipo = m(p) : p += 1
         Select Case tipo
-            Case &H30 : p += 1 : Return CInt(m(p - 1))
-            Case &H34 : p += 2 : Return CInt(BitConverter.ToInt16(m, p - 2))
-            Case &H38 : p += 4 : Return BitConverter.ToInt32(m, p - 4)
-            Case &H7F : p += 8 : Return BitConverter.ToInt64(m, p - 8)
-            Case &H32 : p += 1 : Return m(p - 1) <> 0
-            Case &H3E : p += 8 : Return BitConverter.ToDouble(m, p - 8)
-            Case &H26, &H68, &H6D, &H6E, &H6F, &H24
+            Case &H26, &H6F
                 p += 1
                 Dim n = m(p) : p += 1
                 If n = 0 Then Return Nothing
                 Dim ini = p
                 p += n
-                Select Case tipo
-                    Case &H26
-                        Select Case n
-                            Case 1 : Return CInt(m(ini))
-                            Case 2 : Return CInt(BitConverter.ToInt16(m, ini))
-                            Case 4 : Return BitConverter.ToInt32(m, ini)
-                            Case Else : Return BitConverter.ToInt64(m, ini)
-                        End Select
-                    Case &H68 : Return m(ini) <> 0
-                    Case &H6D : Return If(n = 4, CDbl(BitConverter.ToSingle(m, ini)), BitConverter.ToDouble(m, ini))
-                    Case &H6E
-                        If n = 4 Then Return BitConverter.ToInt32(m, ini) / 10000D
-                        Return ((CLng(BitConverter.ToInt32(m, ini)) << 32) Or BitConverter.ToUInt32(m, ini + 4)) / 10000D
-                    Case &H6F
-                        If n = 4 Then Return New DateTime(1900, 1, 1).AddDays(BitConverter.ToUInt16(m, ini)).AddMinutes(BitConverter.ToUInt16(m, ini + 2))
-                        Return New DateTime(1900, 1, 1).AddDays(BitConverter.ToInt32(m, ini)).AddMilliseconds(Math.Round(BitConverter.ToUInt32(m, ini + 4) * 10 / 3.0))
-                    Case Else
-                        Dim g(15) As Byte
-                        Array.Copy(m, ini, g, 0, 16)
-                        Return New Guid(g)
-                End Select
-            Case &H6A, &H6C
-                p += 2
-                Dim escala = m(p) : p += 1
-                Dim n = m(p) : p += 1
-                If n = 0 Then Return Nothing
-                Dim sinal = m(p)
-                Dim mag(n - 1) As Byte
-                Array.Copy(m, p + 1, mag, 0, n - 1)
+                If tipo = &H26 AndAlso n = 4 Then Return BitConverter.ToInt32(m, ini)
+                If tipo = &H6F AndAlso n = 8 Then Return New DateTime(1900, 1, 1).AddDays(BitConverter.ToInt32(m, ini)).AddMilliseconds(Math.Round(BitConverter.ToUInt32(m, ini + 4) * 10 / 3.0))
+            Case &HE7
+                p += 7 ' maximum length and collation
+                Dim n = BitConverter.ToUInt16(m, p) : p += 2
+                If n = &HFFFF Then Return Nothing
                 p += n
-                Dim v = CDec(New BigInteger(mag)) / CDec(BigInteger.Pow(10, escala))
-                Return If(sinal = 1, v, -v)
-            Case &H28
-                Dim n = m(p) : p += 1
-                If n = 0 Then Return Nothing
-                p += 3
-                Return New DateTime(1, 1, 1).AddDays(m(p - 3) Or (CInt(m(p - 2)) << 8) Or (CInt(m(p - 1)) << 16))
-            Case &H29, &H2A, &H2B
-                Dim escala = m(p) : p += 1
-                Dim n = m(p) : p += 1
-                If n = 0 Then Return Nothing
-                Dim nt = If(escala <= 2, 3, If(escala <= 4, 4, 5))
-                Dim t As Long = 0
-                For i = nt - 1 To 0 Step -1
-                    t = (t << 8) Or m(p + i)
-                Next
-                Dim tempo = TimeSpan.FromTicks(t * CLng(Math.Pow(10, 7 - escala)))
-                Dim ini = p
-                p += n
-                If tipo = &H29 Then Return tempo
-                Dim dias = m(ini + nt) Or (CInt(m(ini + nt + 1)) << 8) Or (CInt(m(ini + nt + 2)) << 16)
-                Dim d = New DateTime(1, 1, 1).AddDays(dias).Add(tempo)
-                If tipo = &H2B Then Return New DateTimeOffset(d, TimeSpan.Zero)
-                Return d
-            Case &HA7, &HAF, &HE7, &HEF, &HA5, &HAD
-                Dim max = BitConverter.ToUInt16(m, p) : p += 2
-                Dim texto = tipo <> &HA5 AndAlso tipo <> &HAD
-                If texto Then p += 5
-                Dim b As Byte()
-                If max = &HFFFF Then
-                    b = LerPlp(m, p)
-                Else
-                    Dim n = BitConverter.ToUInt16(m, p) : p += 2
-                    If n = &HFFFF Then
-                        b = Nothing
-                    Else
-                        b = New Byte(n - 1) {}
-                        Array.Copy(m, p, b, 0, n)
-                        p += n
-                    End If
-                End If
-                If b Is Nothing Then Return Nothing
-                If Not texto Then Return b
-                If tipo = &HE7 OrElse tipo = &HEF Then Return Encoding.Unicode.GetString(b)
-                Return Encoding.Latin1.GetString(b)
-            Case &H23, &H63, &H22
-                p += 4
-                If tipo <> &H22 Then p += 5
-                Dim n = BitConverter.ToInt32(m, p) : p += 4
-                If n < 0 Then Return Nothing
-                Dim b(n - 1) As Byte
-                Array.Copy(m, p, b, 0, n)
-                p += n
-                If tipo = &H63 Then Return Encoding.Unicode.GetString(b)
-                If tipo = &H23 Then Return Encoding.Latin1.GetString(b)
-                Return b
-            Case &HF1
-                p += 1
-                Dim b = LerPlp(m, p)
-                Return If(b Is Nothing, Nothing, Encoding.Unicode.GetString(b))
+                Return Encoding.Unicode.GetString(m, p - n, n)
         End Select
         Throw New NotSupportedException("tipo de parâmetro TDS 0x" & tipo.ToString("X2"))
-    End Function
-
-    Private Function LerPlp(m As Byte(), ByRef p As Integer) As Byte()
-        Dim total = BitConverter.ToUInt64(m, p) : p += 8
-        If total = &HFFFFFFFFFFFFFFFFUL Then Return Nothing
-        Dim r As New MemoryStream
-        Do
-            Dim n = BitConverter.ToInt32(m, p) : p += 4
-            If n = 0 Then Exit Do
-            r.Write(m, p, n)
-            p += n
-        Loop
-        Return r.ToArray()
     End Function
 
     ' ---- running a batch on PostgreSQL ----
@@ -412,12 +311,10 @@ Module Servidor
     End Function
 
     ' Keeps string literals and comments; turns [name] and "name" into the lower-case names that
-    ' PostgreSQL gives unquoted names, N'...' into '...', @@IDENTITY into lastval(), and
-    ' SELECT TOP n ... into SELECT ... LIMIT n.
+    ' PostgreSQL gives unquoted names.
     Private Function Reescrever(sql As String) As String
         Dim r As New StringBuilder
         Dim i = 0
-        Dim limite As String = Nothing
         While i < sql.Length
             Dim c = sql(i)
             If c = "'"c Then
@@ -447,39 +344,12 @@ Module Servidor
                 If f < 0 Then f = sql.Length
                 r.Append(""""c).Append(sql.Substring(i + 1, f - i - 1).ToLowerInvariant()).Append(""""c)
                 i = f + 1
-            ElseIf Char.IsLetter(c) OrElse c = "_"c OrElse c = "@"c Then
-                Dim f = i
-                While f < sql.Length AndAlso (Char.IsLetterOrDigit(sql(f)) OrElse sql(f) = "_"c OrElse sql(f) = "@"c)
-                    f += 1
-                End While
-                Dim palavra = sql.Substring(i, f - i)
-                If (palavra = "N" OrElse palavra = "n") AndAlso f < sql.Length AndAlso sql(f) = "'"c Then
-                    i = f
-                    Continue While
-                End If
-                If palavra.Equals("@@IDENTITY", StringComparison.OrdinalIgnoreCase) Then
-                    r.Append("lastval()")
-                    i = f
-                    Continue While
-                End If
-                If palavra.Equals("TOP", StringComparison.OrdinalIgnoreCase) Then
-                    Dim m = RegularExpressions.Regex.Match(sql.Substring(f), "^\s*\(?\s*(\d+)\s*\)?")
-                    Dim antes = r.ToString().TrimEnd()
-                    If m.Success AndAlso (antes.EndsWith("select", StringComparison.OrdinalIgnoreCase) OrElse antes.EndsWith("distinct", StringComparison.OrdinalIgnoreCase)) Then
-                        limite = m.Groups(1).Value
-                        i = f + m.Length
-                        Continue While
-                    End If
-                End If
-                r.Append(palavra)
-                i = f
             Else
                 r.Append(c)
                 i += 1
             End If
         End While
-        If limite Is Nothing Then Return r.ToString()
-        Return r.ToString().TrimEnd().TrimEnd(";"c) & " LIMIT " & limite
+        Return r.ToString()
     End Function
 
     ' ---- results ----

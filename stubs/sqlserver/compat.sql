@@ -3,8 +3,6 @@
 
 -- Type names of the schema. (bit is PostgreSQL's bit(1): it takes 0/1 and '0'/'1' and comes back as a Boolean.)
 CREATE DOMAIN datetime AS timestamp(3);
-CREATE DOMAIN smalldatetime AS timestamp(0);
-CREATE DOMAIN tinyint AS smallint;
 UPDATE pg_cast SET castcontext = 'a'
  WHERE castsource = 'integer'::regtype AND casttarget = 'bit'::regtype;
 
@@ -42,6 +40,3 @@ CREATE FUNCTION len(text) RETURNS integer IMMUTABLE LANGUAGE sql AS 'SELECT leng
 
 -- getdate(): the local date and time.
 CREATE FUNCTION getdate() RETURNS timestamp VOLATILE LANGUAGE sql AS 'SELECT localtimestamp(3)';
-
--- scope_identity(): the last value given by a sequence (identity) in this session.
-CREATE FUNCTION scope_identity() RETURNS bigint VOLATILE LANGUAGE sql AS 'SELECT lastval()';
