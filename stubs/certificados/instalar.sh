@@ -14,8 +14,9 @@ set -euo pipefail
 gerados=${CERTIFICADOS_PASTA:-$HOME/.local/share/backend-certificados}
 senha=teste
 seriais="3E051702244BD8A6 1A1C075D322378B0 4EE02FC400E7DF5C 63A7273C2356605B 01AF53E2212E8BDA"
-# One CNPJ (with valid check digits) per serial, in the same order, for the subject's CN.
-cnpjs="11222333000181 22333444000181 33444555000172 44555666000145 55666777000100"
+# One CNPJ (with valid check digits) per serial, in the same order, for the subject's CN: that of
+# the filial of stubs/sqlserver/dados.sql that uses the serial.
+cnpjs="18472625000111 69164085000140 11222333000181 23876078000170 96690070001755"
 mkdir -p "$gerados"
 cd "$gerados"
 
@@ -48,7 +49,8 @@ EXT
 set -- $cnpjs
 for serial in $seriais; do
     cnpj=$1; shift
-    if [ ! -s "$serial.pfx" ]; then
+    # Made again when missing or made for another CNPJ.
+    if [ ! -s "$serial.pfx" ] || ! openssl x509 -in "$serial.crt" -noout -subject 2>/dev/null | grep -q ":$cnpj$"; then
         openssl req -newkey rsa:2048 -nodes -keyout "$serial.key" -out "$serial.csr" \
             -subj "/C=BR/O=ICP-Brasil/OU=Teste/CN=EMPRESA TESTE $serial:$cnpj" 2>/dev/null
         openssl x509 -req -in "$serial.csr" -CA ca.crt -CAkey ca.key -set_serial "0x$serial" \
