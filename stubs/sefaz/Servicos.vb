@@ -219,7 +219,7 @@ Public Module Servicos
         Dim xEvento As String = Nothing
         Select Case tpEvento
             Case "110110" : If m IsNot MDFe Then xEvento = "Carta de Correção"
-            Case "110111" : xEvento = "Cancelamento"
+            Case "110111" : If m IsNot NFe Then xEvento = "Cancelamento"
             Case "110112" : If m Is MDFe Then xEvento = "Encerramento"
         End Select
         Dim registro As String = tpEvento & "-" & Val(nSeq)

@@ -214,16 +214,8 @@ Module Servidor
 
     Private Function ExecutarRpc(pg As NpgsqlConnection, msg As Byte()) As Byte()
         Dim p = PularCabecalhos(msg)
-        Dim nomeLen = BitConverter.ToUInt16(msg, p) : p += 2
-        Dim proc As String
-        If nomeLen = &HFFFF Then
-            proc = If(BitConverter.ToUInt16(msg, p) = 10, "sp_executesql", "#" & BitConverter.ToUInt16(msg, p))
-            p += 2
-        Else
-            proc = Encoding.Unicode.GetString(msg, p, nomeLen * 2)
-            p += nomeLen * 2
-        End If
-        p += 2
+        ' SqlClient names the procedure by its number after the marker FFFF: 10 is sp_executesql.
+        Dim proc = BitConverter.ToUInt16(msg, p + 2) : p += 6
         Dim valores As New List(Of KeyValuePair(Of String, Object))
         While p < msg.Length AndAlso msg(p) <> &HFF AndAlso msg(p) <> &H80
             Dim n = msg(p) : p += 1
@@ -231,9 +223,9 @@ Module Servidor
             p += 1
             valores.Add(New KeyValuePair(Of String, Object)(nome, LerValor(msg, p)))
         End While
-        If Not proc.EndsWith("sp_executesql", StringComparison.OrdinalIgnoreCase) Then
+        If proc <> 10 Then
             Dim r As New MemoryStream
-            Erro(r, 2812, "Could not find stored procedure '" & proc & "'.")
+            Erro(r, 2812, "Could not find stored procedure '#" & proc & "'.")
             Done(r, 2, 0)
             Return r.ToArray()
         End If
@@ -310,8 +302,8 @@ Module Servidor
         End Select
     End Function
 
-    ' Keeps string literals and comments; turns [name] and "name" into the lower-case names that
-    ' PostgreSQL gives unquoted names.
+    ' Keeps string literals and comments; turns [name] into the lower-case name that PostgreSQL
+    ' gives unquoted names.
     Private Function Reescrever(sql As String) As String
         Dim r As New StringBuilder
         Dim i = 0
@@ -338,9 +330,8 @@ Module Servidor
                 f = If(f < 0, sql.Length, f + 2)
                 r.Append(sql, i, f - i)
                 i = f
-            ElseIf c = "["c OrElse c = """"c Then
-                Dim fim = If(c = "["c, "]"c, """"c)
-                Dim f = sql.IndexOf(fim, i + 1)
+            ElseIf c = "["c Then
+                Dim f = sql.IndexOf("]"c, i + 1)
                 If f < 0 Then f = sql.Length
                 r.Append(""""c).Append(sql.Substring(i + 1, f - i - 1).ToLowerInvariant()).Append(""""c)
                 i = f + 1
