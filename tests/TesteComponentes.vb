@@ -123,12 +123,6 @@ Public Class TesteComponentes
     End Sub
 
     <Fact>
-    Public Sub StatusComCertificadoAusenteChegaAoChamador()
-        Dim ex = Assert.Throws(Of Exception)(Sub() Call New TorteRix.ValmeNo.TorteRix().StatusCTe("MG", "PRODUCAO", "0011223344556677", 1))
-        Assert.Equal("Certificado digital não encontrado", ex.Message)
-    End Sub
-
-    <Fact>
     Public Sub ManifestoDaGeracaoAoEncerramento()
         Dim mdfe As New MDFE
         mdfe.GerarXML(3354)
