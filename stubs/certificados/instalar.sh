@@ -46,13 +46,25 @@ subjectKeyIdentifier=hash
 authorityKeyIdentifier=keyid
 EXT
 
+# Mono drops the private key (HasPrivateKey False) of an RSA key whose D is shorter than the
+# modulus or whose P, Q, DP, DQ or InverseQ is shorter than half of it: this is true when every
+# value of the key has its full length (bytes of the value, without a leading zero byte).
+chave_completa() {
+    [ "$(openssl rsa -in "$1" -traditional -outform DER 2>/dev/null | openssl asn1parse -inform DER |
+        awk -F: '/INTEGER/{printf "%d ", length($NF)/2}')" = "1 256 3 256 128 128 128 128 128 " ]
+}
+
 set -- $cnpjs
 for serial in $seriais; do
     cnpj=$1; shift
-    # Made again when missing or made for another CNPJ.
-    if [ ! -s "$serial.pfx" ] || ! openssl x509 -in "$serial.crt" -noout -subject 2>/dev/null | grep -q ":$cnpj$"; then
-        openssl req -newkey rsa:2048 -nodes -keyout "$serial.key" -out "$serial.csr" \
-            -subj "/C=BR/O=ICP-Brasil/OU=Teste/CN=EMPRESA TESTE $serial:$cnpj" 2>/dev/null
+    # Made again when missing, made for another CNPJ or with a key that Mono can't use.
+    if [ ! -s "$serial.pfx" ] || ! openssl x509 -in "$serial.crt" -noout -subject 2>/dev/null | grep -q ":$cnpj$" ||
+        ! chave_completa "$serial.key"; then
+        while :; do
+            openssl req -newkey rsa:2048 -nodes -keyout "$serial.key" -out "$serial.csr" \
+                -subj "/C=BR/O=ICP-Brasil/OU=Teste/CN=EMPRESA TESTE $serial:$cnpj" 2>/dev/null
+            if chave_completa "$serial.key"; then break; fi
+        done
         openssl x509 -req -in "$serial.csr" -CA ca.crt -CAkey ca.key -set_serial "0x$serial" \
             -days 1825 -sha256 -extfile folha.ext -out "$serial.crt" 2>/dev/null
         openssl x509 -in "$serial.crt" -outform DER -out "$serial.cer"
