@@ -61,6 +61,22 @@ Public Class TesteComponentes
         Dim arquivo As String = GerarCTe()
         Assert.Contains("Id=""CTe" & ChaveCTe & """", File.ReadAllText(arquivo))
         Assert.Contains(ChaveCTe, Linha("SELECT xmlgerado FROM cConhecimento WHERE ctrCodigo = @codigo", 14571)(0).ToString)
+
+        ' The bench's own button, once, in the culture it runs in: its CT-e carries both cargo
+        ' measures of the form.
+        Dim tela As New Global.TesteComponentes.Form1
+        tela.txtQtde.Text = "1"
+        Dim anterior = Threading.Thread.CurrentThread.CurrentCulture
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("pt-BR")
+        Using fecha As New Windows.Forms.Timer With {.Interval = 100}
+            ' Closes the "XML Gerado(s)" message that ends the click.
+            AddHandler fecha.Tick, Sub() Windows.Forms.Application.OpenForms.Cast(Of Windows.Forms.Form).Where(Function(f) f IsNot tela).ToList.ForEach(Sub(f) f.Close())
+            fecha.Start()
+            GetType(Global.TesteComponentes.Form1).GetMethod("Button1_Click", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(tela, {tela.Button1, EventArgs.Empty})
+        End Using
+        Threading.Thread.CurrentThread.CurrentCulture = anterior
+        Dim gerado As String = File.ReadAllText("C:\Program Files\VALMENO\CTEv2\xmlgerados\Cte" & New TorteRix.ValmeNo.TorteRix().Retorno & ".xml")
+        Assert.Contains("<infQ><cUnid>01</cUnid><tpMed>PESO BRUTO</tpMed><qCarga>100.0000</qCarga></infQ><infQ><cUnid>03</cUnid>", gerado)
     End Sub
 
     <Fact>

@@ -156,9 +156,9 @@ Public Class Form1
             .CteCargaUnidadeMedidaDescricao(0) = "PESO BRUTO"
             .CteCargaQtde(0) = 100.00
 
-            .CteCargaUnidadeMedidaCodigo(0) = "03"
-            .CteCargaUnidadeMedidaDescricao(0) = "VOLUME"
-            .CteCargaQtde(0) = 20.00
+            .CteCargaUnidadeMedidaCodigo(1) = "03"
+            .CteCargaUnidadeMedidaDescricao(1) = "VOLUME"
+            .CteCargaQtde(1) = 20.00
 
             .CteSeguroResponsavel = 4
             .CteSeguroSeguradora = "PORTO SEGURO"
