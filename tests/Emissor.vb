@@ -88,9 +88,15 @@ Public Class EmissorTela
         tela.ConsultarSituacao()
 
         Assert.Equal("Autorizado o uso da NF-e", tela.txtResultado.Text)
-        Assert.Equal("Autorizado Uso", tela.txtStatus.Text)
+        Assert.Equal("Autorizado o uso", tela.txtStatus.Text)
         Assert.Equal(1, CInt(Nota(202)("nfeStatus")))
         Assert.Equal("Autorizado o uso da NF-e", Nota(202)("msgRetorno"))
+
+        ' The Gerar button then sends it no more.
+        Dim protocolo As String = Nota(202)("nfeProtocolo")
+        GetType(Form1).GetMethod("btnGerar_Click", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(tela, {tela.btnGerar, EventArgs.Empty})
+        Assert.StartsWith("NF-e já Autorizada!!!", tela.txtResultado.Text)
+        Assert.Equal(protocolo, Nota(202)("nfeProtocolo"))
     End Sub
 
     <Fact>
@@ -132,6 +138,7 @@ Public Class EmissorTela
         Assert.True(CBool(carta("transmitida")))
         Assert.Equal("Evento registrado e vinculado a NF-e", carta("Retorno"))
         Assert.NotEqual("", carta("Protocolo").ToString)
+        Assert.StartsWith("Evento registrado e vinculado a NF-e Protocolo nº " & carta("Protocolo").ToString & " Autorizada em ", tela.txtResultado.Text)
         Assert.False(CBool(Linha("SELECT transmitida FROM cCartaCorrecaoNFe WHERE carCodigo = @codigo", 2041)(0)))
 
         ' The letter is sent once.
@@ -179,6 +186,48 @@ Public Class EmissorTela
         Assert.Equal("COMERCIO DE CEREAIS BOA SAFRA LTDA", tela.txtCliente.Text)
         Assert.Equal(primeira.txtChaveAcesso.Text, tela.txtChaveAcesso.Text)
         Assert.Equal("Autorizado o uso", tela.txtStatus.Text)
+
+        ' An invoice with a number but not sent yet: no key, no protocol.
+        NovaNota(211)
+        db.ExecutaComando("UPDATE cNFE SET nfeNumero = 900211 WHERE nfeCodigo = 211")
+        tela.txtNumero.Text = "900211"
+        tela.MostraClienteNFe()
+        Assert.Equal("211", tela.txtCodigo.Text)
+        Assert.Equal("", tela.txtChaveAcesso.Text)
+        ' A number or code that names no invoice, and Enter on an empty box, change nothing.
+        tela.txtNumero.Text = "999999"
+        tela.MostraClienteNFe()
+        tela.txtNumero.Text = ""
+        tela.MostraClienteNFe()
+        tela.txtCodigo.Text = "999999"
+        tela.MostraCliente()
+        Assert.Equal("COMERCIO DE CEREAIS BOA SAFRA LTDA", tela.txtCliente.Text)
+
+        ' CLIENTECA's list of the one filial keeps its entry.
+        NFE.Geral.CodFilial = 1
+        tela.MostraFilial()
+        Assert.Equal(1, CType(tela.ComboFilial.DataSource, DataTable).Rows.Count)
+    End Sub
+
+    <Fact>
+    Public Sub PesquisaListaAsNotasDaFilialNoStatusEscolhido()
+        Enviada(210)
+        NFE.Geral.CodFilial = 1
+        Dim busca As New Form2
+        busca.Show()
+        ' Checking another status leaves it checked, and it alone.
+        busca.chkAutorizadoUso.Checked = True
+        Assert.True(busca.chkAutorizadoUso.Checked)
+        Assert.False(busca.chkDigitacao.Checked)
+        ' Typed text that names no filial (the combo loses its pick) keeps the filial.
+        busca.ComboBox1.SelectedIndex = -1
+        busca.ComboBox1.Text = "XYZ"
+        busca.btnGerar.PerformClick()
+        Assert.Equal(1, NFE.Geral.CodFilial)
+        Dim linhas = busca.Grid.Rows.Cast(Of Windows.Forms.DataGridViewRow).Where(Function(r) Not r.IsNewRow).ToList
+        Assert.Contains(linhas, Function(r) CInt(r.Cells(0).Value) = 210)
+        Assert.All(linhas, Sub(r) Assert.Equal("Autorizado o uso", r.Cells(7).Value))
+        busca.Close()
     End Sub
 
     <Fact>

@@ -178,7 +178,7 @@ Public Class Form1
         dadosAdapter.Fill(dadosDataSet)
         If txtCodigo.Text <> "" Then
 
-            If dadosDataSet.Tables.Count > 0 Then
+            If dadosDataSet.Tables(0).Rows.Count > 0 Then
 
                 ' Geral.CodFilial set here is what MostraFilial, Distribuir and
                 ' btnDistribuicao_Click use.
@@ -277,7 +277,7 @@ Public Class Form1
 
         ' Numbers are assigned per filial in Gerar, so a typed number is looked up together with
         ' the filial.
-        If txtNumero.Text > 0 Then
+        If Val(txtNumero.Text) > 0 Then
 
             SQL += " WHERE nfenumero = " & Val(txtNumero.Text)
             SQL += " AND filCodigo = " & Val(txtCodFilial.Text)
@@ -294,7 +294,7 @@ Public Class Form1
         dadosAdapter.Fill(dadosDataSet)
         If txtNumero.Text <> "" Then
 
-            If dadosDataSet.Tables.Count > 0 Then
+            If dadosDataSet.Tables(0).Rows.Count > 0 Then
 
                 Geral.CodFilial = CLng(dadosDataSet.Tables(0).Rows(0).Item("filCodigo"))
                 txtNumero.Text = dadosDataSet.Tables(0).Rows(0).Item("nfeNumero")
@@ -322,13 +322,13 @@ Public Class Form1
                 txtDataEmissao.Text = CStr(dadosDataSet.Tables(0).Rows(0).Item("nfeDataEmissao"))
 
                 txtCidade.Enabled = False
-                EChave = CStr(dadosDataSet.Tables(0).Rows(0).Item("nfeChave"))
+                EChave = dadosDataSet.Tables(0).Rows(0).Item("nfeChave").ToString
                 If EChave <> "" Then
                     txtChaveAcesso.Text = CStr(dadosDataSet.Tables(0).Rows(0).Item("nfeChave"))
                 Else
                     txtChaveAcesso.Text = ""
                 End If
-                EProtoc = CStr(dadosDataSet.Tables(0).Rows(0).Item("nfeProtocolo"))
+                EProtoc = dadosDataSet.Tables(0).Rows(0).Item("nfeProtocolo").ToString
                 If EProtoc <> "" Then
                     txtProtocolo.Text = CStr(dadosDataSet.Tables(0).Rows(0).Item("nfeProtocolo"))
                 Else
@@ -395,8 +395,10 @@ Public Class Form1
 
         dadosAdapter = BancoDeDados.ExecutaSelect(SQL)
 
+        ' A data set of its own, so the Clear below leaves the combo's table as it is.
+        dadosDataSet = New DataSet()
         dadosAdapter.Fill(dadosDataSet)
-        If dadosDataSet.Tables.Count > 0 Then
+        If dadosDataSet.Tables(0).Rows.Count > 0 Then
 
             Geral.CodFilial = CLng(dadosDataSet.Tables(0).Rows(0).Item("filCodigo"))
 
@@ -524,7 +526,7 @@ Public Class Form1
 
             SQL = "UPDATE cNFE set nfeStatus=1  WHERE nfeCodigo=" & Val(txtCodigo.Text)
             BancoDeDados.ExecutaComando(SQL)
-            txtStatus.Text = "Autorizado Uso"
+            txtStatus.Text = "Autorizado o uso"
 
         ElseIf txtResultado.Text = "Cancelamento de NF-e homologado" Then
             SQL = "UPDATE cNFE set nfeStatus=3  WHERE nfeCodigo=" & Val(txtCodigo.Text)
@@ -569,7 +571,7 @@ Public Class Form1
 
             SQL = "UPDATE cNFE set nfeStatus=1  WHERE nfeCodigo=" & Val(txtCodigo.Text)
             BancoDeDados.ExecutaComando(SQL)
-            txtStatus.Text = "Autorizado Uso"
+            txtStatus.Text = "Autorizado o uso"
 
         ElseIf txtResultado.Text = "Cancelamento de NF-e homologado" Then
             SQL = "UPDATE cNFE set nfeStatus=3  WHERE nfeCodigo=" & Val(txtCodigo.Text)
@@ -622,12 +624,13 @@ Public Class Form1
         BancoDeDados.ExecutaComando(SQL)
 
         SQL = " SELECT DataAutorizacao, Retorno, Protocolo FROM cCartaCorrecaoNFe WHERE nfeCodigo = " & Val(txtCodigo.Text)
+        SQL += " AND carCodigo = @carta"
 
-        dadosAdapter = BancoDeDados.ExecutaSelect(SQL)
+        dadosAdapter = BancoDeDados.ExecutaSelect(SQL, New SqlClient.SqlParameter("@carta", Geral.CodCarta))
 
         dadosAdapter.Fill(dadosDataSet)
-        ' The text finally shown is rebuilt from row 0 of cCartaCorrecaoNFe for this invoice,
-        ' replacing retCartaCorrecao, which is kept only in msgRetorno.
+        ' The text finally shown is rebuilt from the cCartaCorrecaoNFe row of the letter sent
+        ' (Geral.CodCarta), replacing retCartaCorrecao, which is kept only in msgRetorno.
         txtResultado.Text = dadosDataSet.Tables(0).Rows(0).Item("Retorno") & " Protocolo nº " & dadosDataSet.Tables(0).Rows(0).Item("Protocolo") & " Autorizada em " & dadosDataSet.Tables(0).Rows(0).Item("DataAutorizacao")
 
     End Sub
@@ -699,8 +702,8 @@ Public Class Form1
         If My.Application.CommandLineArgs.Count > 0 Then txtCodigo.Text = My.Application.CommandLineArgs(0)
 
         ' Val of a prefixed argument such as "CONSULTAR125" is 0, so only a purely numeric
-        ' argument reaches this branch. The invoice is shown and sent at once, and because chkSair
-        ' starts checked in the designer, Gerar then ends the process.
+        ' argument reaches this branch. The invoice is shown and sent at once, unless it is already
+        ' authorized, and because chkSair starts checked in the designer, the process then ends.
         If Val(txtCodigo.Text) > 0 Then
 
             btnGerar.Visible = False
@@ -713,7 +716,11 @@ Public Class Form1
             txtResultado.Visible = False
 
             MostraCliente()
-            Gerar()
+            ' Through the button's guard, so an authorized invoice is not sent again.
+            btnGerar_Click(btnGerar, e)
+            If chkSair.Checked = True Then
+                End
+            End If
 
         End If
 
@@ -795,9 +802,9 @@ Public Class Form1
                 btnGerar.Visible = False
                 cmdConsultaSituacao.Visible = False
                 MostraCliente()
-                ' Unlike btnCancelar_Click, this path asks for no confirmation and does not open
-                ' FormJustificativa.
-                Cancelar()
+                ' Unlike btnCancelar_Click, this path asks for no confirmation. FormJustificativa
+                ' takes the justification and runs Cancelar.
+                FormJustificativa.ShowDialog()
 
             End If
 

@@ -48,10 +48,10 @@ Public Class Form2
         Dim Adapter As New SqlDataAdapter
         Dim ds As New DataSet
         Dim cont As Integer = 0
-        ' The range covers whole days, from midnight of Dt1 to 23:59 of Dt2, and BETWEEN includes
-        ' both ends.
+        ' The range covers whole days, from midnight of Dt1 to the last instant of Dt2 that a
+        ' datetime holds, and BETWEEN includes both ends.
         Dim dtini As String = Dt1.Value.ToString("yyyy-MM-dd 00:00")
-        Dim dtfin As String = Dt2.Value.ToString("yyyy-MM-dd 23:59")
+        Dim dtfin As String = Dt2.Value.ToString("yyyy-MM-dd 23:59:59.997")
 
         SQL = "select nfeCodigo as Codigo, nfeNumero as NumeroNFe, nfeDataCadastro as DataCadastro,"
         SQL += " filSigla as Emitente, cliRazaoSocial as RazaoSocial, nfeCPF as CPFCNPJ, natDescricao as Natureza, "
@@ -124,6 +124,8 @@ Public Class Form2
 
     Private Sub Grid_CellDoubleClick(ByVal sender As System.Object, ByVal e As System.Windows.Forms.DataGridViewCellEventArgs) Handles Grid.CellDoubleClick
         On Error Resume Next
+        ' A header row (RowIndex -1) picks no invoice.
+        If e.RowIndex < 0 Then Exit Sub
         ' Cell 0 holds Codigo (nfeCodigo), which Form1 uses to load the invoice before this form
         ' closes.
         Form1.txtCodigo.Text = Grid.Rows(e.RowIndex).Cells(0).Value
@@ -138,17 +140,19 @@ Public Class Form2
     Private Sub btnGerar_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnGerar.Click
         ' CarregaGrid reads the branch from this shared value, so it has to be set before the
         ' reload.
-        NFE.Geral.CodFilial = ComboBox1.SelectedValue
+        ' Text that matches no branch leaves SelectedValue empty and the branch as it was.
+        If ComboBox1.SelectedValue IsNot Nothing Then NFE.Geral.CodFilial = ComboBox1.SelectedValue
 
         CarregaGrid()
     End Sub
 
     ''' <summary>
-    ''' The six status boxes clear each other on any change, so at most one stays checked. Their
+    ''' A status box being checked clears the other five, so at most one stays checked. Their
     ''' clauses are joined with AND, so two checked boxes would match no row. With none checked,
     ''' every status is listed.
     ''' </summary>
     Private Sub chkRejeitada_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles chkRejeitada.CheckedChanged
+        If Not chkRejeitada.Checked Then Exit Sub
         chkDigitacao.Checked = False
         chkAutorizadoUso.Checked = False
         chkCancelada.Checked = False
@@ -157,6 +161,7 @@ Public Class Form2
     End Sub
 
     Private Sub chkDigitacao_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles chkDigitacao.CheckedChanged
+        If Not chkDigitacao.Checked Then Exit Sub
         chkRejeitada.Checked = False
         chkAutorizadoUso.Checked = False
         chkCancelada.Checked = False
@@ -165,6 +170,7 @@ Public Class Form2
     End Sub
 
     Private Sub chkAutorizadoUso_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles chkAutorizadoUso.CheckedChanged
+        If Not chkAutorizadoUso.Checked Then Exit Sub
         chkDigitacao.Checked = False
         chkRejeitada.Checked = False
         chkCancelada.Checked = False
@@ -173,6 +179,7 @@ Public Class Form2
     End Sub
 
     Private Sub chkInutilizada_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles chkInutilizada.CheckedChanged
+        If Not chkInutilizada.Checked Then Exit Sub
         chkDigitacao.Checked = False
         chkAutorizadoUso.Checked = False
         chkCancelada.Checked = False
@@ -181,6 +188,7 @@ Public Class Form2
     End Sub
 
     Private Sub chkImpresso_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles chkImpresso.CheckedChanged
+        If Not chkImpresso.Checked Then Exit Sub
         chkDigitacao.Checked = False
         chkAutorizadoUso.Checked = False
         chkCancelada.Checked = False
@@ -189,6 +197,7 @@ Public Class Form2
     End Sub
 
     Private Sub chkCancelada_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles chkCancelada.CheckedChanged
+        If Not chkCancelada.Checked Then Exit Sub
         chkDigitacao.Checked = False
         chkAutorizadoUso.Checked = False
         chkRejeitada.Checked = False

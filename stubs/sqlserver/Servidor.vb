@@ -236,8 +236,8 @@ Module Servidor
         Return Executar(pg, CStr(valores(0).Value), parametros)
     End Function
 
-    ' The parameter types that the programs' SqlParameter values give: Integer (INTN of 4 bytes),
-    ' String (NVARCHAR) and Date (DATETIMN of 8 bytes).
+    ' The parameter types that the programs' SqlParameter values give: Integer and Long (INTN of 4
+    ' and 8 bytes), String (NVARCHAR) and Date (DATETIMN of 8 bytes).
     Private Function LerValor(m As Byte(), ByRef p As Integer) As Object
         Dim tipo = m(p) : p += 1
         Select Case tipo
@@ -248,6 +248,7 @@ Module Servidor
                 Dim ini = p
                 p += n
                 If tipo = &H26 AndAlso n = 4 Then Return BitConverter.ToInt32(m, ini)
+                If tipo = &H26 AndAlso n = 8 Then Return BitConverter.ToInt64(m, ini)
                 If tipo = &H6F AndAlso n = 8 Then Return New DateTime(1900, 1, 1).AddDays(BitConverter.ToInt32(m, ini)).AddMilliseconds(Math.Round(BitConverter.ToUInt32(m, ini + 4) * 10 / 3.0))
             Case &HE7
                 p += 7 ' maximum length and collation
