@@ -53,6 +53,7 @@ Public Class Chaves
         Assert.Equal(35, sp.CodigoUF)
         Assert.Equal("https://homologacao.nfe.fazenda.sp.gov.br/cteWEB/services/CteStatusServico.asmx", sp.UrlNfeStatusServico)
         Assert.Null(sp.UrlNfeRecepcaoEvento)
+        Assert.Equal(25, BuscaURL("PB", "").CodigoUF)
         Assert.Equal(0, BuscaURL("XX", "").CodigoUF)
     End Sub
 

@@ -34,12 +34,19 @@ Public Class Exemplo
         Dim chave As String = Autorizar(mdfe, 701)
         Dim protocolo As String = mdfe.SefazNumeroProtocolo
         Assert.Equal(3, Situacao(701))
-        ' The trailer's body type (tpcCodigo 2) keeps its two digits.
-        Assert.Contains("<tpCar>02</tpCar>", IO.File.ReadAllText("C:\Program Files\VALMENO\MDFe\NFe\xmlgerados\MDFe" & chave & ".xml"))
+        ' The trailer's body type (tpcCodigo 2) keeps its two digits, and its RENAVAM is written.
+        Dim gerado As String = IO.File.ReadAllText("C:\Program Files\VALMENO\MDFe\NFe\xmlgerados\MDFe" & chave & ".xml")
+        Assert.Contains("<tpCar>02</tpCar>", gerado)
+        Assert.Contains("<RENAVAM>00987654321</RENAVAM>", gerado)
 
         mdfe.ConsultaSituacao(chave, mdfe.EmitenteUFIBGE, "1", Certificado, 701)
         Assert.Equal("Situação Atual: Autorizado", mdfe.SefazMotivo)
         Assert.Equal(protocolo, mdfe.SefazNumeroProtocolo)
+
+        ' A closing event that the authority refuses (another protocol) leaves it authorized.
+        mdfe.Encerramento(Certificado, 701, "135170000000000", chave)
+        Assert.NotEqual("MDFe Encerrado", mdfe.Rertorno)
+        Assert.Equal(3, Situacao(701))
 
         mdfe.Encerramento(Certificado, 701, protocolo, chave)
         Assert.Equal("", mdfe.MsgErro)
@@ -53,9 +60,26 @@ Public Class Exemplo
     Public Sub ManifestoDeNFeCancelado()
         Dim mdfe As New MDFENFe
         Dim chave As String = Autorizar(mdfe, 702)
-        mdfe.CancelarMDFe(Certificado, 702, mdfe.SefazNumeroProtocolo, chave)
+        Dim protocolo As String = mdfe.SefazNumeroProtocolo
+        ' A cancellation that the authority refuses (another protocol) leaves it authorized.
+        mdfe.CancelarMDFe(Certificado, 702, "135170000000000", chave)
+        Assert.Equal(3, Situacao(702))
+
+        mdfe.CancelarMDFe(Certificado, 702, protocolo, chave)
         Assert.Equal("MDFe Cancelado Evento registrado e vinculado a MDF-e", mdfe.Rertorno)
         Assert.Equal(4, Situacao(702))
+    End Sub
+
+    <Fact>
+    Public Sub ManifestoSemDestinoNaoLevaODoAnterior()
+        Call New Banco.DB().ExecutaComando("INSERT INTO cManifestoNFe (manCodigo, filCodigo, manNumeroMDFE, manEmissao, manDataSaida, manCidadeOrigem, " &
+                                          " manCidadeDestino, veiCodigo, motCodigo, rotCodigo, StatusMDFE) VALUES (704, 1, 704, getdate(), getdate(), 2, NULL, 1, 1, 1, 0)")
+        Dim mdfe As New MDFENFe
+        mdfe.CarregaCampos(703)
+        mdfe.GerarXML(704)
+        Assert.Equal("", mdfe.MsgErro)
+        Assert.Contains("<infMunDescarga><cMunDescarga /><xMunDescarga />", IO.File.ReadAllText("C:\Program Files\VALMENO\MDFe\NFe\xmlgerados\MDFe" & mdfe.MDFeChave & ".xml"))
+        Assert.Equal("", mdfe.MDFeUFCodigoEncerramento)
     End Sub
 
     <Fact>

@@ -132,10 +132,15 @@ Public Class TesteComponentes
         Assert.Equal("Arquivo Validado Com Sucesso!", cte.Retorno)
         Assert.Equal("102", cte.SefazStatus)
         Assert.True(CBool(Linha("SELECT inuAutorizado FROM cInutilizarCTe WHERE inuCodigo = @codigo", 1)(0)))
+        ' The request carries this year.
+        Assert.Contains("<ano>" & Format(Now, "yy") & "</ano>", File.ReadAllText(Local & "\ctev2\xmlgerados\Inut_CteID351122233300018157001000000029000000029.xml"))
 
         ' The form's key fails its check digit, so the event is refused.
         cte.CancelaCTE("SP", "PRODUCAO", "01AF53E2212E8BDA", "ERRRO DE DIGITACAO", "351000406930410", "11222333000181", "35161096690070001705700100006039811000603981", "2016-10-14 10:23:00.710", 1)
         Assert.Equal("Rejeição: Chave de Acesso com dígito verificador inválido", cte.SefazMotivo)
+        ' In homologation the event says so.
+        cte.CancelaCTE("BA", "HOMOLOGACAO", "01AF53E2212E8BDA", "ERRRO DE DIGITACAO", "351000406930410", "11222333000181", "35161096690070001705700100006039811000603981", "2016-10-14 10:23:00.710", 1)
+        Assert.Contains("<tpAmb>2</tpAmb>", File.ReadAllText(Local & "\ctev2\xmlgerados\Canc_Cte35161096690070001705700100006039811000603981.xml"))
     End Sub
 
     <Fact>
@@ -168,6 +173,12 @@ Public Class TesteComponentes
         Dim protocolo As String = mdfe.SefazNumeroProtocolo
         Assert.Equal("Situação Atual: Autorizado", mdfe.SefazMotivo)
 
+        ' A closing event that the authority refuses (another protocol) leaves it authorized.
+        mdfe.Encerramento("4EE02FC400E7DF5C", 3354, "135170000000000", ChaveMDFe)
+        Assert.Equal("222", mdfe.SefazStatus)
+        Assert.NotEqual("MDFe Encerrado", mdfe.Rertorno)
+        Assert.Equal(3, CInt(Linha("SELECT StatusMDFE FROM cManifesto WHERE manCodigo = @codigo", 3354)(0)))
+
         mdfe.Encerramento("4EE02FC400E7DF5C", 3354, protocolo, ChaveMDFe)
         Assert.Equal("MDFe Encerrado", mdfe.Rertorno)
         Assert.Equal("135", mdfe.SefazStatus)
@@ -176,6 +187,31 @@ Public Class TesteComponentes
         ' A closed manifest can no longer be cancelled: the event goes out and is refused.
         mdfe.CancelarMDFe("4EE02FC400E7DF5C", 3354, protocolo, ChaveMDFe)
         Assert.Equal("MDFe Cancelado Rejeição: MDF-e já encerrado", mdfe.Rertorno)
+        Assert.Equal(5, CInt(Linha("SELECT StatusMDFE FROM cManifesto WHERE manCodigo = @codigo", 3354)(0)))
+    End Sub
+
+    <Fact>
+    Public Sub ManifestoCarregaSoOsSeusVeiculosEDestino()
+        Dim db As New Banco.DB
+        ' Trailer 3 belongs to a person (veiTipo 0) with no CNPJ stored.
+        db.ExecutaComando("INSERT INTO cVeiculo (veiCodigo, veiPlaca, vRenavan, veiTara, veiPeso, veiPesoM3, veiTipo, veiRNTRC, tpvCodigo, tprCodigo, " &
+                          " tpcCodigo, cidCodigo, veiProprietario, veiCNPJ, veiCPF, veiIE, cidCodigoprop) VALUES " &
+                          " (3, 'GHI9012', '00555666777', 6000, 20000, 80, 0, '11223344', 1, 0, 2, 2, 'MARIA DA SILVA', NULL, '98765432100', 'ISENTO', 2)")
+        ' 3356 draws trailers 3 and 2; 3357, with no destination, trailer 3 alone.
+        db.ExecutaComando("INSERT INTO cManifesto (manCodigo, filCodigo, manNumeroMDFE, manEmissao, manDataSaida, manCidadeOrigem, manCidadeDestino, " &
+                          " veiCodigo, veiCodigoCarreta, veiCodigoCarreta2, motCodigo, rotCodigo, StatusMDFE) VALUES " &
+                          " (3356, 1, 31, '2017-08-10 08:00', '2017-08-10 09:00', 2, 4, 1, 3, 2, 1, 1, 0), " &
+                          " (3357, 1, 32, '2017-08-10 08:00', '2017-08-10 09:00', 2, NULL, 1, 3, NULL, 1, 1, 0)")
+        Dim mdfe As New MDFE
+        mdfe.GerarXML(3356)
+        Assert.Equal("", mdfe.MsgErro)
+        Assert.Contains("<placa>DEF5678</placa>", File.ReadAllText("C:\Program Files\VALMENO\MDFe\xmlgerados\MDFe" & mdfe.Rertorno & ".xml"))
+
+        mdfe.GerarXML(3357)
+        Assert.Equal("", mdfe.MsgErro)
+        Assert.DoesNotContain("DEF5678", File.ReadAllText("C:\Program Files\VALMENO\MDFe\xmlgerados\MDFe" & mdfe.Rertorno & ".xml"))
+        Assert.Equal("", mdfe.MDFeMunicipioDestino)
+        Assert.Equal("", mdfe.MDFeUFCodigoEncerramento)
     End Sub
 
 End Class

@@ -244,6 +244,7 @@ Module WsUrls
                 ListaUrl.UrlNfeConsultaProtocolo = "https://cte.svrs.rs.gov.br/ws/cteconsulta/CteConsulta.asmx"
                 ListaUrl.UrlNfeStatusServico = "https://cte.svrs.rs.gov.br/ws/ctestatusservico/CteStatusServico.asmx"
                 ListaUrl.UrlNfeRecepcaoEvento = "https://cte.svrs.rs.gov.br/ws/cterecepcaoevento/cterecepcaoevento.asmx"
+                ListaUrl.CodigoUF = 25
             Case "RJ"
                 ListaUrl.UrlNfeRecepcao = "https://cte.svrs.rs.gov.br/ws/cterecepcao/CteRecepcao.asmx"
                 ListaUrl.UrlNfeRetRecepcao = "https://cte.svrs.rs.gov.br/ws/cteretrecepcao/cteRetRecepcao.asmx"

@@ -218,7 +218,7 @@ Public Module funcoesNfe
             Return tamanho_original
 
         Catch ex As Exception
-            Return 0
+            Throw
         End Try
     End Function
 

@@ -924,6 +924,9 @@ Public Class MDFE
         Me.MDFeUFFim = ""
         Me.MDFeCodigoMunicipioCarregamento = ""
         Me.MDFeMunicipioCarregamento = ""
+        Me.MDFeCodigoMunicipioDestino = ""
+        Me.MDFeMunicipioDestino = ""
+        Me.MDFeUFCodigoEncerramento = ""
         ' Slots 0 to 9 must be non-Nothing, because GerarXML calls ToString on each of them. This
         ' loop guarantees that for states the route does not fill.
         For c = 0 To 9
@@ -954,9 +957,9 @@ Public Class MDFE
         For c = 0 To 2
             Me.Ctes(c) = 0
         Next
-        ' Only indices 0 to 2 are reset here. Index 3 keeps whatever the previous load put in it
-        ' unless CarregaCampos overwrites it.
-        For c = 0 To 2
+        ' Every vehicle slot, 0 to 3, is reset, so a trailer of the previous load cannot stay in
+        ' index 3.
+        For c = 0 To 3
             Me.RodoVeiculoCodigo(c) = 0
             Me.RodoVeiculoPlaca(c) = ""
             Me.RodoVeiculoTara(c) = 0
@@ -1029,7 +1032,7 @@ Public Class MDFE
         sql = sql & "v2.tpcCodigo  As v2TipoCarroceria,"
         sql = sql & "Cidadev2.estCodigo As v2UF,"
         sql = sql & "v2.veiProprietario As v2ProprietarioNome,"
-        sql = sql & "v2.veiCNPJ As v2ProprietarioCNPJ,"
+        sql = sql & "isnull(v2.veiCNPJ, 0) As v2ProprietarioCNPJ,"
         sql = sql & "v2.veiIE As v2ProprietarioIE,"
         sql = sql & "CidProp2.estCodigo As v2ProprietarioUF,"
 
@@ -1051,7 +1054,7 @@ Public Class MDFE
         sql = sql & "CidProp3.estCodigo As v3ProprietarioUF,"
 
         sql = sql & "Isnull(m.motNome,'') As motNome, "
-        sql = sql & "m.motCPF "
+        sql = sql & "Isnull(m.motCPF,'') As motCPF "
         sql = sql & " FROM cManifesto "
         sql = sql & " INNER JOIN cFilial ON cManifesto.filCodigo = cFilial.filCodigo  "
         sql = sql & " INNER JOIN cCidade CidadeFilial ON CidadeFilial.cidCodigo = cFilial.cidCodigo "
@@ -1360,9 +1363,9 @@ Public Class MDFE
             _dataHora = Now
             Dim _dhEmi As String
 
-            ' The UTC offset is a fixed literal. It is not derived from the machine's time zone or
-            ' from EmitenteUTC.
-            _dhEmi = Format(_dataHora, "yyyy-MM-dd") & "T" & Format(_dataHora, "HH:mm:ss") & "-02:00"
+            ' The UTC offset is a fixed literal, the national time's -03:00 as in the events. It is
+            ' not derived from the machine's time zone or from EmitenteUTC.
+            _dhEmi = Format(_dataHora, "yyyy-MM-dd") & "T" & Format(_dataHora, "HH:mm:ss") & "-03:00"
             objGravaXML.WriteElementString("dhEmi", _dhEmi)
             objGravaXML.WriteElementString("tpEmis", Me.MDFeTipoEmissao)
             objGravaXML.WriteElementString("procEmi", Me.MDFeProcEmissao)
@@ -1387,7 +1390,7 @@ Public Class MDFE
             _dhini = Me.MDFeDataIniViagem
             Dim _dhiniviagem As String
             ' dhIniViagem uses the same fixed offset as dhEmi.
-            _dhiniviagem = Format(_dhini, "yyyy-MM-dd") & "T" & Format(_dhini, "HH:mm:ss") & "-02:00"
+            _dhiniviagem = Format(_dhini, "yyyy-MM-dd") & "T" & Format(_dhini, "HH:mm:ss") & "-03:00"
             objGravaXML.WriteElementString("dhIniViagem", _dhiniviagem)
             objGravaXML.WriteEndElement()
 
@@ -1400,7 +1403,7 @@ Public Class MDFE
             objGravaXML.WriteStartElement("enderEmit")
             objGravaXML.WriteElementString("xLgr", Me.EmitenteEndereco)
             objGravaXML.WriteElementString("nro", Me.EmitenteNumero)
-            objGravaXML.WriteElementString("xCpl", Me.EmitenteNumero)
+            If Me.EmitenteComplemento <> "" Then objGravaXML.WriteElementString("xCpl", Me.EmitenteComplemento)
             objGravaXML.WriteElementString("xBairro", Me.EmitenteBairro)
             objGravaXML.WriteElementString("cMun", Me.EmitenteCidadeIBGE)
             objGravaXML.WriteElementString("xMun", Me.EmitenteCidade)
@@ -1684,8 +1687,9 @@ Public Class MDFE
             sqlgrava = sqlgrava & " WHERE manCodigo = " & Codigo
             dbc.ExecutaComando(sqlgrava)
         Catch ex As Exception
-            ' The writer is not closed on this path. The method returns normally, and only MsgErro
+            ' The writer is closed on this path too. The method returns normally, and only MsgErro
             ' shows that something failed.
+            objGravaXML.Close()
             Me.MsgErro = ex.Message
             Exit Sub
         End Try
@@ -1862,7 +1866,7 @@ Public Class MDFE
             Dim _dhEvento As String
             _dataHora = Now
 
-            ' This event uses a fixed offset of -03:00, unlike the -02:00 in GerarXML.
+            ' This event uses a fixed offset of -03:00, as GerarXML does.
             _dhEvento = Format(_dataHora, "yyyy-MM-dd") & "T" & Format(_dataHora, "HH:mm:ss") & "-03:00"
             objGravaXML.WriteElementString("dhEvento", _dhEvento)
             objGravaXML.WriteElementString("tpEvento", "110112")
@@ -1875,8 +1879,8 @@ Public Class MDFE
             objGravaXML.WriteElementString("nProt", nProtocolo)
             ' The closing date is today's date on the local clock, written as yyyy-MM-dd.
             objGravaXML.WriteElementString("dtEnc", Year(_dataHora) & "-" & Format(Month(_dataHora), "00") & "-" & Format(Microsoft.VisualBasic.Day(_dataHora), "00"))
-            ' This is the destination state's IBGE code from CarregaCampos. It stays at its
-            ' previous value when the destination city has no state.
+            ' This is the destination state's IBGE code from CarregaCampos. It stays empty, as
+            ' Limpar left it, when the destination city has no state.
             objGravaXML.WriteElementString("cUF", Me.MDFeUFCodigoEncerramento)
             objGravaXML.WriteElementString("cMun", Me.MDFeCodigoMunicipioDestino)
 
@@ -1935,19 +1939,23 @@ Public Class MDFE
                 For Each node As XmlNode In Env
                     If node.Name = "infEvento" Then
                         For Each childnode As XmlNode In node.ChildNodes
-                            ' SefazStatus is only overwritten when cStat is 135. On any other code
-                            ' it keeps its previous shared value, and SefazMotivo carries the
+                            ' SefazStatus takes the answer's cStat, and SefazMotivo carries the
                             ' response text.
-                            If childnode.Name = "cStat" And childnode.InnerText = "135" Then SefazStatus = childnode.InnerText
+                            If childnode.Name = "cStat" Then SefazStatus = childnode.InnerText
                             If childnode.Name = "dhRegEvento" Then SefazDataHoraRecibo = childnode.InnerText
                             If childnode.Name = "nProt" Then SefazNumeroProtocolo = childnode.InnerText
                             If childnode.Name = "xMotivo" Then SefazMotivo = childnode.InnerText
                         Next
                     End If
                 Next
-                Dim dba As New Banco.DB
-                dba.ExecutaComando("UPDATE cManifesto SET StatusMDFE = 5 WHERE manCodigo = " & iCodigo)
-                Me.Rertorno = "MDFe Encerrado"
+                ' Only an event registered (135) closes the manifest; a rejection leaves its reason.
+                If SefazStatus = "135" Then
+                    Dim dba As New Banco.DB
+                    dba.ExecutaComando("UPDATE cManifesto SET StatusMDFE = 5 WHERE manCodigo = " & iCodigo)
+                    Me.Rertorno = "MDFe Encerrado"
+                Else
+                    Me.Rertorno = SefazMotivo
+                End If
             Else
                 MsgErro = Me.Rertorno
             End If
@@ -2056,7 +2064,7 @@ Public Class MDFE
                 For Each node As XmlNode In Env
                     If node.Name = "infEvento" Then
                         For Each childnode As XmlNode In node.ChildNodes
-                            If childnode.Name = "cStat" And childnode.InnerText = "135" Then SefazStatus = childnode.InnerText
+                            If childnode.Name = "cStat" Then SefazStatus = childnode.InnerText
                             If childnode.Name = "dhRegEvento" Then SefazDataHoraRecibo = childnode.InnerText
                             If childnode.Name = "nProt" Then SefazNumeroProtocolo = childnode.InnerText
                             If childnode.Name = "xMotivo" Then SefazMotivo = childnode.InnerText
@@ -2065,7 +2073,11 @@ Public Class MDFE
                 Next
 
                 ' Unlike Encerramento, this method does not update cManifesto.
-                Me.Rertorno = "MDFe Encerrado"
+                If SefazStatus = "135" Then
+                    Me.Rertorno = "MDFe Encerrado"
+                Else
+                    Me.Rertorno = SefazMotivo
+                End If
             Else
                 MsgErro = Me.Rertorno
             End If
@@ -2077,7 +2089,7 @@ Public Class MDFE
     End Sub
     ''' <summary>
     ''' Builds, signs, validates and sends the cancellation event (tpEvento 110111) for ChaveMDF,
-    ''' then sets StatusMDFE to 4.
+    ''' then sets StatusMDFE to 4 when the event is registered.
     ''' </summary>
     Public Sub CancelarMDFe(ByVal nCertificado As String, iCodigo As Integer, ByVal nProtocolo As String, ByVal ChaveMDF As String) Implements iMDFe.CancelarMDFe
         Dim chave As String
@@ -2174,7 +2186,7 @@ Public Class MDFE
                 For Each node As XmlNode In Env
                     If node.Name = "infEvento" Then
                         For Each childnode As XmlNode In node.ChildNodes
-                            If childnode.Name = "cStat" And childnode.InnerText = "135" Then SefazStatus = childnode.InnerText
+                            If childnode.Name = "cStat" Then SefazStatus = childnode.InnerText
                             If childnode.Name = "dhRegEvento" Then SefazDataHoraRecibo = childnode.InnerText
                             If childnode.Name = "nProt" Then SefazNumeroProtocolo = childnode.InnerText
                             If childnode.Name = "xMotivo" Then SefazMotivo = childnode.InnerText
@@ -2183,8 +2195,8 @@ Public Class MDFE
                 Next
                 Dim db As New Banco.DB
                 ' Status 4 matches the value ConsultaSituacao writes for a manifest reported as
-                ' cancelled.
-                db.ExecutaComando("UPDATE cManifesto SET StatusMDFE = 4 WHERE manCodigo = " & iCodigo)
+                ' cancelled; only an event registered (135) sets it.
+                If SefazStatus = "135" Then db.ExecutaComando("UPDATE cManifesto SET StatusMDFE = 4 WHERE manCodigo = " & iCodigo)
                 ' The response reason is appended. It may be a reason left over from an earlier
                 ' call if this response has no xMotivo.
                 Me.Rertorno = "MDFe Cancelado " & SefazMotivo
@@ -2477,7 +2489,7 @@ Public Class MDFE
             End If
 
         Catch ex As Exception
-
+            Me.MsgErro = ex.Message
         End Try
     End Sub
 

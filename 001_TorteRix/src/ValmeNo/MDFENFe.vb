@@ -86,8 +86,7 @@ Namespace ValmeNo
 
             ''' <summary>
             ''' Holds the IBGE code of the destination state, used as cUF in the closing event.
-            ''' Limpar does not reset it, so when the destination city has no state it keeps the
-            ''' previous manifest's value.
+            ''' Limpar resets it, so when the destination city has no state it stays empty.
             ''' </summary>
             Private Shared mvarMDFeUFCodigoEncerramento As String  'local copy
             Public Property MDFeUFCodigoEncerramento() As String Implements iMDFeNFe.MDFeUFCodigoEncerramento
@@ -761,9 +760,8 @@ Namespace ValmeNo
 
 
             ''' <summary>
-            ''' Resets the shared state before a load, but not all of it. MDFeUFCodigoEncerramento,
-            ''' the destination city fields, the key and check digit, the totals and the Sefaz
-            ''' fields keep their last values until overwritten. So do the vehicle type fields and
+            ''' Resets the shared state before a load, but not all of it. The key and check digit,
+            ''' the totals and the Sefaz fields keep their last values until overwritten. So do the vehicle type fields and
             ''' the owner fields other than RNTRC.
             ''' </summary>
             Public Sub Limpar() Implements iMDFeNFe.Limpar
@@ -785,6 +783,9 @@ Namespace ValmeNo
                 MDFeUFFim() = ""
                 MDFeCodigoMunicipioCarregamento() = ""
                 MDFeMunicipioCarregamento() = ""
+                MDFeCodigoMunicipioDestino() = ""
+                MDFeMunicipioDestino() = ""
+                MDFeUFCodigoEncerramento() = ""
 
                 ' Clears slots 0 to 9 only; slot 10 keeps its previous value.
                 For c As Integer = 0 To 9
@@ -935,7 +936,7 @@ Namespace ValmeNo
 
                 'Motorista
                 strSQL = strSQL & "Isnull(m.motNome,'') As motNome,  "
-                strSQL = strSQL & "m.motCPF "
+                strSQL = strSQL & "Isnull(m.motCPF,'') As motCPF "
 
                 'SQL Padrão
                 strSQL = strSQL & " FROM cManifestoNFe "
@@ -1000,7 +1001,7 @@ Namespace ValmeNo
                     End If
 
                     ' The state IBGE code is taken only when the destination state is present.
-                    ' Otherwise MDFeUFCodigoEncerramento keeps the earlier value.
+                    ' Otherwise MDFeUFCodigoEncerramento stays empty, as Limpar set it.
                     If Not IsDBNull(ds.Tables(0).Rows(0)("UFFin")) Then
                         MDFeUFFim = ds.Tables(0).Rows(0)("UFFin")
                         MDFeUFCodigoEncerramento = ds.Tables(0).Rows(0)("EstIBGEFIM")
@@ -1014,8 +1015,7 @@ Namespace ValmeNo
                         MDFeMunicipioCarregamento = ds.Tables(0).Rows(0)("CidadeCarregamento")
                     End If
 
-                    ' The destination fields are not reset by Limpar, so when this test fails they
-                    ' keep the previous manifest's values.
+                    ' When this test fails the destination fields stay empty, as Limpar set them.
                     If ds.Tables(0).Rows(0)("CidadeDestinoIBGE") > 0 Then
                         MDFeCodigoMunicipioDestino = ds.Tables(0).Rows(0)("CidadeDestinoIBGE")
                         MDFeMunicipioDestino = ds.Tables(0).Rows(0)("CidadeDestino")
@@ -1087,10 +1087,10 @@ Namespace ValmeNo
 
                     ' Veículo 2
                     If ds.Tables(0).Rows(0)("v2Codigo") > 0 Then
-                        ' The trailer blocks do not read RENAVAM. Slots 2 and 3 keep the empty
-                        ' string Limpar set, and GerarXML writes an empty RENAVAM for them.
+                        ' A trailer without a stored RENAVAM gets an empty one.
                         mvarRodoVeiculoCodigo(2) = ds.Tables(0).Rows(0)("v2Codigo")
                         mvarRodoVeiculoPlaca(2) = ds.Tables(0).Rows(0)("v2Placa")
+                        mvarRodoVeiculoRenavam(2) = ds.Tables(0).Rows(0)("v2RENAVAM").ToString
                         mvarRodoVeiculoTara(2) = ds.Tables(0).Rows(0)("v2Tara")
                         mvarRodoVeiculoCapacidadeKG(2) = ds.Tables(0).Rows(0)("v2Peso")
                         mvarRodoVeiculoCapacidadeM3(2) = ds.Tables(0).Rows(0)("v2PesoM3")
@@ -1117,6 +1117,7 @@ Namespace ValmeNo
                     If ds.Tables(0).Rows(0)("v3Codigo") > 0 Then
                         mvarRodoVeiculoCodigo(3) = ds.Tables(0).Rows(0)("v3Codigo")
                         mvarRodoVeiculoPlaca(3) = ds.Tables(0).Rows(0)("v3Placa")
+                        mvarRodoVeiculoRenavam(3) = ds.Tables(0).Rows(0)("v3RENAVAM").ToString
                         mvarRodoVeiculoTara(3) = ds.Tables(0).Rows(0)("v3Tara")
                         mvarRodoVeiculoCapacidadeKG(3) = ds.Tables(0).Rows(0)("v3Peso")
                         mvarRodoVeiculoCapacidadeM3(3) = ds.Tables(0).Rows(0)("v3PesoM3")
@@ -1142,8 +1143,8 @@ Namespace ValmeNo
 
                     'Condutores 
                     RodoVeiculoMotorista = ds.Tables(0).Rows(0)("motNome")
-                    ' The query wraps the driver name in Isnull but not the CPF. A manifest
-                    ' without a driver throws here.
+                    ' The query wraps the driver name and CPF in Isnull, so a manifest without a
+                    ' driver gets empty ones.
                     RodoVeiculoMotoristaCPF = ds.Tables(0).Rows(0)("motCPF")
 
                 Else
@@ -1585,6 +1586,7 @@ Namespace ValmeNo
 
 
                 Catch ex As Exception
+                    writer.Close()
                     MsgErro = ex.Message
                 End Try
 
@@ -1758,7 +1760,7 @@ Namespace ValmeNo
 
             ''' <summary>
             ''' Builds, signs, validates and sends the closing event (tpEvento 110112) for an
-            ''' authorized manifest, then sets StatusMDFE to 5. The protocol and key come in as
+            ''' authorized manifest, then sets StatusMDFE to 5 when the event is registered. The protocol and key come in as
             ''' arguments. CarregaCampos supplies the emitter and the closing state and city.
             ''' </summary>
             Public Sub Encerramento(ByVal nCertificado As String, ByVal iCodigo As Integer, ByVal nProtocolo As String, ByVal ChaveMDF As String) Implements iMDFeNFe.Encerramento
@@ -1889,9 +1891,8 @@ Namespace ValmeNo
                         For Each xmlretorno As System.Xml.XmlNode In result
                             If xmlretorno.Name = "infEvento" Then
                                 For Each xmlretorno2 As System.Xml.XmlNode In xmlretorno.ChildNodes
-                                    ' cStat is stored only when it equals 135; any other code
-                                    ' leaves SefazStatus as it was before the call.
-                                    If xmlretorno2.Name = "cStat" And xmlretorno2.InnerText = "135" Then
+                                    ' cStat is stored whatever its code.
+                                    If xmlretorno2.Name = "cStat" Then
                                         SefazStatus = xmlretorno2.InnerText
                                     End If
                                     If xmlretorno2.Name = "dhRegEvento" Then
@@ -1909,10 +1910,16 @@ Namespace ValmeNo
                         Next
 
 
-                        Dim db As New Banco.DB
+                        ' Only an event registered (135) closes the manifest; a rejection leaves
+                        ' its reason.
+                        If SefazStatus = "135" Then
+                            Dim db As New Banco.DB
 
-                        db.ExecutaComando("UPDATE cManifestoNfe SET StatusMDFE = 5 WHERE manCodigo = " & iCodigo)
-                        Rertorno = "MDFe Encerrado"
+                            db.ExecutaComando("UPDATE cManifestoNfe SET StatusMDFE = 5 WHERE manCodigo = " & iCodigo)
+                            Rertorno = "MDFe Encerrado"
+                        Else
+                            Rertorno = SefazMotivo
+                        End If
                     Else
                         MsgErro = Rertorno
                     End If
@@ -2036,9 +2043,9 @@ Namespace ValmeNo
                         For Each xmlretorno As System.Xml.XmlNode In result
                             If xmlretorno.Name = "infEvento" Then
                                 For Each xmlretorno2 As System.Xml.XmlNode In xmlretorno.ChildNodes
-                                    ' As in Encerramento, only cStat 135 is kept. SefazMotivo then
-                                    ' carries the service's text into Rertorno.
-                                    If xmlretorno2.Name = "cStat" And xmlretorno2.InnerText = "135" Then
+                                    ' As in Encerramento, cStat is stored whatever its code.
+                                    ' SefazMotivo carries the service's text into Rertorno.
+                                    If xmlretorno2.Name = "cStat" Then
                                         SefazStatus = xmlretorno2.InnerText
                                     End If
                                     If xmlretorno2.Name = "dhRegEvento" Then
@@ -2057,7 +2064,7 @@ Namespace ValmeNo
 
                         Dim db As New Banco.DB
 
-                        db.ExecutaComando("UPDATE cManifestoNFe SET StatusMDFE = 4 WHERE manCodigo = " & iCodigo)
+                        If SefazStatus = "135" Then db.ExecutaComando("UPDATE cManifestoNFe SET StatusMDFE = 4 WHERE manCodigo = " & iCodigo)
                         Rertorno = "MDFe Cancelado " & SefazMotivo
                     Else
                         MsgErro = Rertorno

@@ -3715,7 +3715,7 @@ Public Class TorteRix
         XmlInu = XmlInu & "<tpAmb>" & Ambiente & "</tpAmb>"
         XmlInu = XmlInu & "<xServ>INUTILIZAR</xServ>"
         XmlInu = XmlInu & "<cUF>" & cUF & "</cUF>"
-        XmlInu = XmlInu & "<ano>19</ano>"
+        XmlInu = XmlInu & "<ano>" & Format(Now, "yy") & "</ano>"
         XmlInu = XmlInu & "<CNPJ>" & cNPJ & "</CNPJ>"
         XmlInu = XmlInu & "<mod>57</mod>"
         XmlInu = XmlInu & "<serie>1</serie>"
@@ -3951,7 +3951,8 @@ Public Class TorteRix
         ' The trailing "01" has to agree with nSeqEvento 1 below.
         XmlCanc = XmlCanc & "<infEvento Id=" & Chr(34) & "ID110111" & Chave & "01" & Chr(34) & ">"
         XmlCanc = XmlCanc & "<cOrgao>" & cUF & "</cOrgao>"
-        XmlCanc = XmlCanc & "<tpAmb>1</tpAmb>"
+        ' tpAmb follows Ambiente as BuscaURL reads it: only PRODUCAO is production.
+        XmlCanc = XmlCanc & "<tpAmb>" & IIf(Ambiente.ToUpper = "PRODUCAO", "1", "2") & "</tpAmb>"
         XmlCanc = XmlCanc & "<CNPJ>" & CNPJFilial & "</CNPJ>"
         XmlCanc = XmlCanc & "<chCTe>" & Chave & "</chCTe>"
         ' DataHoraCancel is inserted exactly as given, so it must already be in dhEvento form with
