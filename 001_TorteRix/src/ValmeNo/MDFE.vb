@@ -2001,7 +2001,7 @@ Public Class MDFE
             Dim _dhEvento As String
             _dataHora = Now
 
-            _dhEvento = Format(_dataHora, "yyyy-MM-dd") & "T" & Format(_dataHora, "HH:mm:ss") & "-02:00"
+            _dhEvento = Format(_dataHora, "yyyy-MM-dd") & "T" & Format(_dataHora, "HH:mm:ss") & "-03:00"
             objGravaXML.WriteElementString("dhEvento", _dhEvento)
             objGravaXML.WriteElementString("tpEvento", "110112")
             objGravaXML.WriteElementString("nSeqEvento", "01")

@@ -1277,9 +1277,10 @@ Namespace ValmeNo
                     writer.WriteElementString("modal", MDFeModal)
 
                     ' dhEmi takes the current clock, while the key's year and month come from
-                    ' manEmissao loaded by CarregaCampos.
+                    ' manEmissao loaded by CarregaCampos. The offset is the national time's -03:00,
+                    ' as in the events.
                     Dim dataEmissao As System.DateTime = Now
-                    Dim horaEmissao As String = Format(dataEmissao, "yyyy-MM-dd") & "T" & Format(dataEmissao, "HH:mm:ss") & "-02:00"
+                    Dim horaEmissao As String = Format(dataEmissao, "yyyy-MM-dd") & "T" & Format(dataEmissao, "HH:mm:ss") & "-03:00"
 
                     writer.WriteElementString("dhEmi", horaEmissao)
 
@@ -1320,7 +1321,7 @@ Namespace ValmeNo
                     writer.WriteStartElement("enderEmit")
                     writer.WriteElementString("xLgr", EmitenteEndereco)
                     writer.WriteElementString("nro", EmitenteNumero)
-                    writer.WriteElementString("xCpl", EmitenteNumero) ' correto é emitenteComplemento, mas pode dar problema
+                    If EmitenteComplemento <> "" Then writer.WriteElementString("xCpl", EmitenteComplemento)
                     writer.WriteElementString("xBairro", EmitenteBairro)
                     writer.WriteElementString("cMun", EmitenteCidadeIBGE)
                     writer.WriteElementString("xMun", EmitenteCidade)
