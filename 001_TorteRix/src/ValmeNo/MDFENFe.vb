@@ -761,8 +761,8 @@ Namespace ValmeNo
 
             ''' <summary>
             ''' Resets the shared state before a load, but not all of it. The key and check digit,
-            ''' the totals and the Sefaz fields keep their last values until overwritten. So do the vehicle type fields and
-            ''' the owner fields other than RNTRC.
+            ''' the totals and the Sefaz fields keep their last values until overwritten. So do the
+            ''' vehicle type fields and the owner fields other than RNTRC.
             ''' </summary>
             Public Sub Limpar() Implements iMDFeNFe.Limpar
                 mvarMDFeAmbiente = 1
@@ -1761,8 +1761,9 @@ Namespace ValmeNo
 
             ''' <summary>
             ''' Builds, signs, validates and sends the closing event (tpEvento 110112) for an
-            ''' authorized manifest, then sets StatusMDFE to 5 when the event is registered. The protocol and key come in as
-            ''' arguments. CarregaCampos supplies the emitter and the closing state and city.
+            ''' authorized manifest, then sets StatusMDFE to 5 when the event is registered. The
+            ''' protocol and key come in as arguments. CarregaCampos supplies the emitter and the
+            ''' closing state and city.
             ''' </summary>
             Public Sub Encerramento(ByVal nCertificado As String, ByVal iCodigo As Integer, ByVal nProtocolo As String, ByVal ChaveMDF As String) Implements iMDFeNFe.Encerramento
 
