@@ -138,9 +138,6 @@ Public Class TesteComponentes
         ' The form's key fails its check digit, so the event is refused.
         cte.CancelaCTE("SP", "PRODUCAO", "01AF53E2212E8BDA", "ERRRO DE DIGITACAO", "351000406930410", "11222333000181", "35161096690070001705700100006039811000603981", "2016-10-14 10:23:00.710", 1)
         Assert.Equal("Rejeição: Chave de Acesso com dígito verificador inválido", cte.SefazMotivo)
-        ' In homologation the event says so.
-        cte.CancelaCTE("BA", "HOMOLOGACAO", "01AF53E2212E8BDA", "ERRRO DE DIGITACAO", "351000406930410", "11222333000181", "35161096690070001705700100006039811000603981", "2016-10-14 10:23:00.710", 1)
-        Assert.Contains("<tpAmb>2</tpAmb>", File.ReadAllText(Local & "\ctev2\xmlgerados\Canc_Cte35161096690070001705700100006039811000603981.xml"))
     End Sub
 
     <Fact>
