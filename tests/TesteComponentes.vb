@@ -56,6 +56,11 @@ Public Class TesteComponentes
         Return cte
     End Function
 
+    ' StatusMDFE of the manifest of CT-e.
+    Private Shared Function Situacao(ByVal codigo As Integer) As Integer
+        Return Linha("SELECT StatusMDFE FROM cManifesto WHERE manCodigo = @codigo", codigo)(0)
+    End Function
+
     <Fact>
     Public Sub GeraXMLsGravaOCTeNoArquivoENoBanco()
         Dim arquivo As String = GerarCTe()
@@ -164,7 +169,7 @@ Public Class TesteComponentes
         mdfe.EnviaLote(arquivo, "35", "4EE02FC400E7DF5C", 3354)
         Assert.Equal("103", mdfe.SefazStatus)
         mdfe.ConsultarLote("35", "1", "4EE02FC400E7DF5C", 1, 0, 3354)
-        Assert.Equal(3, CInt(Linha("SELECT StatusMDFE FROM cManifesto WHERE manCodigo = @codigo", 3354)(0)))
+        Assert.Equal(3, Situacao(3354))
 
         mdfe.ConsultaSituacao(ChaveMDFe, "35", "1", "4EE02FC400E7DF5C", 3354)
         Dim protocolo As String = mdfe.SefazNumeroProtocolo
@@ -174,17 +179,17 @@ Public Class TesteComponentes
         mdfe.Encerramento("4EE02FC400E7DF5C", 3354, "135170000000000", ChaveMDFe)
         Assert.Equal("222", mdfe.SefazStatus)
         Assert.NotEqual("MDFe Encerrado", mdfe.Rertorno)
-        Assert.Equal(3, CInt(Linha("SELECT StatusMDFE FROM cManifesto WHERE manCodigo = @codigo", 3354)(0)))
+        Assert.Equal(3, Situacao(3354))
 
         mdfe.Encerramento("4EE02FC400E7DF5C", 3354, protocolo, ChaveMDFe)
         Assert.Equal("MDFe Encerrado", mdfe.Rertorno)
         Assert.Equal("135", mdfe.SefazStatus)
-        Assert.Equal(5, CInt(Linha("SELECT StatusMDFE FROM cManifesto WHERE manCodigo = @codigo", 3354)(0)))
+        Assert.Equal(5, Situacao(3354))
 
         ' A closed manifest can no longer be cancelled: the event goes out and is refused.
         mdfe.CancelarMDFe("4EE02FC400E7DF5C", 3354, protocolo, ChaveMDFe)
         Assert.Equal("MDFe Cancelado Rejeição: MDF-e já encerrado", mdfe.Rertorno)
-        Assert.Equal(5, CInt(Linha("SELECT StatusMDFE FROM cManifesto WHERE manCodigo = @codigo", 3354)(0)))
+        Assert.Equal(5, Situacao(3354))
     End Sub
 
     <Fact>
