@@ -11,12 +11,12 @@ Public Class Exemplo
     ' GerarXML, Assinar, ValidarMDFe, EnviaLote and ConsultarLote, as the example calls them.
     Private Function Autorizar(ByVal mdfe As MDFENFe, ByVal codigo As Integer) As String
         mdfe.GerarXML(codigo)
-        Assert.Equal(mdfe.MDFeChave, mdfe.Rertorno)
+        Assert.Equal(mdfe.MDFeChave, mdfe.Retorno)
         Dim arquivo As String = "C:\Program Files\VALMENO\MDFe\NFe\xmlgerados\MDFe" & mdfe.MDFeChave & ".xml"
         mdfe.Assinar(arquivo, Certificado, "infMDFe", codigo)
         arquivo = Replace(arquivo, ".xml", "_Assinado.xml")
         mdfe.ValidarMDFe(arquivo, "C:\Program Files\Valmeno\MDFe\Schemas\mdfe_v3.00.xsd")
-        Assert.Equal("Arquivo Validado Com Sucesso!", mdfe.Rertorno)
+        Assert.Equal("Arquivo Validado Com Sucesso!", mdfe.Retorno)
         mdfe.EnviaLote(arquivo, mdfe.EmitenteUFIBGE, Certificado, codigo)
         Assert.Equal("103", mdfe.SefazStatus)
         mdfe.ConsultarLote(mdfe.EmitenteUFIBGE, "1", Certificado, 1, 0, codigo)
@@ -45,7 +45,7 @@ Public Class Exemplo
 
         ' A closing event that the authority refuses (another protocol) leaves it authorized.
         mdfe.Encerramento(Certificado, 701, "135170000000000", chave)
-        Assert.NotEqual("MDFe Encerrado", mdfe.Rertorno)
+        Assert.NotEqual("MDFe Encerrado", mdfe.Retorno)
         Assert.Equal(3, Situacao(701))
 
         mdfe.Encerramento(Certificado, 701, protocolo, chave)
@@ -66,7 +66,7 @@ Public Class Exemplo
         Assert.Equal(3, Situacao(702))
 
         mdfe.CancelarMDFe(Certificado, 702, protocolo, chave)
-        Assert.Equal("MDFe Cancelado Evento registrado e vinculado a MDF-e", mdfe.Rertorno)
+        Assert.Equal("MDFe Cancelado Evento registrado e vinculado a MDF-e", mdfe.Retorno)
         Assert.Equal(4, Situacao(702))
     End Sub
 
@@ -91,7 +91,7 @@ Public Class Exemplo
         encerra.Encerramento2(Certificado, mdfe.EmitenteCNPJ, mdfe.MDFeUFCodigoEncerramento, mdfe.EmitenteUFIBGE,
                               mdfe.MDFeCodigoMunicipioDestino, mdfe.SefazNumeroProtocolo, chave)
         Assert.Equal("", encerra.MsgErro)
-        Assert.Equal("MDFe Encerrado", encerra.Rertorno)
+        Assert.Equal("MDFe Encerrado", encerra.Retorno)
         Assert.Equal("135", encerra.SefazStatus)
         Assert.Equal("Evento registrado e vinculado a MDF-e", encerra.SefazMotivo)
     End Sub

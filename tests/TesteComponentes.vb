@@ -150,7 +150,7 @@ Public Class TesteComponentes
         Dim mdfe As New MDFE
         mdfe.GerarXML(3354)
         Assert.Equal("", mdfe.MsgErro)
-        Assert.Equal(ChaveMDFe, mdfe.Rertorno)
+        Assert.Equal(ChaveMDFe, mdfe.Retorno)
         Assert.Equal(ChaveMDFe, Linha("SELECT chaveMDFe FROM cManifesto WHERE manCodigo = @codigo", 3354)(0).ToString)
 
         Dim arquivo As String = "C:\Program Files\VALMENO\MDFe\xmlgerados\MDFe" & ChaveMDFe & ".xml"
@@ -158,13 +158,13 @@ Public Class TesteComponentes
         Assert.Contains("<tpCar>02</tpCar>", File.ReadAllText(arquivo))
         Dim assina As New MDFENFe
         assina.Assinar(arquivo, "4EE02FC400E7DF5C", "infMDFe", 3354)
-        Assert.Equal("MDFe Assinado", assina.Rertorno)
+        Assert.Equal("MDFe Assinado", assina.Retorno)
         arquivo = Replace(arquivo, ".xml", "_Assinado.xml")
         mdfe.ValidarMDFe(arquivo, Local & "\MDFe\Schemas\mdfe_v3.00.xsd")
-        Assert.Equal("Arquivo Validado Com Sucesso!", mdfe.Rertorno)
+        Assert.Equal("Arquivo Validado Com Sucesso!", mdfe.Retorno)
         ' The event schema does not take a manifest.
         mdfe.ValidarMDFe(arquivo, Local & "\MDFe\Schemas\eventoMDFe_v3.00.xsd")
-        Assert.StartsWith("Resultado da validação", mdfe.Rertorno)
+        Assert.StartsWith("Resultado da validação", mdfe.Retorno)
 
         mdfe.EnviaLote(arquivo, "35", "4EE02FC400E7DF5C", 3354)
         Assert.Equal("103", mdfe.SefazStatus)
@@ -178,17 +178,17 @@ Public Class TesteComponentes
         ' A closing event that the authority refuses (another protocol) leaves it authorized.
         mdfe.Encerramento("4EE02FC400E7DF5C", 3354, "135170000000000", ChaveMDFe)
         Assert.Equal("222", mdfe.SefazStatus)
-        Assert.NotEqual("MDFe Encerrado", mdfe.Rertorno)
+        Assert.NotEqual("MDFe Encerrado", mdfe.Retorno)
         Assert.Equal(3, Situacao(3354))
 
         mdfe.Encerramento("4EE02FC400E7DF5C", 3354, protocolo, ChaveMDFe)
-        Assert.Equal("MDFe Encerrado", mdfe.Rertorno)
+        Assert.Equal("MDFe Encerrado", mdfe.Retorno)
         Assert.Equal("135", mdfe.SefazStatus)
         Assert.Equal(5, Situacao(3354))
 
         ' A closed manifest can no longer be cancelled: the event goes out and is refused.
         mdfe.CancelarMDFe("4EE02FC400E7DF5C", 3354, protocolo, ChaveMDFe)
-        Assert.Equal("MDFe Cancelado Rejeição: MDF-e já encerrado", mdfe.Rertorno)
+        Assert.Equal("MDFe Cancelado Rejeição: MDF-e já encerrado", mdfe.Retorno)
         Assert.Equal(5, Situacao(3354))
     End Sub
 
@@ -207,11 +207,11 @@ Public Class TesteComponentes
         Dim mdfe As New MDFE
         mdfe.GerarXML(3356)
         Assert.Equal("", mdfe.MsgErro)
-        Assert.Contains("<placa>DEF5678</placa>", File.ReadAllText("C:\Program Files\VALMENO\MDFe\xmlgerados\MDFe" & mdfe.Rertorno & ".xml"))
+        Assert.Contains("<placa>DEF5678</placa>", File.ReadAllText("C:\Program Files\VALMENO\MDFe\xmlgerados\MDFe" & mdfe.Retorno & ".xml"))
 
         mdfe.GerarXML(3357)
         Assert.Equal("", mdfe.MsgErro)
-        Assert.DoesNotContain("DEF5678", File.ReadAllText("C:\Program Files\VALMENO\MDFe\xmlgerados\MDFe" & mdfe.Rertorno & ".xml"))
+        Assert.DoesNotContain("DEF5678", File.ReadAllText("C:\Program Files\VALMENO\MDFe\xmlgerados\MDFe" & mdfe.Retorno & ".xml"))
         Assert.Equal("", mdfe.MDFeMunicipioDestino)
         Assert.Equal("", mdfe.MDFeUFCodigoEncerramento)
     End Sub

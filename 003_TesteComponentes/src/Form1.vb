@@ -357,7 +357,7 @@ Public Class Form1
 
         With MDFe
         .ValidarMDFe(txtArquivo.Text, localizacao & "\MDFe\Schemas\mdfe_v3.00.xsd")
-            txtResultado.Text = .Rertorno
+            txtResultado.Text = .Retorno
         End With
 
     End Sub
@@ -387,7 +387,7 @@ Public Class Form1
         ' Protocol and key come from the text boxes. btnConsMDFe writes txtProtocolo, so running
         ' Consulta first fills in the protocol used here.
         mdfe.Encerramento(txtCertificado.Text, txtManCodigo.Text, txtProtocolo.Text, txtChaveMDFe.Text)
-        txtResultado.Text = mdfe.Rertorno & " Protocolo: " & mdfe.SefazNumeroProtocolo
+        txtResultado.Text = mdfe.Retorno & " Protocolo: " & mdfe.SefazNumeroProtocolo
     End Sub
 
     Private Sub Button5_Click(sender As System.Object, e As System.EventArgs) Handles Button5.Click
@@ -395,13 +395,13 @@ Public Class Form1
 
         ' Reads the same protocol and key boxes as Encerrar.
         mdfe.CancelarMDFE(txtCertificado.Text, txtManCodigo.Text, txtProtocolo.Text, txtChaveMDFe.Text)
-        txtResultado.Text = mdfe.Rertorno & " Protocolo: " & mdfe.SefazNumeroProtocolo
+        txtResultado.Text = mdfe.Retorno & " Protocolo: " & mdfe.SefazNumeroProtocolo
     End Sub
 
     Private Sub btnConsMDFe_Click(sender As System.Object, e As System.EventArgs) Handles btnConsMDFe.Click
         Dim mdfe As New TorteRix.ValmeNo.MDFE
         mdfe.ConsultaSituacao(txtChaveMDFe.Text, "35", "1", txtCertificado.Text, txtManCodigo.Text)
-        txtResultado.Text = mdfe.Rertorno & " Protocolo: " & mdfe.SefazNumeroProtocolo
+        txtResultado.Text = mdfe.Retorno & " Protocolo: " & mdfe.SefazNumeroProtocolo
         txtProtocolo.Text = mdfe.SefazNumeroProtocolo
     End Sub
 

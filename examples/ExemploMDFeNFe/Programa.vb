@@ -2,7 +2,7 @@
 ''' Example of the library's MDF-e of NF-e (ValmeNo.MDFENFe): a sample manifest from generation to
 ''' authorization, its situation and its closing; a second one authorized and cancelled; then a
 ''' manifest of CT-e (ValmeNo.MDFE) authorized and closed by codes with Encerramento2. After each
-''' call it prints what the call left in Rertorno, MsgErro and the Sefaz properties.
+''' call it prints what the call left in Retorno, MsgErro and the Sefaz properties.
 ''' Runs in the folder laid out by run.sh (schemas under their Windows names), with the stand-ins.
 ''' </summary>
 Module Programa
@@ -61,7 +61,7 @@ Module Programa
     End Function
 
     ''' <summary>
-    ''' Runs one call and prints what it left in Rertorno, MsgErro and the Sefaz properties.
+    ''' Runs one call and prints what it left in Retorno, MsgErro and the Sefaz properties.
     ''' </summary>
     Sub Passo(doc As Object, nome As String, chamada As Action)
         Try
@@ -69,7 +69,7 @@ Module Programa
         Catch ex As Exception
             Console.WriteLine(nome & ": exceção " & ex.Message)
         End Try
-        Console.WriteLine(nome & ": Rertorno=[" & doc.Rertorno & "] MsgErro=[" & doc.MsgErro & "] SefazStatus=[" & doc.SefazStatus &
+        Console.WriteLine(nome & ": Retorno=[" & doc.Retorno & "] MsgErro=[" & doc.MsgErro & "] SefazStatus=[" & doc.SefazStatus &
                           "] SefazMotivo=[" & doc.SefazMotivo & "] SefazNumeroRecibo=[" & doc.SefazNumeroRecibo &
                           "] SefazNumeroProtocolo=[" & doc.SefazNumeroProtocolo & "] SefazDataHoraRecibo=[" & doc.SefazDataHoraRecibo & "]")
     End Sub

@@ -108,9 +108,9 @@ Public Class MDFE
     Private Shared mvarRodoVeiculoProprietarioCNPJ(3) As String
 
 
-    Public Property Rertorno() As String Implements iMDFe.Rertorno
+    Public Property Retorno() As String Implements iMDFe.Retorno
         Get
-            Rertorno = mvarRetorno
+            Retorno = mvarRetorno
         End Get
 
         Set(ByVal value As String)
@@ -909,7 +909,7 @@ Public Class MDFE
         ' The MDFeAmbiente = 0 assignment below overwrites this. Limpar therefore leaves the
         ' environment at 0 until CarregaCampos sets it to 1.
         mvarMDFeAmbiente = 1
-        Me.Rertorno = ""
+        Me.Retorno = ""
         Me.MDFeNumero = 0
         Me.MDFeSerie = 1
         Me.MDFeModelo = ""
@@ -976,7 +976,7 @@ Public Class MDFE
     ''' <summary>
     ''' Loads one manifest, its issuing branch, up to three vehicles, the driver, the CT-e keys, the
     ''' cargo totals and the route states into the shared fields. If no manifest row matches, the
-    ''' fields keep the Limpar defaults, Rertorno carries a message, and the later queries still
+    ''' fields keep the Limpar defaults, Retorno carries a message, and the later queries still
     ''' run.
     ''' </summary>
     Public Sub CarregaCampos(ByVal CodigoManifesto As Integer)
@@ -986,7 +986,7 @@ Public Class MDFE
         Dim sql As String
         Dim da As SqlClient.SqlDataAdapter
         ' Clearing must come before any assignment, because the Else branch below only sets
-        ' Rertorno and leaves every other field as Limpar set it.
+        ' Retorno and leaves every other field as Limpar set it.
         Me.Limpar()
 
         sql = ""
@@ -1233,9 +1233,9 @@ Public Class MDFE
             Me.RodoVeiculoMotorista = ds.Tables(0).Rows(0).Item("motNome")
             Me.RodoVeiculoMotoristaCPF = ds.Tables(0).Rows(0).Item("motCPF")
         Else
-            ' GerarXML clears Rertorno right after calling this method, so the message only
+            ' GerarXML clears Retorno right after calling this method, so the message only
             ' survives for callers that call CarregaCampos directly.
-            Me.Rertorno = "Não Foi Possivel Localizar Todos os Dados do Manifesto."
+            Me.Retorno = "Não Foi Possivel Localizar Todos os Dados do Manifesto."
         End If
 
         ' Clear removes the rows but keeps Tables(0) and its columns. The next Fill writes into
@@ -1327,7 +1327,7 @@ Public Class MDFE
         Try
             Me.MDFeChave = chave
             ' This discards the not-found message CarregaCampos may have set.
-            Me.Rertorno = ""
+            Me.Retorno = ""
             objGravaXML.WriteStartDocument()
 
             ' Elements are written in the sequence the schema expects. Reordering any
@@ -1670,7 +1670,7 @@ Public Class MDFE
             objGravaXML.Close()
 
             Me.MsgErro = String.Empty
-            Me.Rertorno = Me.MDFeChave
+            Me.Retorno = Me.MDFeChave
             Dim objmdfe As New Xml.XmlDocument
             ' The file is read back, so the database gets exactly what was written to disk.
             objmdfe.Load(endArquivoAssinado & "\MDFe" & chave & ".xml")
@@ -1750,19 +1750,19 @@ Public Class MDFE
     End Function
 
     ''' <summary>
-    ''' Selects the certificate by NumeroCertificado and signs the element named by sTag. Rertorno
+    ''' Selects the certificate by NumeroCertificado and signs the element named by sTag. Retorno
     ''' receives whatever CertificadoDigital.AssinarMDFe returns.
     ''' </summary>
     Public Sub Assinar(ByVal Arquivo As String, ByVal NumeroCertificado As String, ByVal sTag As String, ByVal iCodigoMDFe As Integer) Implements iMDFe.Assinar
         Dim cert As X509Certificate2
         cert = CertificadoDigital.SelecionarCertificado(NumeroCertificado)
-        Me.Rertorno = CertificadoDigital.AssinarMDFe(Arquivo, cert, sTag, iCodigoMDFe)
+        Me.Retorno = CertificadoDigital.AssinarMDFe(Arquivo, cert, sTag, iCodigoMDFe)
     End Sub
 
 
     ''' <summary>
     ''' Validates arquivo against one XSD in the MDF-e namespace. The outcome is reported only
-    ''' through Rertorno, and callers compare it with the exact success text below.
+    ''' through Retorno, and callers compare it with the exact success text below.
     ''' </summary>
     Public Sub ValidarMDFe(ByVal arquivo As String, ByVal SchemaNf As String) Implements iMDFe.ValidarMDFe
         Dim objCte As XmlDocument = New XmlDocument
@@ -1806,16 +1806,16 @@ Public Class MDFE
                 ' Each handler call overwrites ValidaXML.Erro, so only the last validation message
                 ' is shown.
                 If ValidaXML.Erro <> "" Then
-                    Me.Rertorno = "Resultado da validação " & ControlChars.CrLf & ControlChars.CrLf
-                    Me.Rertorno = Me.Rertorno & ValidaXML.Erro
-                    Me.Rertorno = Me.Rertorno & ControlChars.CrLf & "...Fim da validação"
+                    Me.Retorno = "Resultado da validação " & ControlChars.CrLf & ControlChars.CrLf
+                    Me.Retorno = Me.Retorno & ValidaXML.Erro
+                    Me.Retorno = Me.Retorno & ControlChars.CrLf & "...Fim da validação"
                 Else
-                    ' Encerramento, Encerramento2 and CancelarMDFe compare Rertorno with this
+                    ' Encerramento, Encerramento2 and CancelarMDFe compare Retorno with this
                     ' exact text, so changing it stops them from transmitting.
-                    Me.Rertorno = "Arquivo Validado Com Sucesso!"
+                    Me.Retorno = "Arquivo Validado Com Sucesso!"
                 End If
             Else
-                Me.Rertorno = "Documento XML inválido ou arquivo do Schema não foi encontrado."
+                Me.Retorno = "Documento XML inválido ou arquivo do Schema não foi encontrado."
             End If
         End If
 
@@ -1852,7 +1852,7 @@ Public Class MDFE
         ' The writer is created before the Try, so a failure to open the file reaches the caller.
         Dim objGravaXML As New Xml.XmlTextWriter(chave, Nothing)
         Try
-            Me.Rertorno = ""
+            Me.Retorno = ""
             objGravaXML.WriteStartDocument()
             objGravaXML.WriteStartElement("eventoMDFe", "http://www.portalfiscal.inf.br/mdfe")
             objGravaXML.WriteAttributeString("versao", "3.00")
@@ -1894,7 +1894,7 @@ Public Class MDFE
             Me.MsgErro = String.Empty
             ' ValidarMDFe overwrites this before the check below, so the value only lasts until
             ' validation.
-            Me.Rertorno = "MDFe Encerrado"
+            Me.Retorno = "MDFe Encerrado"
 
             ' The code then expects the signer to have written the signed copy as
             ' enc<key>_Assinado.xml in the same folder.
@@ -1916,11 +1916,11 @@ Public Class MDFE
             Dim root As XmlNode
             root = doc.DocumentElement
 
-            ' Validation must be the last thing to set Rertorno before the comparison below.
+            ' Validation must be the last thing to set Retorno before the comparison below.
             Me.ValidarMDFe(chave, rodovia & "\MDFe\Schemas\eventoMDFe_v3.00.xsd")
 
             ' Only a file that passed the schema is sent.
-            If Me.Rertorno = "Arquivo Validado Com Sucesso!" Then
+            If Me.Retorno = "Arquivo Validado Com Sucesso!" Then
                 'Aqui vai o codigo de envio para Transmissão.
                 Dim certificado As New System.Security.Cryptography.X509Certificates.X509Certificate2
                 certificado = CertificadoDigital.SelecionarCertificado(nCertificado)
@@ -1952,12 +1952,12 @@ Public Class MDFE
                 If SefazStatus = "135" Then
                     Dim dba As New Banco.DB
                     dba.ExecutaComando("UPDATE cManifesto SET StatusMDFE = 5 WHERE manCodigo = " & iCodigo)
-                    Me.Rertorno = "MDFe Encerrado"
+                    Me.Retorno = "MDFe Encerrado"
                 Else
-                    Me.Rertorno = SefazMotivo
+                    Me.Retorno = SefazMotivo
                 End If
             Else
-                MsgErro = Me.Rertorno
+                MsgErro = Me.Retorno
             End If
 
         Catch ex As Exception
@@ -1986,7 +1986,7 @@ Public Class MDFE
 
         Dim objGravaXML As New Xml.XmlTextWriter(chave, Nothing)
         Try
-            Me.Rertorno = ""
+            Me.Retorno = ""
             objGravaXML.WriteStartDocument()
             objGravaXML.WriteStartElement("eventoMDFe", "http://www.portalfiscal.inf.br/mdfe")
             objGravaXML.WriteAttributeString("versao", "3.00")
@@ -2023,7 +2023,7 @@ Public Class MDFE
             objGravaXML.Close()
 
             Me.MsgErro = String.Empty
-            Me.Rertorno = "MDFe Encerrado"
+            Me.Retorno = "MDFe Encerrado"
 
             ' The signed copy is expected next to the unsigned file with the _Assinado suffix.
             Call CertificadoDigital.AssinarMDFeEncerramento2(chave, CertificadoDigital.SelecionarCertificado(nCertificado), "infEvento")
@@ -2045,7 +2045,7 @@ Public Class MDFE
 
             Me.ValidarMDFe(chave, rodovia & "\MDFe\Schemas\eventoMDFe_v3.00.xsd")
 
-            If Me.Rertorno = "Arquivo Validado Com Sucesso!" Then
+            If Me.Retorno = "Arquivo Validado Com Sucesso!" Then
                 'Aqui vai o codigo de envio para Transmissão.
                 Dim certificado As New System.Security.Cryptography.X509Certificates.X509Certificate2
                 certificado = CertificadoDigital.SelecionarCertificado(nCertificado)
@@ -2074,12 +2074,12 @@ Public Class MDFE
 
                 ' Unlike Encerramento, this method does not update cManifesto.
                 If SefazStatus = "135" Then
-                    Me.Rertorno = "MDFe Encerrado"
+                    Me.Retorno = "MDFe Encerrado"
                 Else
-                    Me.Rertorno = SefazMotivo
+                    Me.Retorno = SefazMotivo
                 End If
             Else
-                MsgErro = Me.Rertorno
+                MsgErro = Me.Retorno
             End If
 
         Catch ex As Exception
@@ -2109,7 +2109,7 @@ Public Class MDFE
 
         Dim objGravaXML As New Xml.XmlTextWriter(chave, Nothing)
         Try
-            Me.Rertorno = ""
+            Me.Retorno = ""
             objGravaXML.WriteStartDocument()
             objGravaXML.WriteStartElement("eventoMDFe", "http://www.portalfiscal.inf.br/mdfe")
             objGravaXML.WriteAttributeString("versao", "3.00")
@@ -2146,7 +2146,7 @@ Public Class MDFE
             objGravaXML.Close()
 
             Me.MsgErro = String.Empty
-            Me.Rertorno = "MDFe Encerrado"
+            Me.Retorno = "MDFe Encerrado"
 
             Call CertificadoDigital.AssinarMDFeEncerramento(chave, CertificadoDigital.SelecionarCertificado(nCertificado), "infEvento", 849)
 
@@ -2167,7 +2167,7 @@ Public Class MDFE
 
             Me.ValidarMDFe(chave, rodovia & "\MDFe\Schemas\eventoMDFe_v3.00.xsd")
 
-            If Me.Rertorno = "Arquivo Validado Com Sucesso!" Then
+            If Me.Retorno = "Arquivo Validado Com Sucesso!" Then
                 'Aqui vai o codigo de envio para Transmissão.
                 Dim certificado As New System.Security.Cryptography.X509Certificates.X509Certificate2
                 certificado = CertificadoDigital.SelecionarCertificado(nCertificado)
@@ -2199,9 +2199,9 @@ Public Class MDFE
                 If SefazStatus = "135" Then db.ExecutaComando("UPDATE cManifesto SET StatusMDFE = 4 WHERE manCodigo = " & iCodigo)
                 ' The response reason is appended. It may be a reason left over from an earlier
                 ' call if this response has no xMotivo.
-                Me.Rertorno = "MDFe Cancelado " & SefazMotivo
+                Me.Retorno = "MDFe Cancelado " & SefazMotivo
             Else
-                Me.MsgErro = Me.Rertorno
+                Me.MsgErro = Me.Retorno
             End If
         Catch ex As Exception
             Me.MsgErro = ex.Message
@@ -2299,8 +2299,8 @@ Public Class MDFE
                 db.ExecutaComando(sql)
             End If
         Catch ex As Exception
-            ' The exception detail is dropped, and Rertorno only reports "Erro".
-            Me.Rertorno = "Erro"
+            ' The exception detail is dropped, and Retorno only reports "Erro".
+            Me.Retorno = "Erro"
         End Try
     End Sub
     ''' <summary>

@@ -27,9 +27,9 @@ Namespace ValmeNo
             ''' return value. Like every other field here, it is shared by all instances.
             ''' </summary>
             Private Shared mvarRetorno As String 'local copy
-            Public Property Rertorno() As String Implements iMDFeNFe.Rertorno
+            Public Property Retorno() As String Implements iMDFeNFe.Retorno
                 Get
-                    Rertorno = mvarRetorno
+                    Retorno = mvarRetorno
                 End Get
                 Set(ByVal Value As String)
                     mvarRetorno = Value
@@ -766,7 +766,7 @@ Namespace ValmeNo
             ''' </summary>
             Public Sub Limpar() Implements iMDFeNFe.Limpar
                 mvarMDFeAmbiente = 1
-                Rertorno = ""
+                Retorno = ""
                 MDFeNumero = 0
                 MDFeSerie = 1
                 MDFeModelo = ""
@@ -849,7 +849,7 @@ Namespace ValmeNo
             ''' Loads one manifest into the shared fields: its branch as emitter, up to three
             ''' vehicles, the driver, the linked NF-e keys, the cargo totals and the route states.
             ''' It runs four queries on one DataSet and clears it between them. When the manifest is
-            ''' not found, Rertorno is set but the later queries still run.
+            ''' not found, Retorno is set but the later queries still run.
             ''' </summary>
             Public Sub CarregaCampos(ByVal CodigoManifesto As Integer) Implements iMDFeNFe.CarregaCampos
                 Dim strSQL As String
@@ -1150,7 +1150,7 @@ Namespace ValmeNo
                 Else
                     ' The method does not return here; the key, totals and route queries still run
                     ' for the same code.
-                    Rertorno = "Não Foi Possivel Localizar Todos os Dados do Manifesto."
+                    Retorno = "Não Foi Possivel Localizar Todos os Dados do Manifesto."
                 End If
 
                 ds.Clear()
@@ -1246,7 +1246,7 @@ Namespace ValmeNo
                 Try
 
                     MDFeChave = chave
-                    Rertorno = ""
+                    Retorno = ""
                     writer.WriteStartDocument()
 
 
@@ -1569,7 +1569,7 @@ Namespace ValmeNo
                     ' reports through the Catch.
                     MsgErro = String.Empty
 
-                    Rertorno = MDFeChave
+                    Retorno = MDFeChave
 
                     'pega o outerxml do document para gravar no banco
                     Dim doc As XmlDocument = New XmlDocument()
@@ -1665,18 +1665,18 @@ Namespace ValmeNo
 
         ''' <summary>
         ''' Signs the file with the certificate selected by NumeroCertificado and leaves the signing
-        ''' call's result text in Rertorno.
+        ''' call's result text in Retorno.
         ''' </summary>
         Public Sub Assinar(ByVal Arquivo As String, ByVal NumeroCertificado As String, ByVal sTag As String, ByVal iCodigoMDFe As Integer) Implements iMDFeNFe.Assinar
             Dim x509 As X509Certificate2
             x509 = CertificadoDigital.SelecionarCertificado(NumeroCertificado)
-            Rertorno = CertificadoDigital.AssinarMDFe(Arquivo, x509, sTag, iCodigoMDFe)
+            Retorno = CertificadoDigital.AssinarMDFe(Arquivo, x509, sTag, iCodigoMDFe)
 
         End Sub
 
         ''' <summary>
         ''' Validates a file against one schema for the MDF-e namespace and reports through
-        ''' Rertorno. On success Rertorno is exactly "Arquivo Validado Com Sucesso!". Encerramento
+        ''' Retorno. On success Retorno is exactly "Arquivo Validado Com Sucesso!". Encerramento
         ''' and CancelarMDFe compare against that text, so it must not change on one side only.
         ''' </summary>
         Public Sub ValidarMDFe(ByVal arquivo As String, ByVal SchemaNf As String) Implements iMDFeNFe.ValidarMDFe
@@ -1740,15 +1740,15 @@ Namespace ValmeNo
                 vr.Close()
 
                 If ValidaXML.Erro <> "" Then
-                    Rertorno = "Resultado da validação " & vbNewLine & vbNewLine
-                    Rertorno = Rertorno & ValidaXML.Erro
-                    Rertorno = Rertorno & vbNewLine & "...Fim da validação"
+                    Retorno = "Resultado da validação " & vbNewLine & vbNewLine
+                    Retorno = Retorno & ValidaXML.Erro
+                    Retorno = Retorno & vbNewLine & "...Fim da validação"
                 Else
-                    Rertorno = "Arquivo Validado Com Sucesso!"
+                    Retorno = "Arquivo Validado Com Sucesso!"
                 End If
 
             Else
-                Rertorno = "Documento XML inválido ou arquivo do Schema não foi encontrado."
+                Retorno = "Documento XML inválido ou arquivo do Schema não foi encontrado."
             End If
 
         End Sub
@@ -1791,7 +1791,7 @@ Namespace ValmeNo
 
                 Try
 
-                    Rertorno = ""
+                    Retorno = ""
                     writer.WriteStartDocument()
 
 
@@ -1838,7 +1838,7 @@ Namespace ValmeNo
                     MsgErro = String.Empty
                     ' Overwritten by ValidarMDFe below; the final text is set only after a
                     ' successful send.
-                    Rertorno = "MDFe Encerrado"
+                    Retorno = "MDFe Encerrado"
 
                     'neste momento o MDFe já esta assinando e validado
                     CertificadoDigital.AssinarMDFeEncerramento(arquivo, CertificadoDigital.SelecionarCertificado(nCertificado), "infEvento", iCodigo)
@@ -1872,7 +1872,7 @@ Namespace ValmeNo
 
                     ' Only the exact success text from ValidarMDFe lets the event be sent; any
                     ' other text goes to MsgErro.
-                    If Rertorno = "Arquivo Validado Com Sucesso!" Then
+                    If Retorno = "Arquivo Validado Com Sucesso!" Then
 
                         Dim x509 As New X509Certificate2
                         x509 = CertificadoDigital.SelecionarCertificado(nCertificado)
@@ -1918,12 +1918,12 @@ Namespace ValmeNo
                             Dim db As New Banco.DB
 
                             db.ExecutaComando("UPDATE cManifestoNfe SET StatusMDFE = 5 WHERE manCodigo = " & iCodigo)
-                            Rertorno = "MDFe Encerrado"
+                            Retorno = "MDFe Encerrado"
                         Else
-                            Rertorno = SefazMotivo
+                            Retorno = SefazMotivo
                         End If
                     Else
-                        MsgErro = Rertorno
+                        MsgErro = Retorno
                     End If
 
                 Catch ex As Exception
@@ -1960,7 +1960,7 @@ Namespace ValmeNo
 
                 Try
 
-                    Rertorno = ""
+                    Retorno = ""
                     writer.WriteStartDocument()
 
 
@@ -1999,7 +1999,7 @@ Namespace ValmeNo
                     MsgErro = String.Empty
                     ' Overwritten by ValidarMDFe below, and replaced by the cancellation text
                     ' after a successful send.
-                    Rertorno = "MDFe Encerrado"
+                    Retorno = "MDFe Encerrado"
 
                     'neste momento o MDFe já esta assinando e validado
                     CertificadoDigital.AssinarMDFeEncerramento(arquivo, CertificadoDigital.SelecionarCertificado(nCertificado), "infEvento", 849)
@@ -2026,7 +2026,7 @@ Namespace ValmeNo
                     'Torna as Validações Necessárias
                     ValidarMDFe(arquivo, schema & "\MDFe\Schemas\eventoMDFe_v3.00.xsd")
 
-                    If Rertorno = "Arquivo Validado Com Sucesso!" Then
+                    If Retorno = "Arquivo Validado Com Sucesso!" Then
                         Dim x509 As New X509Certificate2
                         x509 = CertificadoDigital.SelecionarCertificado(nCertificado)
 
@@ -2046,7 +2046,7 @@ Namespace ValmeNo
                             If xmlretorno.Name = "infEvento" Then
                                 For Each xmlretorno2 As System.Xml.XmlNode In xmlretorno.ChildNodes
                                     ' As in Encerramento, cStat is stored whatever its code.
-                                    ' SefazMotivo carries the service's text into Rertorno.
+                                    ' SefazMotivo carries the service's text into Retorno.
                                     If xmlretorno2.Name = "cStat" Then
                                         SefazStatus = xmlretorno2.InnerText
                                     End If
@@ -2067,9 +2067,9 @@ Namespace ValmeNo
                         Dim db As New Banco.DB
 
                         If SefazStatus = "135" Then db.ExecutaComando("UPDATE cManifestoNFe SET StatusMDFE = 4 WHERE manCodigo = " & iCodigo)
-                        Rertorno = "MDFe Cancelado " & SefazMotivo
+                        Retorno = "MDFe Cancelado " & SefazMotivo
                     Else
-                        MsgErro = Rertorno
+                        MsgErro = Retorno
                     End If
 
                 Catch ex As Exception
@@ -2175,9 +2175,9 @@ Namespace ValmeNo
 
 
                 Catch ex As Exception
-                    ' Any exception from the send or the update leaves only "Erro" in Rertorno;
+                    ' Any exception from the send or the update leaves only "Erro" in Retorno;
                     ' the exception message is not kept.
-                    Rertorno = "Erro"
+                    Retorno = "Erro"
                 End Try
             End Sub
 

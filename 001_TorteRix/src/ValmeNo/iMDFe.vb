@@ -1,7 +1,6 @@
 Namespace ValmeNo
 ''' <summary>
-''' This is the manifest counterpart of iCTe. The reply text property here is named Rertorno, so
-''' code written against iCTe.Retorno does not compile against this interface. The Sefaz reply
+''' This is the manifest counterpart of iCTe. The reply text property and the Sefaz reply
 ''' properties share iCTe's names and types.
 ''' </summary>
 Public Interface iMDFe
@@ -32,7 +31,7 @@ Public Interface iMDFe
     Sub ConsultaSituacao(ByVal ChaveMdfe As String, ByVal CodigoEstado As String, ByVal Ambiente As String, ByVal nCertificado As String, ByVal ManCodigo As Integer)
 
 
-    Property Rertorno() As String
+    Property Retorno() As String
 
     'MDFe - identificação 
     Property MDFeCodigo() As Int32

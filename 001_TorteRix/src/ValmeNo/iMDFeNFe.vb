@@ -78,7 +78,7 @@ Public Interface iMDFeNFe
     ''' All methods are Subs with no ByRef parameters, so results reach callers only through
     ''' properties such as this one and the Sefaz group.
     ''' </summary>
-    Property Rertorno() As String
+    Property Retorno() As String
     ''' <summary>
     ''' Pega e altera o código do MDFe
     ''' </summary>
