@@ -77,7 +77,7 @@ Public Class TesteComponentes
             ' Closes the "XML Gerado(s)" message that ends the click.
             AddHandler fecha.Tick, Sub() Windows.Forms.Application.OpenForms.Cast(Of Windows.Forms.Form).Where(Function(f) f IsNot tela).ToList.ForEach(Sub(f) f.Close())
             fecha.Start()
-            GetType(Global.TesteComponentes.Form1).GetMethod("Button1_Click", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(tela, {tela.Button1, EventArgs.Empty})
+            GetType(Global.TesteComponentes.Form1).GetMethod("btnGeraXMLs_Click", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(tela, {tela.btnGeraXMLs, EventArgs.Empty})
         End Using
         Threading.Thread.CurrentThread.CurrentCulture = anterior
         Dim gerado As String = File.ReadAllText("C:\Program Files\VALMENO\CTEv2\xmlgerados\Cte" & New TorteRix.ValmeNo.TorteRix().Retorno & ".xml")

@@ -22,7 +22,7 @@ Partial Class Form1
     'Do not modify it using the code editor.
     <System.Diagnostics.DebuggerStepThrough()> _
     Private Sub InitializeComponent()
-        Me.Button1 = New System.Windows.Forms.Button()
+        Me.btnGeraXMLs = New System.Windows.Forms.Button()
         Me.Label1 = New System.Windows.Forms.Label()
         Me.txtQtde = New System.Windows.Forms.TextBox()
         Me.txtArquivo = New System.Windows.Forms.TextBox()
@@ -42,17 +42,17 @@ Partial Class Form1
         Me.Label6 = New System.Windows.Forms.Label()
         Me.txtNumeroRecibo = New System.Windows.Forms.TextBox()
         Me.btnConsultaCte = New System.Windows.Forms.Button()
-        Me.Button3 = New System.Windows.Forms.Button()
-        Me.Button2 = New System.Windows.Forms.Button()
+        Me.btnInutilizaCte = New System.Windows.Forms.Button()
+        Me.btnCancelaCte = New System.Windows.Forms.Button()
         Me.Label7 = New System.Windows.Forms.Label()
         Me.txtManCodigo = New System.Windows.Forms.TextBox()
         Me.btnManifesto = New System.Windows.Forms.Button()
         Me.btnAssinaManifesto = New System.Windows.Forms.Button()
         Me.btnValida = New System.Windows.Forms.Button()
-        Me.Button4 = New System.Windows.Forms.Button()
+        Me.btnEnviaMDFe = New System.Windows.Forms.Button()
         Me.btnMDFeConsLote = New System.Windows.Forms.Button()
         Me.btnEncerra = New System.Windows.Forms.Button()
-        Me.Button5 = New System.Windows.Forms.Button()
+        Me.btnCancelaMDFe = New System.Windows.Forms.Button()
         Me.Label8 = New System.Windows.Forms.Label()
         Me.txtCertificado = New System.Windows.Forms.TextBox()
         Me.Label9 = New System.Windows.Forms.Label()
@@ -67,14 +67,14 @@ Partial Class Form1
         Me.btnCarta = New System.Windows.Forms.Button()
         Me.SuspendLayout()
         '
-        'Button1
+        'btnGeraXMLs
         '
-        Me.Button1.Location = New System.Drawing.Point(28, 35)
-        Me.Button1.Name = "Button1"
-        Me.Button1.Size = New System.Drawing.Size(75, 23)
-        Me.Button1.TabIndex = 0
-        Me.Button1.Text = "Gera XMLs"
-        Me.Button1.UseVisualStyleBackColor = True
+        Me.btnGeraXMLs.Location = New System.Drawing.Point(28, 35)
+        Me.btnGeraXMLs.Name = "btnGeraXMLs"
+        Me.btnGeraXMLs.Size = New System.Drawing.Size(75, 23)
+        Me.btnGeraXMLs.TabIndex = 0
+        Me.btnGeraXMLs.Text = "Gera XMLs"
+        Me.btnGeraXMLs.UseVisualStyleBackColor = True
         '
         'Label1
         '
@@ -239,23 +239,23 @@ Partial Class Form1
         Me.btnConsultaCte.Text = "ConsultaCTe"
         Me.btnConsultaCte.UseVisualStyleBackColor = True
         '
-        'Button3
+        'btnInutilizaCte
         '
-        Me.Button3.Location = New System.Drawing.Point(336, 185)
-        Me.Button3.Name = "Button3"
-        Me.Button3.Size = New System.Drawing.Size(81, 21)
-        Me.Button3.TabIndex = 20
-        Me.Button3.Text = "InutilizaCTe"
-        Me.Button3.UseVisualStyleBackColor = True
+        Me.btnInutilizaCte.Location = New System.Drawing.Point(336, 185)
+        Me.btnInutilizaCte.Name = "btnInutilizaCte"
+        Me.btnInutilizaCte.Size = New System.Drawing.Size(81, 21)
+        Me.btnInutilizaCte.TabIndex = 20
+        Me.btnInutilizaCte.Text = "InutilizaCTe"
+        Me.btnInutilizaCte.UseVisualStyleBackColor = True
         '
-        'Button2
+        'btnCancelaCte
         '
-        Me.Button2.Location = New System.Drawing.Point(423, 185)
-        Me.Button2.Name = "Button2"
-        Me.Button2.Size = New System.Drawing.Size(81, 21)
-        Me.Button2.TabIndex = 21
-        Me.Button2.Text = "CancelaCTe"
-        Me.Button2.UseVisualStyleBackColor = True
+        Me.btnCancelaCte.Location = New System.Drawing.Point(423, 185)
+        Me.btnCancelaCte.Name = "btnCancelaCte"
+        Me.btnCancelaCte.Size = New System.Drawing.Size(81, 21)
+        Me.btnCancelaCte.TabIndex = 21
+        Me.btnCancelaCte.Text = "CancelaCTe"
+        Me.btnCancelaCte.UseVisualStyleBackColor = True
         '
         'Label7
         '
@@ -301,14 +301,14 @@ Partial Class Form1
         Me.btnValida.Text = "Validar"
         Me.btnValida.UseVisualStyleBackColor = True
         '
-        'Button4
+        'btnEnviaMDFe
         '
-        Me.Button4.Location = New System.Drawing.Point(562, 262)
-        Me.Button4.Name = "Button4"
-        Me.Button4.Size = New System.Drawing.Size(80, 34)
-        Me.Button4.TabIndex = 27
-        Me.Button4.Text = "EnviaMDFe"
-        Me.Button4.UseVisualStyleBackColor = True
+        Me.btnEnviaMDFe.Location = New System.Drawing.Point(562, 262)
+        Me.btnEnviaMDFe.Name = "btnEnviaMDFe"
+        Me.btnEnviaMDFe.Size = New System.Drawing.Size(80, 34)
+        Me.btnEnviaMDFe.TabIndex = 27
+        Me.btnEnviaMDFe.Text = "EnviaMDFe"
+        Me.btnEnviaMDFe.UseVisualStyleBackColor = True
         '
         'btnMDFeConsLote
         '
@@ -328,14 +328,14 @@ Partial Class Form1
         Me.btnEncerra.Text = "Encerrar"
         Me.btnEncerra.UseVisualStyleBackColor = True
         '
-        'Button5
+        'btnCancelaMDFe
         '
-        Me.Button5.Location = New System.Drawing.Point(658, 194)
-        Me.Button5.Name = "Button5"
-        Me.Button5.Size = New System.Drawing.Size(99, 24)
-        Me.Button5.TabIndex = 30
-        Me.Button5.Text = "Cancelar"
-        Me.Button5.UseVisualStyleBackColor = True
+        Me.btnCancelaMDFe.Location = New System.Drawing.Point(658, 194)
+        Me.btnCancelaMDFe.Name = "btnCancelaMDFe"
+        Me.btnCancelaMDFe.Size = New System.Drawing.Size(99, 24)
+        Me.btnCancelaMDFe.TabIndex = 30
+        Me.btnCancelaMDFe.Text = "Cancelar"
+        Me.btnCancelaMDFe.UseVisualStyleBackColor = True
         '
         'Label8
         '
@@ -455,17 +455,17 @@ Partial Class Form1
         Me.Controls.Add(Me.txtRecibo)
         Me.Controls.Add(Me.Label8)
         Me.Controls.Add(Me.txtCertificado)
-        Me.Controls.Add(Me.Button5)
+        Me.Controls.Add(Me.btnCancelaMDFe)
         Me.Controls.Add(Me.btnEncerra)
         Me.Controls.Add(Me.btnMDFeConsLote)
-        Me.Controls.Add(Me.Button4)
+        Me.Controls.Add(Me.btnEnviaMDFe)
         Me.Controls.Add(Me.btnValida)
         Me.Controls.Add(Me.btnAssinaManifesto)
         Me.Controls.Add(Me.btnManifesto)
         Me.Controls.Add(Me.Label7)
         Me.Controls.Add(Me.txtManCodigo)
-        Me.Controls.Add(Me.Button2)
-        Me.Controls.Add(Me.Button3)
+        Me.Controls.Add(Me.btnCancelaCte)
+        Me.Controls.Add(Me.btnInutilizaCte)
         Me.Controls.Add(Me.btnConsultaCte)
         Me.Controls.Add(Me.Label6)
         Me.Controls.Add(Me.txtNumeroRecibo)
@@ -485,14 +485,14 @@ Partial Class Form1
         Me.Controls.Add(Me.txtArquivo)
         Me.Controls.Add(Me.txtQtde)
         Me.Controls.Add(Me.Label1)
-        Me.Controls.Add(Me.Button1)
+        Me.Controls.Add(Me.btnGeraXMLs)
         Me.Name = "Form1"
         Me.Text = "Form1"
         Me.ResumeLayout(False)
         Me.PerformLayout()
 
     End Sub
-    Friend WithEvents Button1 As System.Windows.Forms.Button
+    Friend WithEvents btnGeraXMLs As System.Windows.Forms.Button
     Friend WithEvents Label1 As System.Windows.Forms.Label
     Friend WithEvents txtQtde As System.Windows.Forms.TextBox
     Friend WithEvents txtArquivo As System.Windows.Forms.TextBox
@@ -512,17 +512,17 @@ Partial Class Form1
     Friend WithEvents Label6 As System.Windows.Forms.Label
     Friend WithEvents txtNumeroRecibo As System.Windows.Forms.TextBox
     Friend WithEvents btnConsultaCte As System.Windows.Forms.Button
-    Friend WithEvents Button3 As System.Windows.Forms.Button
-    Friend WithEvents Button2 As System.Windows.Forms.Button
+    Friend WithEvents btnInutilizaCte As System.Windows.Forms.Button
+    Friend WithEvents btnCancelaCte As System.Windows.Forms.Button
     Friend WithEvents Label7 As System.Windows.Forms.Label
     Friend WithEvents txtManCodigo As System.Windows.Forms.TextBox
     Friend WithEvents btnManifesto As System.Windows.Forms.Button
     Friend WithEvents btnAssinaManifesto As System.Windows.Forms.Button
     Friend WithEvents btnValida As System.Windows.Forms.Button
-    Friend WithEvents Button4 As System.Windows.Forms.Button
+    Friend WithEvents btnEnviaMDFe As System.Windows.Forms.Button
     Friend WithEvents btnMDFeConsLote As System.Windows.Forms.Button
     Friend WithEvents btnEncerra As System.Windows.Forms.Button
-    Friend WithEvents Button5 As System.Windows.Forms.Button
+    Friend WithEvents btnCancelaMDFe As System.Windows.Forms.Button
     Friend WithEvents Label8 As System.Windows.Forms.Label
     Friend WithEvents txtCertificado As System.Windows.Forms.TextBox
     Friend WithEvents Label9 As System.Windows.Forms.Label

@@ -6,7 +6,7 @@ Public Class Form1
     ''' <summary>
     ''' Generates qtde transport documents from fixed sample data.
     ''' </summary>
-    Private Sub Button1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button1.Click
+    Private Sub btnGeraXMLs_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnGeraXMLs.Click
         Dim cte As New TorteRix.ValmeNo.TorteRix
         Dim cod As Integer
         Dim I As Integer
@@ -276,13 +276,13 @@ Public Class Form1
             .EnviaLoteCTE(txtArquivo.Text, "SP", "PRODUCAO", "1A1C075D322378B0", 1)
             txtResultado.Text = "Recibo: " & .SefazNumeroRecibo
 
-            ' Button4 also writes this box, so it holds the receipt of whichever send ran last.
+            ' btnEnviaMDFe also writes this box, so it holds the receipt of whichever send ran last.
             txtNumeroRecibo.Text = .SefazNumeroRecibo
 
         End With
     End Sub
 
-    Private Sub Button2_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnStatus.Click
+    Private Sub btnStatus_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnStatus.Click
         Dim cte As New TorteRix.ValmeNo.TorteRix
 
         With cte
@@ -315,7 +315,7 @@ Public Class Form1
         End With
     End Sub
 
-    Private Sub Button3_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button3.Click
+    Private Sub btnInutilizaCte_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnInutilizaCte.Click
         Dim cte As New TorteRix.ValmeNo.TorteRix
 
         With cte
@@ -323,7 +323,7 @@ Public Class Form1
         End With
     End Sub
 
-    Private Sub Button2_Click_1(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button2.Click
+    Private Sub btnCancelaCte_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnCancelaCte.Click
         Dim cte As New TorteRix.ValmeNo.TorteRix
 
         With cte
@@ -362,7 +362,7 @@ Public Class Form1
 
     End Sub
 
-    Private Sub Button4_Click(sender As System.Object, e As System.EventArgs) Handles Button4.Click
+    Private Sub btnEnviaMDFe_Click(sender As System.Object, e As System.EventArgs) Handles btnEnviaMDFe.Click
         Dim MDFe As New TorteRix.ValmeNo.MDFE
 
         MDFe.EnviaLote(txtArquivo.Text, "35", txtCertificado.Text, txtManCodigo.Text)
@@ -390,11 +390,11 @@ Public Class Form1
         txtResultado.Text = mdfe.Retorno & " Protocolo: " & mdfe.SefazNumeroProtocolo
     End Sub
 
-    Private Sub Button5_Click(sender As System.Object, e As System.EventArgs) Handles Button5.Click
+    Private Sub btnCancelaMDFe_Click(sender As System.Object, e As System.EventArgs) Handles btnCancelaMDFe.Click
         Dim mdfe As New TorteRix.ValmeNo.MDFE
 
         ' Reads the same protocol and key boxes as Encerrar.
-        mdfe.CancelarMDFE(txtCertificado.Text, txtManCodigo.Text, txtProtocolo.Text, txtChaveMDFe.Text)
+        mdfe.CancelarMDFe(txtCertificado.Text, txtManCodigo.Text, txtProtocolo.Text, txtChaveMDFe.Text)
         txtResultado.Text = mdfe.Retorno & " Protocolo: " & mdfe.SefazNumeroProtocolo
     End Sub
 
