@@ -515,7 +515,7 @@ Public Module CertificadoDigital
             store.Open(OpenFlags.OpenExistingOnly)
 
             'Separa somente os certicados validos
-            Dim collection As X509Certificate2Collection = CType(store.Certificates.Find(X509FindType.FindByTimeValid, DateTime.Now, True), X509Certificate2Collection)
+            Dim collection As X509Certificate2Collection = store.Certificates.Find(X509FindType.FindByTimeValid, DateTime.Now, True)
 
             'Filtra apenas os certificados que expecificam o uso de Assinatura Digital
             collection = collection.Find(X509FindType.FindByKeyUsage, X509KeyUsageFlags.DigitalSignature, True)
@@ -569,7 +569,7 @@ Public Module CertificadoDigital
             store.Open(OpenFlags.OpenExistingOnly)
 
             'Separa somente os certicados validos
-            Dim collection As X509Certificate2Collection = CType(store.Certificates.Find(X509FindType.FindByTimeValid, DateTime.Now, True), X509Certificate2Collection)
+            Dim collection As X509Certificate2Collection = store.Certificates.Find(X509FindType.FindByTimeValid, DateTime.Now, True)
 
             'Filtra apenas os certificados que expecificam o uso de Assinatura Digital
             collection = collection.Find(X509FindType.FindByKeyUsage, X509KeyUsageFlags.DigitalSignature, True)
