@@ -29,15 +29,14 @@ Public Module CertificadoDigital
             Dim _SQL As String, strRetorno As String = "", Cte As Long = 0
 
             'Carrega xml a ser assinado
-            Dim xd As New XmlDocument()
-            xd.Load(docXML)
+            Dim doc As New XmlDocument()
+            doc.Load(docXML)
 
             'Carrega certificado informado
             Dim cer As X509Certificate2 = pCertificado
 
             ' Assinando o documento
-            xd.PreserveWhitespace = False
-            Dim doc As XmlDocument = xd
+            doc.PreserveWhitespace = False
 
             Dim signedXml As New SignedXml(doc)
             ' The certificate must carry a private key, since ComputeSignature signs with
@@ -96,12 +95,11 @@ Public Module CertificadoDigital
                 doc.RemoveChild(doc.FirstChild)
             End If
             'Salva o arquivo
-            Dim docsalv As XmlDocument = doc
             ' The output path drops the last 4 characters of docXML and assumes a ".xml"
             ' extension, e.g. "C:\cte\123.xml" becomes "C:\cte\123_Assinado.xml". An existing file
             ' of that name is overwritten. UTF8Encoding(False) writes no byte order mark.
             Using writer As XmlTextWriter = New XmlTextWriter(Mid(docXML, 1, Len(docXML) - 4) & "_Assinado.xml", New UTF8Encoding(False))
-                docsalv.WriteTo(writer)
+                doc.WriteTo(writer)
                 writer.Close()
             End Using
 
@@ -110,7 +108,7 @@ Public Module CertificadoDigital
             _SQL = ""
             ' Single quotes in the XML are doubled so the text stays inside the SQL string
             ' literal.
-            _SQL &= " Update cConhecimento set XMLAssinado = '" & Replace(docsalv.OuterXml, "'", "''") & "'"
+            _SQL &= " Update cConhecimento set XMLAssinado = '" & Replace(doc.OuterXml, "'", "''") & "'"
             _SQL &= " Where ctrCodigo = " & CodigoCte
             ' The file is written before this update. If the update fails, the signed file is
             ' already on disk while the exception is raised.
@@ -137,15 +135,14 @@ Public Module CertificadoDigital
             Dim _SQL As String = "", Cte As Long = 0
 
             'Carrega xml a ser assinado
-            Dim xd As New XmlDocument()
-            xd.Load(docXML)
+            Dim doc As New XmlDocument()
+            doc.Load(docXML)
 
             'Carrega certificado informado
             Dim cer As X509Certificate2 = pCertificado
 
             ' Assinando o documento
-            xd.PreserveWhitespace = False
-            Dim doc As XmlDocument = xd
+            doc.PreserveWhitespace = False
 
             Dim signedXml As New SignedXml(doc)
             signedXml.SigningKey = cer.PrivateKey
@@ -188,9 +185,8 @@ Public Module CertificadoDigital
                 doc.RemoveChild(doc.FirstChild)
             End If
             'Salva o arquivo
-            Dim docsalv As XmlDocument = doc
             Using writer As XmlTextWriter = New XmlTextWriter(Mid(docXML, 1, Len(docXML) - 4) & "_Assinado.xml", New UTF8Encoding(False))
-                docsalv.WriteTo(writer)
+                doc.WriteTo(writer)
                 writer.Close()
             End Using
 
@@ -211,15 +207,14 @@ Public Module CertificadoDigital
             Dim _SQL As String = "", Cte As Long = 0
 
             'Carrega xml a ser assinado
-            Dim xd As New XmlDocument()
-            xd.Load(docXML)
+            Dim doc As New XmlDocument()
+            doc.Load(docXML)
 
             'Carrega certificado informado
             Dim cer As X509Certificate2 = pCertificado
 
             ' Assinando o documento
-            xd.PreserveWhitespace = False
-            Dim doc As XmlDocument = xd
+            doc.PreserveWhitespace = False
 
             Dim signedXml As New SignedXml(doc)
             signedXml.SigningKey = cer.PrivateKey
@@ -262,9 +257,8 @@ Public Module CertificadoDigital
                 doc.RemoveChild(doc.FirstChild)
             End If
             'Salva o arquivo
-            Dim docsalv As XmlDocument = doc
             Using writer As XmlTextWriter = New XmlTextWriter(Mid(docXML, 1, Len(docXML) - 4) & "_Assinado.xml", New UTF8Encoding(False))
-                docsalv.WriteTo(writer)
+                doc.WriteTo(writer)
                 writer.Close()
             End Using
 
@@ -285,15 +279,14 @@ Public Module CertificadoDigital
             Dim _SQL As String, strRetorno As String = "", manCodigo As Long = 0
 
             'Carrega xml a ser assinado
-            Dim xd As New XmlDocument()
-            xd.Load(docXML)
+            Dim doc As New XmlDocument()
+            doc.Load(docXML)
 
             'Carrega certificado informado
             Dim cer As X509Certificate2 = pCertificado
 
             ' Assinando o documento
-            xd.PreserveWhitespace = False
-            Dim doc As XmlDocument = xd
+            doc.PreserveWhitespace = False
 
             Dim signedXml As New SignedXml(doc)
             signedXml.SigningKey = cer.PrivateKey
@@ -336,15 +329,14 @@ Public Module CertificadoDigital
                 doc.RemoveChild(doc.FirstChild)
             End If
             'Salva o arquivo
-            Dim docsalv As XmlDocument = doc
             Using writer As XmlTextWriter = New XmlTextWriter(Mid(docXML, 1, Len(docXML) - 4) & "_Assinado.xml", New UTF8Encoding(False))
-                docsalv.WriteTo(writer)
+                doc.WriteTo(writer)
                 writer.Close()
             End Using
 
 
             'Insere o MDFe Assinado no BD
-            _SQL = "Update cManifesto set XMLAssinado = '" & Replace(docsalv.OuterXml, "'", "''") & "' Where manCodigo = " & CodigoMDFe
+            _SQL = "Update cManifesto set XMLAssinado = '" & Replace(doc.OuterXml, "'", "''") & "' Where manCodigo = " & CodigoMDFe
             _db.ExecutaComando(_SQL)
 
 
@@ -362,15 +354,14 @@ Public Module CertificadoDigital
         Try
 
             'Carrega xml a ser assinado
-            Dim xd As New XmlDocument()
-            xd.Load(docXML)
+            Dim doc As New XmlDocument()
+            doc.Load(docXML)
 
             'Carrega certificado informado
             Dim cer As X509Certificate2 = pCertificado
 
             ' Assinando o documento
-            xd.PreserveWhitespace = False
-            Dim doc As XmlDocument = xd
+            doc.PreserveWhitespace = False
 
             Dim signedXml As New SignedXml(doc)
             signedXml.SigningKey = cer.PrivateKey
@@ -413,9 +404,8 @@ Public Module CertificadoDigital
                 doc.RemoveChild(doc.FirstChild)
             End If
             'Salva o arquivo
-            Dim docsalv As XmlDocument = doc
             Using writer As XmlTextWriter = New XmlTextWriter(Mid(docXML, 1, Len(docXML) - 4) & "_Assinado.xml", New UTF8Encoding(False))
-                docsalv.WriteTo(writer)
+                doc.WriteTo(writer)
                 writer.Close()
             End Using
 
@@ -433,15 +423,14 @@ Public Module CertificadoDigital
         Try
 
             'Carrega xml a ser assinado
-            Dim xd As New XmlDocument()
-            xd.Load(docXML)
+            Dim doc As New XmlDocument()
+            doc.Load(docXML)
 
             'Carrega certificado informado
             Dim cer As X509Certificate2 = pCertificado
 
             ' Assinando o documento
-            xd.PreserveWhitespace = False
-            Dim doc As XmlDocument = xd
+            doc.PreserveWhitespace = False
 
             Dim signedXml As New SignedXml(doc)
             signedXml.SigningKey = cer.PrivateKey
@@ -484,9 +473,8 @@ Public Module CertificadoDigital
                 doc.RemoveChild(doc.FirstChild)
             End If
             'Salva o arquivo
-            Dim docsalv As XmlDocument = doc
             Using writer As XmlTextWriter = New XmlTextWriter(Mid(docXML, 1, Len(docXML) - 4) & "_Assinado.xml", New UTF8Encoding(False))
-                docsalv.WriteTo(writer)
+                doc.WriteTo(writer)
                 writer.Close()
             End Using
 
