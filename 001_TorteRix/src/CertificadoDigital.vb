@@ -50,14 +50,14 @@ Public Module CertificadoDigital
             ' Only the first element with the tag named by uRi is used. If there is none, Item(0)
             ' is Nothing and reading Attributes throws, which surfaces as the wrapped signing
             ' error below.
-            Dim cNFEId As XmlAttributeCollection = doc.GetElementsByTagName(uRi).Item(0).Attributes
-            For Each Tag As XmlAttribute In cNFEId
+            Dim atributos As XmlAttributeCollection = doc.GetElementsByTagName(uRi).Item(0).Attributes
+            For Each atributo As XmlAttribute In atributos
                 ' The match is case-sensitive, so an "ID" or "id" attribute is not picked up and
                 ' reference.Uri stays unset.
-                If Tag.Name = "Id" Then
+                If atributo.Name = "Id" Then
                     ' The leading "#" makes this a same-document reference, so only the element
                     ' carrying this Id is digested, not the whole file.
-                    reference.Uri = "#" & Tag.InnerText
+                    reference.Uri = "#" & atributo.InnerText
                 End If
             Next
 
@@ -151,10 +151,10 @@ Public Module CertificadoDigital
             'Determina o No inicial da assinatura
             Dim reference As New Reference()
 
-            Dim cNFEId As XmlAttributeCollection = doc.GetElementsByTagName(uRi).Item(0).Attributes
-            For Each Tag As XmlAttribute In cNFEId
-                If Tag.Name = "Id" Then
-                    reference.Uri = "#" & Tag.InnerText
+            Dim atributos As XmlAttributeCollection = doc.GetElementsByTagName(uRi).Item(0).Attributes
+            For Each atributo As XmlAttribute In atributos
+                If atributo.Name = "Id" Then
+                    reference.Uri = "#" & atributo.InnerText
                 End If
             Next
 
@@ -223,10 +223,10 @@ Public Module CertificadoDigital
             'Determina o No inicial da assinatura
             Dim reference As New Reference()
 
-            Dim cNFEId As XmlAttributeCollection = doc.GetElementsByTagName(uRi).Item(0).Attributes
-            For Each Tag As XmlAttribute In cNFEId
-                If Tag.Name = "Id" Then
-                    reference.Uri = "#" & Tag.InnerText
+            Dim atributos As XmlAttributeCollection = doc.GetElementsByTagName(uRi).Item(0).Attributes
+            For Each atributo As XmlAttribute In atributos
+                If atributo.Name = "Id" Then
+                    reference.Uri = "#" & atributo.InnerText
                 End If
             Next
 
@@ -295,10 +295,10 @@ Public Module CertificadoDigital
             'Determina o No inicial da assinatura
             Dim reference As New Reference()
 
-            Dim cNFEId As XmlAttributeCollection = doc.GetElementsByTagName(uRi).Item(0).Attributes
-            For Each Tag As XmlAttribute In cNFEId
-                If Tag.Name = "Id" Then
-                    reference.Uri = "#" & Tag.InnerText
+            Dim atributos As XmlAttributeCollection = doc.GetElementsByTagName(uRi).Item(0).Attributes
+            For Each atributo As XmlAttribute In atributos
+                If atributo.Name = "Id" Then
+                    reference.Uri = "#" & atributo.InnerText
                 End If
             Next
 
@@ -370,10 +370,10 @@ Public Module CertificadoDigital
             'Determina o No inicial da assinatura
             Dim reference As New Reference()
 
-            Dim cNFEId As XmlAttributeCollection = doc.GetElementsByTagName(uRi).Item(0).Attributes
-            For Each Tag As XmlAttribute In cNFEId
-                If Tag.Name = "Id" Then
-                    reference.Uri = "#" & Tag.InnerText
+            Dim atributos As XmlAttributeCollection = doc.GetElementsByTagName(uRi).Item(0).Attributes
+            For Each atributo As XmlAttribute In atributos
+                If atributo.Name = "Id" Then
+                    reference.Uri = "#" & atributo.InnerText
                 End If
             Next
 
@@ -439,10 +439,10 @@ Public Module CertificadoDigital
             'Determina o No inicial da assinatura
             Dim reference As New Reference()
 
-            Dim cNFEId As XmlAttributeCollection = doc.GetElementsByTagName(uRi).Item(0).Attributes
-            For Each Tag As XmlAttribute In cNFEId
-                If Tag.Name = "Id" Then
-                    reference.Uri = "#" & Tag.InnerText
+            Dim atributos As XmlAttributeCollection = doc.GetElementsByTagName(uRi).Item(0).Attributes
+            For Each atributo As XmlAttribute In atributos
+                If atributo.Name = "Id" Then
+                    reference.Uri = "#" & atributo.InnerText
                 End If
             Next
 
