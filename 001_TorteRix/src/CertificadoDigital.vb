@@ -68,8 +68,8 @@ Public Module CertificadoDigital
             reference.AddTransform(env)
 
             'Standard Transform of C14n, as W3.org recommends
-            Dim c14 As New XmlDsigC14NTransform()
-            reference.AddTransform(c14)
+            Dim c14n As New XmlDsigC14NTransform()
+            reference.AddTransform(c14n)
 
 
             signedXml.AddReference(reference)
@@ -162,8 +162,8 @@ Public Module CertificadoDigital
             reference.AddTransform(env)
 
             'Standard Transform of C14n, as W3.org recommends
-            Dim c14 As New XmlDsigC14NTransform()
-            reference.AddTransform(c14)
+            Dim c14n As New XmlDsigC14NTransform()
+            reference.AddTransform(c14n)
 
 
             signedXml.AddReference(reference)
@@ -234,8 +234,8 @@ Public Module CertificadoDigital
             reference.AddTransform(env)
 
             'Standard Transform of C14n, as W3.org recommends
-            Dim c14 As New XmlDsigC14NTransform()
-            reference.AddTransform(c14)
+            Dim c14n As New XmlDsigC14NTransform()
+            reference.AddTransform(c14n)
 
 
             signedXml.AddReference(reference)
@@ -306,8 +306,8 @@ Public Module CertificadoDigital
             reference.AddTransform(env)
 
             'Standard Transform of C14n, as W3.org recommends
-            Dim c14 As New XmlDsigC14NTransform()
-            reference.AddTransform(c14)
+            Dim c14n As New XmlDsigC14NTransform()
+            reference.AddTransform(c14n)
 
 
             signedXml.AddReference(reference)
@@ -381,8 +381,8 @@ Public Module CertificadoDigital
             reference.AddTransform(env)
 
             'Standard Transform of C14n, as W3.org recommends
-            Dim c14 As New XmlDsigC14NTransform()
-            reference.AddTransform(c14)
+            Dim c14n As New XmlDsigC14NTransform()
+            reference.AddTransform(c14n)
 
 
             signedXml.AddReference(reference)
@@ -450,8 +450,8 @@ Public Module CertificadoDigital
             reference.AddTransform(env)
 
             'Standard Transform of C14n, as W3.org recommends
-            Dim c14 As New XmlDsigC14NTransform()
-            reference.AddTransform(c14)
+            Dim c14n As New XmlDsigC14NTransform()
+            reference.AddTransform(c14n)
 
 
             signedXml.AddReference(reference)
