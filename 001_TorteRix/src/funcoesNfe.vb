@@ -50,12 +50,9 @@ Public Module funcoesNfe
         Dim mult As Integer
         Dim resultado As Integer = 0
         Dim resto As Integer
-        Dim cod As String
         Dim pos As Integer
 
         If chaveNFE.Length <> 43 Then Throw New Exception("Chave inválida, não é possível calcular o digito verificador: " & chaveNFE.ToString)
-
-        cod = chaveNFE
 
         For cont = 0 To chaveNFE.Length - 1
             pos = Convert.ToInt32(chaveNFE.Chars(cont).ToString)
@@ -101,12 +98,9 @@ Public Module funcoesNfe
         Dim mult As Integer
         Dim resultado As Integer = 0
         Dim resto As Integer
-        Dim cod As String
         Dim pos As Integer
 
         If chaveNFE.Length <> 44 Then Throw New Exception("Chave inválida, não é possível calcular o digito verificador: " & chaveNFE.ToString)
-
-        cod = chaveNFE
 
         For cont = 0 To chaveNFE.Length - 1
             pos = Convert.ToInt32(chaveNFE.Chars(cont).ToString)
