@@ -239,9 +239,7 @@ Public Module funcoesNfe
         Dim _TotalString As Integer = vNfeDadosMsg.Length - _inicioArquivo
 
         ' The last 10 characters of the message are dropped. Fewer than 10 after the start throws.
-        Dim NotaEletrônica As String = vNfeDadosMsg.Substring(_inicioArquivo, _TotalString - 10)
-
-        Return NotaEletrônica
+        Return vNfeDadosMsg.Substring(_inicioArquivo, _TotalString - 10)
 
     End Function
 
