@@ -13,7 +13,7 @@ Public Interface iCTe
     ''' sTag names the element to sign.
     ''' </summary>
     Sub Assinar(ByVal Arquivo As String, ByVal NumeroCertificado As String, ByVal CaminhoSalvarAssinado As String, ByVal sTag As String, ByVal iCodigoCte As Integer)
-    Sub GerarLoteCte(ByVal ArquivioXML As String, ByVal NumeroLote As Integer, ByVal CaminhoSalvarLote As String, ByVal CodFilial As Integer)
+    Sub GerarLoteCte(ByVal ArquivoXML As String, ByVal NumeroLote As Integer, ByVal CaminhoSalvarLote As String, ByVal CodFilial As Integer)
     ''' <summary>
     ''' Omitting tpEmiss always passes 1, whatever CTeTpEmiss holds. Callers using another mode must
     ''' pass it on every call that takes it. CodigoEstado and Ambiente are String here, while
