@@ -3355,7 +3355,7 @@ Public Class TorteRix
         Dim db As New Banco.DB
         Dim da As New SqlClient.SqlDataAdapter
         Dim ds As New DataSet
-        Dim sXmlEnio As String
+        Dim sXmlEnvio As String
         Dim iSeparador As Integer
         Dim iTamanho As Integer
         Dim sXMLCTe As String = String.Empty
@@ -3367,13 +3367,13 @@ Public Class TorteRix
         da = db.ExecutaSelect(strSelect)
         da.Fill(ds)
         For Ia = 0 To ds.Tables(0).Rows.Count - 1
-            sXmlEnio = ds.Tables(0).Rows(Ia).Item("xmlAssinado").ToString
+            sXmlEnvio = ds.Tables(0).Rows(Ia).Item("xmlAssinado").ToString
             ' Everything before the first "<CTe" is dropped, which removes any XML declaration so
             ' the pieces can sit inside enviCTe. A stored text without "<CTe" gives -1, and
             ' Substring then throws ArgumentOutOfRangeException.
-            iSeparador = sXmlEnio.IndexOf("<CTe")
-            iTamanho = sXmlEnio.Length - iSeparador
-            sXMLCTe = sXMLCTe & sXmlEnio.Substring(iSeparador, iTamanho)
+            iSeparador = sXmlEnvio.IndexOf("<CTe")
+            iTamanho = sXmlEnvio.Length - iSeparador
+            sXMLCTe = sXMLCTe & sXmlEnvio.Substring(iSeparador, iTamanho)
         Next
 
         Dim sXMLLote As String = String.Empty
@@ -3543,9 +3543,9 @@ Public Class TorteRix
                                     For Each ee As XmlNode In eNode.ChildNodes
                                         For Each eConteudo As XmlNode In eNodeFilho.ChildNodes
                                             If eConteudo.Name = "infEvento" Then
-                                                For Each eInteno As XmlNode In eConteudo.ChildNodes
-                                                    If eInteno.Name = "dhEvento" Then
-                                                        SefazDataHoraRecibo = eInteno.InnerText
+                                                For Each eInterno As XmlNode In eConteudo.ChildNodes
+                                                    If eInterno.Name = "dhEvento" Then
+                                                        SefazDataHoraRecibo = eInterno.InnerText
                                                     End If
 
                                                     For Each eInfEvento As XmlNode In eConteudo.ChildNodes
