@@ -3429,11 +3429,11 @@ Public Class TorteRix
 
             'CONSULTAR SITUACAO DO CTE
 
-            Dim StatusNotaFiscal As Global.TorteRix.cteConsultaCTe.CteConsulta
-            StatusNotaFiscal = New Global.TorteRix.cteConsultaCTe.CteConsulta
+            Dim consulta As Global.TorteRix.cteConsultaCTe.CteConsulta
+            consulta = New Global.TorteRix.cteConsultaCTe.CteConsulta
 
 
-            StatusNotaFiscal.Url = Resposta.UrlNfeConsultaProtocolo
+            consulta.Url = Resposta.UrlNfeConsultaProtocolo
 
 
             Dim cabec As New Global.TorteRix.cteConsultaCTe.cteCabecMsg
@@ -3441,15 +3441,15 @@ Public Class TorteRix
             cabec.versaoDados = "3.00"
 
 
-            StatusNotaFiscal.cteCabecMsgValue = cabec
+            consulta.cteCabecMsgValue = cabec
 
             ' The certificate is presented as the TLS client certificate for this call.
-            StatusNotaFiscal.ClientCertificates.Add(cert)
+            consulta.ClientCertificates.Add(cert)
 
             Dim nodeRetorno As XmlElement
 
 
-            nodeRetorno = StatusNotaFiscal.cteConsultaCT(nodes)
+            nodeRetorno = consulta.cteConsultaCT(nodes)
             Dim eNode As XmlNode
             Dim eNodeFilho As XmlNode
 
@@ -3783,22 +3783,22 @@ Public Class TorteRix
             ' writes nothing, and leaves the Sefaz* properties as they were.
             If CodigoEstado = 35 Then
 
-                Dim CancelaNotaFiscal As Global.TorteRix.br.gov.sp.fazenda.nfe.CteInutilizacao
-                CancelaNotaFiscal = New Global.TorteRix.br.gov.sp.fazenda.nfe.CteInutilizacao
+                Dim inutilizacao As Global.TorteRix.br.gov.sp.fazenda.nfe.CteInutilizacao
+                inutilizacao = New Global.TorteRix.br.gov.sp.fazenda.nfe.CteInutilizacao
 
 
-                CancelaNotaFiscal.Url = Resposta.UrlNfeInutilizacao
+                inutilizacao.Url = Resposta.UrlNfeInutilizacao
 
                 Dim cabec As New Global.TorteRix.br.gov.sp.fazenda.nfe.cteCabecMsg
                 cabec.cUF = CodigoEstado
                 cabec.versaoDados = "3.00"
 
 
-                CancelaNotaFiscal.cteCabecMsgValue = cabec
+                inutilizacao.cteCabecMsgValue = cabec
 
-                CancelaNotaFiscal.ClientCertificates.Add(cert)
+                inutilizacao.ClientCertificates.Add(cert)
 
-                nodeRetorno = CancelaNotaFiscal.cteInutilizacaoCT(nodes)
+                nodeRetorno = inutilizacao.cteInutilizacaoCT(nodes)
                 Dim eNode, eNodeFilho As XmlNode
                 For Each eNode In nodeRetorno
                     If eNode.Name = "infInut" Then
@@ -3832,22 +3832,22 @@ Public Class TorteRix
                 db.ExecutaComando(strSelect)
 
             ElseIf CodigoEstado = 31 Then
-                Dim CancelaNotaFiscal As Global.TorteRix.br.gov.mg.fazenda.cte.CteInutilizacao
-                CancelaNotaFiscal = New Global.TorteRix.br.gov.mg.fazenda.cte.CteInutilizacao
+                Dim inutilizacao As Global.TorteRix.br.gov.mg.fazenda.cte.CteInutilizacao
+                inutilizacao = New Global.TorteRix.br.gov.mg.fazenda.cte.CteInutilizacao
 
 
-                CancelaNotaFiscal.Url = Resposta.UrlNfeInutilizacao
+                inutilizacao.Url = Resposta.UrlNfeInutilizacao
 
                 Dim cabec As New Global.TorteRix.br.gov.mg.fazenda.cte.cteCabecMsg
                 cabec.cUF = CodigoEstado
                 cabec.versaoDados = "3.00"
 
 
-                CancelaNotaFiscal.cteCabecMsgValue = cabec
+                inutilizacao.cteCabecMsgValue = cabec
 
-                CancelaNotaFiscal.ClientCertificates.Add(cert)
+                inutilizacao.ClientCertificates.Add(cert)
 
-                nodeRetorno = CancelaNotaFiscal.cteInutilizacaoCT(nodes)
+                nodeRetorno = inutilizacao.cteInutilizacaoCT(nodes)
                 Dim eNode, eNodeFilho As XmlNode
                 For Each eNode In nodeRetorno
                     If eNode.Name = "infInut" Then
@@ -3879,22 +3879,22 @@ Public Class TorteRix
                 strSelect = strSelect & " ,inuRecibo = '" & Replace(SefazDataHoraRecibo, "'", "''") & "' Where inuCodigo = " & CodigoInut
                 db.ExecutaComando(strSelect)
             ElseIf CodigoEstado = 52 Then
-                Dim CancelaNotaFiscal As Global.TorteRix.br.gov.rs.svrs.cte.CteInutilizacao
-                CancelaNotaFiscal = New Global.TorteRix.br.gov.rs.svrs.cte.CteInutilizacao
+                Dim inutilizacao As Global.TorteRix.br.gov.rs.svrs.cte.CteInutilizacao
+                inutilizacao = New Global.TorteRix.br.gov.rs.svrs.cte.CteInutilizacao
 
 
-                CancelaNotaFiscal.Url = Resposta.UrlNfeInutilizacao
+                inutilizacao.Url = Resposta.UrlNfeInutilizacao
 
                 Dim cabec As New Global.TorteRix.br.gov.rs.svrs.cte.cteCabecMsg
                 cabec.cUF = CodigoEstado
                 cabec.versaoDados = "3.00"
 
 
-                CancelaNotaFiscal.cteCabecMsgValue = cabec
+                inutilizacao.cteCabecMsgValue = cabec
 
-                CancelaNotaFiscal.ClientCertificates.Add(cert)
+                inutilizacao.ClientCertificates.Add(cert)
 
-                nodeRetorno = CancelaNotaFiscal.cteInutilizacaoCT(nodes)
+                nodeRetorno = inutilizacao.cteInutilizacaoCT(nodes)
                 Dim eNode As XmlNode
 
 
@@ -4507,22 +4507,22 @@ Public Class TorteRix
 
             'CONSULTAR STATUS SERVICO
 
-            Dim StatusNotaFiscal As Global.TorteRix.cteStatusServico.CteStatusServico
-            StatusNotaFiscal = New Global.TorteRix.cteStatusServico.CteStatusServico
+            Dim statusServico As Global.TorteRix.cteStatusServico.CteStatusServico
+            statusServico = New Global.TorteRix.cteStatusServico.CteStatusServico
 
-            StatusNotaFiscal.Url = Resposta.UrlNfeStatusServico
+            statusServico.Url = Resposta.UrlNfeStatusServico
 
             Dim cabec As New Global.TorteRix.cteStatusServico.cteCabecMsg
             cabec.cUF = cUF
             cabec.versaoDados = "3.00"
 
 
-            StatusNotaFiscal.cteCabecMsgValue = cabec
+            statusServico.cteCabecMsgValue = cabec
 
-            StatusNotaFiscal.ClientCertificates.Add(cert)
-            StatusNotaFiscal.Timeout = 200000
+            statusServico.ClientCertificates.Add(cert)
+            statusServico.Timeout = 200000
 
-            Dim nodeRetorno As XmlElement = StatusNotaFiscal.cteStatusServicoCT(nodes)
+            Dim nodeRetorno As XmlElement = statusServico.cteStatusServicoCT(nodes)
 
             ' Only direct children of the answer are read. cStat and xMotivo sit at the top level
             ' of the status reply.
