@@ -4276,15 +4276,15 @@ Public Class TorteRix
         Dim msgXml As String
         msgXml = lote
 
-        Dim NfeDoc As New XmlDocument
-        NfeDoc.PreserveWhitespace = True
+        Dim xmlDoc As New XmlDocument
+        xmlDoc.PreserveWhitespace = True
 
         ' Whitespace is preserved so the signed documents inside the lot reach the service exactly
         ' as signed.
-        NfeDoc.LoadXml(msgXml)
+        xmlDoc.LoadXml(msgXml)
         Dim nNode As XmlNode
 
-        nNode = NfeDoc.DocumentElement
+        nNode = xmlDoc.DocumentElement
         Dim cert As New X509Certificate2
         cert = CertificadoDigital.SelecionarCertificado(nCertificado)
 
@@ -4363,12 +4363,12 @@ Public Class TorteRix
         Dim msgXml As String
         msgXml = lote
 
-        Dim NfeDoc As New XmlDocument
-        NfeDoc.PreserveWhitespace = True
-        NfeDoc.LoadXml("<?xml version=" & Chr(34) & "1.0" & Chr(34) & " encoding=" & Chr(34) & "UTF-8" & Chr(34) & "?><consReciCTe xmlns=" & Chr(34) & "http://www.portalfiscal.inf.br/cte" & Chr(34) & " versao=" & Chr(34) & "3.00" & Chr(34) & "><tpAmb>1</tpAmb><nRec>" & nRecibo & "</nRec></consReciCTe>")
+        Dim xmlDoc As New XmlDocument
+        xmlDoc.PreserveWhitespace = True
+        xmlDoc.LoadXml("<?xml version=" & Chr(34) & "1.0" & Chr(34) & " encoding=" & Chr(34) & "UTF-8" & Chr(34) & "?><consReciCTe xmlns=" & Chr(34) & "http://www.portalfiscal.inf.br/cte" & Chr(34) & " versao=" & Chr(34) & "3.00" & Chr(34) & "><tpAmb>1</tpAmb><nRec>" & nRecibo & "</nRec></consReciCTe>")
         Dim nNode As XmlNode
 
-        nNode = NfeDoc.DocumentElement
+        nNode = xmlDoc.DocumentElement
         Dim cert As New X509Certificate2
         cert = CertificadoDigital.SelecionarCertificado(nCertificado)
         '//HABILITAR O TLS 1.2 NO PROTOCOLO DE SEGURANÇA DO .NET FRAMEWORK
