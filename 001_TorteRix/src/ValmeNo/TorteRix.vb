@@ -4313,11 +4313,11 @@ Public Class TorteRix
             SefazNumeroRecibo = ""
             ' SefazNumeroRecibo is cleared only after the call returns. A failed call leaves the
             ' previous receipt in place, and an answer without infRec/nRec leaves it empty.
-            For Each nn As XmlNode In nodeRet
-                If nn.Name = "infRec" Then
-                    For Each n2 As XmlNode In nn.ChildNodes
-                        If n2.Name = "nRec" Then
-                            SefazNumeroRecibo = n2.InnerText
+            For Each eNode As XmlNode In nodeRet
+                If eNode.Name = "infRec" Then
+                    For Each eNodeFilho As XmlNode In eNode.ChildNodes
+                        If eNodeFilho.Name = "nRec" Then
+                            SefazNumeroRecibo = eNodeFilho.InnerText
                         End If
                     Next
                 End If
@@ -4392,33 +4392,33 @@ Public Class TorteRix
 
         ' Each protCTe clears the fields and fills them again, so after the loop they describe
         ' only the last protCTe in the answer. sProtocolo receives that document's chCTe.
-        For Each nn As XmlNode In nodeRet
+        For Each eNode As XmlNode In nodeRet
             sXmlProtCTe = ""
             sChave = ""
-            If nn.Name = "protCTe" Then
-                sXmlProtCTe = nn.OuterXml
+            If eNode.Name = "protCTe" Then
+                sXmlProtCTe = eNode.OuterXml
                 SefazDataHoraRecibo = ""
                 SefazNumeroProtocolo = ""
                 SefazStatus = ""
                 SefazMotivo = ""
                 sProtocolo = ""
-                For Each n2 As XmlNode In nn.ChildNodes
-                    If n2.Name = "infProt" Then
-                        For Each n3 As XmlNode In n2.ChildNodes
-                            If n3.Name = "chCTe" Then
-                                sProtocolo = n3.InnerText
+                For Each eNodeFilho As XmlNode In eNode.ChildNodes
+                    If eNodeFilho.Name = "infProt" Then
+                        For Each eConteudo As XmlNode In eNodeFilho.ChildNodes
+                            If eConteudo.Name = "chCTe" Then
+                                sProtocolo = eConteudo.InnerText
                             End If
-                            If n3.Name = "dhRecbto" Then
-                                SefazDataHoraRecibo = n3.InnerText
+                            If eConteudo.Name = "dhRecbto" Then
+                                SefazDataHoraRecibo = eConteudo.InnerText
                             End If
-                            If n3.Name = "nProt" Then
-                                SefazNumeroProtocolo = n3.InnerText
+                            If eConteudo.Name = "nProt" Then
+                                SefazNumeroProtocolo = eConteudo.InnerText
                             End If
-                            If n3.Name = "xMotivo" Then
-                                SefazMotivo = n3.InnerText
+                            If eConteudo.Name = "xMotivo" Then
+                                SefazMotivo = eConteudo.InnerText
                             End If
-                            If n3.Name = "cStat" Then
-                                SefazStatus = n3.InnerText
+                            If eConteudo.Name = "cStat" Then
+                                SefazStatus = eConteudo.InnerText
                             End If
                         Next
                     End If
@@ -4431,9 +4431,9 @@ Public Class TorteRix
 
         ' When no protCTe supplied a reason, the lot-level xMotivo is used instead.
         If SefazMotivo = "" Then
-            For Each n2 As XmlNode In nodeRet
-                If n2.Name = "xMotivo" Then
-                    SefazMotivo = n2.InnerText
+            For Each eNode As XmlNode In nodeRet
+                If eNode.Name = "xMotivo" Then
+                    SefazMotivo = eNode.InnerText
                 End If
 
             Next
