@@ -2225,16 +2225,14 @@ Public Class TorteRix
 
 
 
-            Dim UTC As String
             Dim dhEmi As String
             ' dhEmi comes from the clock at write time. CTeDataEmissao only feeds the year and
             ' month in the key, so the two can come from different moments.
             Dim dataHoraAtual As Date = Now()
 
-            UTC = EmitenteUTC
             ' The shape is yyyy-MM-ddTHH:mm:ss followed by EmitenteUTC exactly as stored.
             ' EmitenteUTC must therefore already be an offset such as -03:00, with sign and colon.
-            dhEmi = Format(dataHoraAtual, "yyyy-MM-dd") & "T" & Format(dataHoraAtual, "HH:mm:ss") & UTC
+            dhEmi = Format(dataHoraAtual, "yyyy-MM-dd") & "T" & Format(dataHoraAtual, "HH:mm:ss") & EmitenteUTC
 
             myXmlTextWriter.WriteElementString("dhEmi", dhEmi)
             'Tipo de Impressão: 1-Retrato / 2-Paisagem
@@ -3750,13 +3748,10 @@ Public Class TorteRix
         xmlassinado = arquivo.ReadToEnd
         arquivo.Close()
 
-        Dim msgXmlCanc As String
-        msgXmlCanc = xmlassinado
-
         ' PreserveWhitespace is set before loading the signed text so whitespace inside the signed
         ' content stays as signed. Changing it would alter the digest the service checks.
         xmlDoc.PreserveWhitespace = True
-        xmlDoc.LoadXml(msgXmlCanc)
+        xmlDoc.LoadXml(xmlassinado)
 
         Dim nodes As XmlNode = xmlDoc.DocumentElement
 
@@ -3990,11 +3985,8 @@ Public Class TorteRix
         xmlassinado = arquivo.ReadToEnd
         arquivo.Close()
 
-        Dim msgXmlCanc As String
-        msgXmlCanc = xmlassinado
-
         xmlDoc.PreserveWhitespace = True
-        xmlDoc.LoadXml(msgXmlCanc)
+        xmlDoc.LoadXml(xmlassinado)
 
 
         Dim nodes As XmlNode = xmlDoc.DocumentElement
@@ -4118,14 +4110,11 @@ Public Class TorteRix
         Dim sDhEvento As String
         Dim sDtEvento As String
 
-        Dim UTC As String
         Dim dataHoraAtual As Date = Now()
-
-        UTC = fuso
 
         ' dhEvento uses the branch's time-zone text appended as is, so filFusoHorario must already
         ' be an offset such as -03:00.
-        sDhEvento = Format(dataHoraAtual, "yyyy-MM-dd") & "T" & Format(dataHoraAtual, "HH:mm:ss") & UTC
+        sDhEvento = Format(dataHoraAtual, "yyyy-MM-dd") & "T" & Format(dataHoraAtual, "HH:mm:ss") & fuso
 
         ' sDtEvento is the same instant without the offset, in yyyy-MM-dd HH:mm:ss form, for the
         ' DataAutorizacao column.
@@ -4186,11 +4175,8 @@ Public Class TorteRix
         xmlassinado = arquivo.ReadToEnd
         arquivo.Close()
 
-        Dim Xml As String
-        Xml = xmlassinado
-
         xmlDoc.PreserveWhitespace = True
-        xmlDoc.LoadXml(Xml)
+        xmlDoc.LoadXml(xmlassinado)
 
         Dim nodes As XmlNode = xmlDoc.DocumentElement
 
@@ -4273,15 +4259,12 @@ Public Class TorteRix
         lote = arquivo.ReadToEnd()
         arquivo.Close()
 
-        Dim msgXml As String
-        msgXml = lote
-
         Dim xmlDoc As New XmlDocument
         xmlDoc.PreserveWhitespace = True
 
         ' Whitespace is preserved so the signed documents inside the lot reach the service exactly
         ' as signed.
-        xmlDoc.LoadXml(msgXml)
+        xmlDoc.LoadXml(lote)
         Dim nNode As XmlNode
 
         nNode = xmlDoc.DocumentElement
