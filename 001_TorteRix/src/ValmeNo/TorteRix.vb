@@ -3277,15 +3277,15 @@ Public Class TorteRix
 
             ' The WriteEndElement just above closed infCte. infCTeSupl therefore goes after it as
             ' a sibling inside CTe, which the schema expects outside the signed infCte.
-            Dim cXML As String = ""
+            Dim sChaveQrcode As String = ""
             ' The QR code block is written only when EmitenteUFIBGE is 35 or 52.
             If EmitenteUFIBGE = 35 Then
                 myXmlTextWriter.WriteStartElement("infCTeSupl")
 
                 myXmlTextWriter.WriteStartElement("qrCodCTe")
-                cXML = "https://nfe.fazenda.sp.gov.br/CTeConsulta/qrCode?chCTe=" & CTeChave & "&tpAmb=1"
+                sChaveQrcode = "https://nfe.fazenda.sp.gov.br/CTeConsulta/qrCode?chCTe=" & CTeChave & "&tpAmb=1"
                 ' WriteCData keeps the & of the query string literal instead of escaping it.
-                myXmlTextWriter.WriteCData(cXML)
+                myXmlTextWriter.WriteCData(sChaveQrcode)
                 myXmlTextWriter.WriteEndElement()
                 myXmlTextWriter.WriteEndElement()
             ElseIf EmitenteUFIBGE = 52 Then
@@ -3293,12 +3293,12 @@ Public Class TorteRix
                 myXmlTextWriter.WriteStartElement("infCTeSupl")
 
                 myXmlTextWriter.WriteStartElement("qrCodCTe")
-                cXML = "https://dfe-portal.svrs.rs.gov.br/cte/qrCode?chCTe=" & CTeChave & "&tpAmb=1"
-                myXmlTextWriter.WriteCData(cXML)
+                sChaveQrcode = "https://dfe-portal.svrs.rs.gov.br/cte/qrCode?chCTe=" & CTeChave & "&tpAmb=1"
+                myXmlTextWriter.WriteCData(sChaveQrcode)
                 myXmlTextWriter.WriteEndElement()
                 myXmlTextWriter.WriteEndElement()
             ElseIf EmitenteUFIBGE = 31 Then
-                cXML = "https://dfe-portal.svrs.rs.gov.br/cte/qrCode?chCTe=" & CTeChave & "&tpAmb=1"
+                sChaveQrcode = "https://dfe-portal.svrs.rs.gov.br/cte/qrCode?chCTe=" & CTeChave & "&tpAmb=1"
             End If
 
             ' Closes CTe.
