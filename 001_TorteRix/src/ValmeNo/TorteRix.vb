@@ -3550,9 +3550,9 @@ Public Class TorteRix
                                                         If eInfEvento.Name = "detEvento" Then
                                                             For Each eDetEvento As XmlNode In eInfEvento.ChildNodes
                                                                 If eDetEvento.Name = "evCancCTe" Then
-                                                                    For Each ee1 As XmlNode In eDetEvento.ChildNodes
-                                                                        If ee1.Name = "nProt" Then
-                                                                            SefazNumeroProtocolo = ee1.InnerText
+                                                                    For Each eEvCancCTe As XmlNode In eDetEvento.ChildNodes
+                                                                        If eEvCancCTe.Name = "nProt" Then
+                                                                            SefazNumeroProtocolo = eEvCancCTe.InnerText
                                                                         End If
                                                                     Next
                                                                 End If
