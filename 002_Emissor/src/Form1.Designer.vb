@@ -73,7 +73,7 @@ Partial Class Form1
         Me.BtnAutorizarInutilizacao = New System.Windows.Forms.Button()
         Me.btnInutilizar = New System.Windows.Forms.Button()
         Me.cmdAbrirCarta = New System.Windows.Forms.Button()
-        Me.Button2 = New System.Windows.Forms.Button()
+        Me.btnProcurar = New System.Windows.Forms.Button()
         Me.Button1 = New System.Windows.Forms.Button()
         Me.btnGerar = New System.Windows.Forms.Button()
         Me.btnCancelar = New System.Windows.Forms.Button()
@@ -576,20 +576,20 @@ Partial Class Form1
         Me.cmdAbrirCarta.TextAlign = System.Drawing.ContentAlignment.MiddleRight
         Me.cmdAbrirCarta.UseVisualStyleBackColor = False
         '
-        'Button2
+        'btnProcurar
         '
-        Me.Button2.BackColor = System.Drawing.SystemColors.ControlLight
-        Me.Button2.FlatStyle = System.Windows.Forms.FlatStyle.Flat
-        Me.Button2.Font = New System.Drawing.Font("Tahoma", 8.25!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
-        Me.Button2.Image = My.Resources.Resources.buscar_24x24
-        Me.Button2.ImageAlign = System.Drawing.ContentAlignment.MiddleLeft
-        Me.Button2.Location = New System.Drawing.Point(24, 7)
-        Me.Button2.Name = "Button2"
-        Me.Button2.Size = New System.Drawing.Size(132, 34)
-        Me.Button2.TabIndex = 26
-        Me.Button2.Text = "Procurar NF-e"
-        Me.Button2.TextAlign = System.Drawing.ContentAlignment.MiddleRight
-        Me.Button2.UseVisualStyleBackColor = False
+        Me.btnProcurar.BackColor = System.Drawing.SystemColors.ControlLight
+        Me.btnProcurar.FlatStyle = System.Windows.Forms.FlatStyle.Flat
+        Me.btnProcurar.Font = New System.Drawing.Font("Tahoma", 8.25!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
+        Me.btnProcurar.Image = My.Resources.Resources.buscar_24x24
+        Me.btnProcurar.ImageAlign = System.Drawing.ContentAlignment.MiddleLeft
+        Me.btnProcurar.Location = New System.Drawing.Point(24, 7)
+        Me.btnProcurar.Name = "btnProcurar"
+        Me.btnProcurar.Size = New System.Drawing.Size(132, 34)
+        Me.btnProcurar.TabIndex = 26
+        Me.btnProcurar.Text = "Procurar NF-e"
+        Me.btnProcurar.TextAlign = System.Drawing.ContentAlignment.MiddleRight
+        Me.btnProcurar.UseVisualStyleBackColor = False
         '
         'Button1
         '
@@ -703,7 +703,7 @@ Partial Class Form1
         Me.Controls.Add(Me.txtCliente)
         Me.Controls.Add(Me.txtNumero)
         Me.Controls.Add(Me.Label6)
-        Me.Controls.Add(Me.Button2)
+        Me.Controls.Add(Me.btnProcurar)
         Me.Controls.Add(Me.Button1)
         Me.Controls.Add(Me.Label4)
         Me.Controls.Add(Me.Label3)
@@ -740,7 +740,7 @@ Partial Class Form1
     Friend WithEvents txtCliente As TextBox
     Friend WithEvents txtNumero As TextBox
     Friend WithEvents Label6 As Label
-    Friend WithEvents Button2 As Button
+    Friend WithEvents btnProcurar As Button
     Friend WithEvents Button1 As Button
     Friend WithEvents Label4 As Label
     Friend WithEvents Label3 As Label

@@ -832,7 +832,7 @@ Public Class Form1
         tp.SetToolTip(txtNumero, "Digite o número da NF-e e tecle enter")
         tp.SetToolTip(btnGerar, "Clique para Autorizar a NF-e")
         tp.SetToolTip(cmdConsultaSituacao, "Clique para consultar se a NF-e está autorizada")
-        tp.SetToolTip(Button2, "Pesquisa NF-e")
+        tp.SetToolTip(btnProcurar, "Pesquisa NF-e")
         tp.SetToolTip(btnCancelar, "Cancela NF-e selecionada")
         tp.SetToolTip(cmdAbrirCarta, "Cria CC-e para a NF-e selecionada")
 
@@ -891,7 +891,7 @@ Public Class Form1
         Application.Exit()
     End Sub
 
-    Private Sub Button2_Click_1(sender As Object, e As EventArgs) Handles Button2.Click
+    Private Sub btnProcurar_Click(sender As Object, e As EventArgs) Handles btnProcurar.Click
         ' Falls back on the hidden filial box when no invoice has set Geral.CodFilial; CLng throws
         ' if that box is empty.
         If Geral.CodFilial = 0 Then
