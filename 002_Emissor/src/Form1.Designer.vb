@@ -74,7 +74,7 @@ Partial Class Form1
         Me.btnInutilizar = New System.Windows.Forms.Button()
         Me.cmdAbrirCarta = New System.Windows.Forms.Button()
         Me.btnProcurar = New System.Windows.Forms.Button()
-        Me.Button1 = New System.Windows.Forms.Button()
+        Me.btnSair = New System.Windows.Forms.Button()
         Me.btnGerar = New System.Windows.Forms.Button()
         Me.btnCancelar = New System.Windows.Forms.Button()
         Me.cmdConsultaSituacao = New System.Windows.Forms.Button()
@@ -591,17 +591,17 @@ Partial Class Form1
         Me.btnProcurar.TextAlign = System.Drawing.ContentAlignment.MiddleRight
         Me.btnProcurar.UseVisualStyleBackColor = False
         '
-        'Button1
+        'btnSair
         '
-        Me.Button1.BackColor = System.Drawing.SystemColors.ControlLight
-        Me.Button1.Image = My.Resources.Resources.exit_24x24
-        Me.Button1.ImageAlign = System.Drawing.ContentAlignment.TopCenter
-        Me.Button1.Location = New System.Drawing.Point(752, 7)
-        Me.Button1.Name = "Button1"
-        Me.Button1.Size = New System.Drawing.Size(34, 33)
-        Me.Button1.TabIndex = 25
-        Me.Button1.TextAlign = System.Drawing.ContentAlignment.BottomCenter
-        Me.Button1.UseVisualStyleBackColor = False
+        Me.btnSair.BackColor = System.Drawing.SystemColors.ControlLight
+        Me.btnSair.Image = My.Resources.Resources.exit_24x24
+        Me.btnSair.ImageAlign = System.Drawing.ContentAlignment.TopCenter
+        Me.btnSair.Location = New System.Drawing.Point(752, 7)
+        Me.btnSair.Name = "btnSair"
+        Me.btnSair.Size = New System.Drawing.Size(34, 33)
+        Me.btnSair.TabIndex = 25
+        Me.btnSair.TextAlign = System.Drawing.ContentAlignment.BottomCenter
+        Me.btnSair.UseVisualStyleBackColor = False
         '
         'btnGerar
         '
@@ -704,7 +704,7 @@ Partial Class Form1
         Me.Controls.Add(Me.txtNumero)
         Me.Controls.Add(Me.Label6)
         Me.Controls.Add(Me.btnProcurar)
-        Me.Controls.Add(Me.Button1)
+        Me.Controls.Add(Me.btnSair)
         Me.Controls.Add(Me.Label4)
         Me.Controls.Add(Me.Label3)
         Me.Controls.Add(Me.txtCodigo)
@@ -741,7 +741,7 @@ Partial Class Form1
     Friend WithEvents txtNumero As TextBox
     Friend WithEvents Label6 As Label
     Friend WithEvents btnProcurar As Button
-    Friend WithEvents Button1 As Button
+    Friend WithEvents btnSair As Button
     Friend WithEvents Label4 As Label
     Friend WithEvents Label3 As Label
     Friend WithEvents txtCodigo As TextBox

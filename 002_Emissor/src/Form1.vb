@@ -887,7 +887,7 @@ Public Class Form1
         CarregaGrid()
     End Sub
 
-    Private Sub Button1_Click_1(sender As Object, e As EventArgs) Handles Button1.Click
+    Private Sub btnSair_Click(sender As Object, e As EventArgs) Handles btnSair.Click
         Application.Exit()
     End Sub
 
