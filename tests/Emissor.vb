@@ -222,7 +222,7 @@ Public Class EmissorTela
         ' Typed text that names no filial (the combo loses its pick) keeps the filial.
         busca.ComboBox1.SelectedIndex = -1
         busca.ComboBox1.Text = "XYZ"
-        busca.btnGerar.PerformClick()
+        busca.btnPesquisar.PerformClick()
         Assert.Equal(1, NFE.Geral.CodFilial)
         Dim linhas = busca.Grid.Rows.Cast(Of Windows.Forms.DataGridViewRow).Where(Function(r) Not r.IsNewRow).ToList
         Assert.Contains(linhas, Function(r) CInt(r.Cells(0).Value) = 210)

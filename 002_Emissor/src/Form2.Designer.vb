@@ -27,7 +27,7 @@ Partial Class Form2
         Dim DataGridViewCellStyle5 As System.Windows.Forms.DataGridViewCellStyle = New System.Windows.Forms.DataGridViewCellStyle()
         Me.Grid = New System.Windows.Forms.DataGridView()
         Me.ComboBox1 = New System.Windows.Forms.ComboBox()
-        Me.btnGerar = New System.Windows.Forms.Button()
+        Me.btnPesquisar = New System.Windows.Forms.Button()
         Me.chkDigitacao = New System.Windows.Forms.CheckBox()
         Me.chkRejeitada = New System.Windows.Forms.CheckBox()
         Me.chkAutorizadoUso = New System.Windows.Forms.CheckBox()
@@ -80,15 +80,15 @@ Partial Class Form2
         Me.ComboBox1.Size = New System.Drawing.Size(128, 21)
         Me.ComboBox1.TabIndex = 30
         '
-        'btnGerar
+        'btnPesquisar
         '
-        Me.btnGerar.BackColor = System.Drawing.SystemColors.ControlLight
-        Me.btnGerar.Location = New System.Drawing.Point(859, 4)
-        Me.btnGerar.Name = "btnGerar"
-        Me.btnGerar.Size = New System.Drawing.Size(116, 21)
-        Me.btnGerar.TabIndex = 31
-        Me.btnGerar.Text = "Pesquisar"
-        Me.btnGerar.UseVisualStyleBackColor = False
+        Me.btnPesquisar.BackColor = System.Drawing.SystemColors.ControlLight
+        Me.btnPesquisar.Location = New System.Drawing.Point(859, 4)
+        Me.btnPesquisar.Name = "btnPesquisar"
+        Me.btnPesquisar.Size = New System.Drawing.Size(116, 21)
+        Me.btnPesquisar.TabIndex = 31
+        Me.btnPesquisar.Text = "Pesquisar"
+        Me.btnPesquisar.UseVisualStyleBackColor = False
         '
         'chkDigitacao
         '
@@ -187,7 +187,7 @@ Partial Class Form2
         Me.Controls.Add(Me.Dt2)
         Me.Controls.Add(Me.Label1)
         Me.Controls.Add(Me.Dt1)
-        Me.Controls.Add(Me.btnGerar)
+        Me.Controls.Add(Me.btnPesquisar)
         Me.Controls.Add(Me.chkCancelada)
         Me.Controls.Add(Me.chkImpresso)
         Me.Controls.Add(Me.chkInutilizada)
@@ -206,7 +206,7 @@ Partial Class Form2
     End Sub
     Friend WithEvents Grid As System.Windows.Forms.DataGridView
     Friend WithEvents ComboBox1 As System.Windows.Forms.ComboBox
-    Friend WithEvents btnGerar As System.Windows.Forms.Button
+    Friend WithEvents btnPesquisar As System.Windows.Forms.Button
     Friend WithEvents chkDigitacao As System.Windows.Forms.CheckBox
     Friend WithEvents chkRejeitada As System.Windows.Forms.CheckBox
     Friend WithEvents chkAutorizadoUso As System.Windows.Forms.CheckBox

@@ -68,7 +68,7 @@ Public Class Form2
         SQL += " INNER JOIN cCliente ON cNFE.cliCodigo = cCliente.cliCodigo "
         SQL += " INNER JOIN cFilial ON cNFE.filCodigo = cFilial.filCodigo"
         ' The branch comes from NFE.Geral.CodFilial, not from ComboBox1. A new pick in the combo
-        ' only takes effect once btnGerar copies it there.
+        ' only takes effect once btnPesquisar copies it there.
         SQL += " WHERE cNFe.filCodigo = " & NFE.Geral.CodFilial
         SQL += " AND nfeDataCadastro between '" & dtini & "'"
         SQL += " AND '" & dtfin & "'"
@@ -137,7 +137,7 @@ Public Class Form2
 
     End Sub
 
-    Private Sub btnGerar_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnGerar.Click
+    Private Sub btnPesquisar_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnPesquisar.Click
         ' CarregaGrid reads the branch from this shared value, so it has to be set before the
         ' reload.
         ' Text that matches no branch leaves SelectedValue empty and the branch as it was.
