@@ -220,8 +220,8 @@ Public Class EmissorTela
         Assert.True(busca.chkAutorizadoUso.Checked)
         Assert.False(busca.chkDigitacao.Checked)
         ' Typed text that names no filial (the combo loses its pick) keeps the filial.
-        busca.ComboBox1.SelectedIndex = -1
-        busca.ComboBox1.Text = "XYZ"
+        busca.ComboFilial.SelectedIndex = -1
+        busca.ComboFilial.Text = "XYZ"
         busca.btnPesquisar.PerformClick()
         Assert.Equal(1, NFE.Geral.CodFilial)
         Dim linhas = busca.Grid.Rows.Cast(Of Windows.Forms.DataGridViewRow).Where(Function(r) Not r.IsNewRow).ToList

@@ -26,7 +26,7 @@ Partial Class Form2
         Dim DataGridViewCellStyle4 As System.Windows.Forms.DataGridViewCellStyle = New System.Windows.Forms.DataGridViewCellStyle()
         Dim DataGridViewCellStyle5 As System.Windows.Forms.DataGridViewCellStyle = New System.Windows.Forms.DataGridViewCellStyle()
         Me.Grid = New System.Windows.Forms.DataGridView()
-        Me.ComboBox1 = New System.Windows.Forms.ComboBox()
+        Me.ComboFilial = New System.Windows.Forms.ComboBox()
         Me.btnPesquisar = New System.Windows.Forms.Button()
         Me.chkDigitacao = New System.Windows.Forms.CheckBox()
         Me.chkRejeitada = New System.Windows.Forms.CheckBox()
@@ -72,13 +72,13 @@ Partial Class Form2
         Me.Grid.Size = New System.Drawing.Size(970, 354)
         Me.Grid.TabIndex = 0
         '
-        'ComboBox1
+        'ComboFilial
         '
-        Me.ComboBox1.FormattingEnabled = True
-        Me.ComboBox1.Location = New System.Drawing.Point(5, 5)
-        Me.ComboBox1.Name = "ComboBox1"
-        Me.ComboBox1.Size = New System.Drawing.Size(128, 21)
-        Me.ComboBox1.TabIndex = 30
+        Me.ComboFilial.FormattingEnabled = True
+        Me.ComboFilial.Location = New System.Drawing.Point(5, 5)
+        Me.ComboFilial.Name = "ComboFilial"
+        Me.ComboFilial.Size = New System.Drawing.Size(128, 21)
+        Me.ComboFilial.TabIndex = 30
         '
         'btnPesquisar
         '
@@ -194,7 +194,7 @@ Partial Class Form2
         Me.Controls.Add(Me.chkAutorizadoUso)
         Me.Controls.Add(Me.chkRejeitada)
         Me.Controls.Add(Me.chkDigitacao)
-        Me.Controls.Add(Me.ComboBox1)
+        Me.Controls.Add(Me.ComboFilial)
         Me.Controls.Add(Me.Grid)
         Me.Name = "Form2"
         Me.StartPosition = System.Windows.Forms.FormStartPosition.CenterScreen
@@ -205,7 +205,7 @@ Partial Class Form2
 
     End Sub
     Friend WithEvents Grid As System.Windows.Forms.DataGridView
-    Friend WithEvents ComboBox1 As System.Windows.Forms.ComboBox
+    Friend WithEvents ComboFilial As System.Windows.Forms.ComboBox
     Friend WithEvents btnPesquisar As System.Windows.Forms.Button
     Friend WithEvents chkDigitacao As System.Windows.Forms.CheckBox
     Friend WithEvents chkRejeitada As System.Windows.Forms.CheckBox

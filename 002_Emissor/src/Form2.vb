@@ -28,7 +28,7 @@ Public Class Form2
         Adapter = db.ExecutaSelect(SQL)
         Adapter.Fill(ds)
 
-        With ComboBox1
+        With ComboFilial
             .DisplayMember = "filSigla"
             .ValueMember = "filCodigo"
             .DataSource = ds.Tables(0)
@@ -38,7 +38,7 @@ Public Class Form2
 
         End With
         ' This runs after DataSource is set, so the current branch can be matched in the list.
-        ComboBox1.SelectedValue = NFE.Geral.CodFilial
+        ComboFilial.SelectedValue = NFE.Geral.CodFilial
         CarregaGrid()
 
     End Sub
@@ -67,7 +67,7 @@ Public Class Form2
         SQL += " INNER JOIN cNFeNatureza ON cNFe.natCodigo = cNFeNatureza.natCodigo"
         SQL += " INNER JOIN cCliente ON cNFE.cliCodigo = cCliente.cliCodigo "
         SQL += " INNER JOIN cFilial ON cNFE.filCodigo = cFilial.filCodigo"
-        ' The branch comes from NFE.Geral.CodFilial, not from ComboBox1. A new pick in the combo
+        ' The branch comes from NFE.Geral.CodFilial, not from ComboFilial. A new pick in the combo
         ' only takes effect once btnPesquisar copies it there.
         SQL += " WHERE cNFe.filCodigo = " & NFE.Geral.CodFilial
         SQL += " AND nfeDataCadastro between '" & dtini & "'"
@@ -133,7 +133,7 @@ Public Class Form2
         Me.Close()
     End Sub
 
-    Private Sub ComboBox1_SelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ComboBox1.SelectedIndexChanged
+    Private Sub ComboFilial_SelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ComboFilial.SelectedIndexChanged
 
     End Sub
 
@@ -141,7 +141,7 @@ Public Class Form2
         ' CarregaGrid reads the branch from this shared value, so it has to be set before the
         ' reload.
         ' Text that matches no branch leaves SelectedValue empty and the branch as it was.
-        If ComboBox1.SelectedValue IsNot Nothing Then NFE.Geral.CodFilial = ComboBox1.SelectedValue
+        If ComboFilial.SelectedValue IsNot Nothing Then NFE.Geral.CodFilial = ComboFilial.SelectedValue
 
         CarregaGrid()
     End Sub
