@@ -20,10 +20,6 @@ Public Class Form2
         Dim db As New Banco.DB
         Dim Adapter As New SqlDataAdapter
         Dim ds As New DataSet
-        Dim Show As Integer
-        Dim obj As Object
-        obj = 0
-        Show = 0
         SQL = "select filCodigo, filSigla FROM cFilial "
         Adapter = db.ExecutaSelect(SQL)
         Adapter.Fill(ds)
