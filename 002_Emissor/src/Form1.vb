@@ -867,12 +867,12 @@ Public Class Form1
 
     Private Sub btnCancelar_Click(sender As Object, e As EventArgs) Handles btnCancelar.Click
 
-        Dim MsgBoxButtons As MsgBoxResult
+        Dim Resposta As MsgBoxResult
 
-        MsgBoxButtons = MessageBox.Show("Cancelar NF-e selecionada?",
+        Resposta = MessageBox.Show("Cancelar NF-e selecionada?",
                                      "Atenção!", MessageBoxButtons.YesNo)
 
-        If MsgBoxButtons = MsgBoxResult.Yes Then
+        If Resposta = MsgBoxResult.Yes Then
             ' Show is modeless, so this handler returns before any justification is entered.
             FormJustificativa.Show()
         Else
@@ -1011,12 +1011,12 @@ Public Class Form1
 
     Private Sub btnInutilizar_Click(sender As Object, e As EventArgs) Handles btnInutilizar.Click
 
-        Dim MsgBoxButtons As MsgBoxResult
+        Dim Resposta As MsgBoxResult
 
-        MsgBoxButtons = MessageBox.Show("Inutilizar faixa de números não utilizados?",
+        Resposta = MessageBox.Show("Inutilizar faixa de números não utilizados?",
                                   "Atenção!", MessageBoxButtons.YesNo)
 
-        If MsgBoxButtons = MsgBoxResult.Yes Then
+        If Resposta = MsgBoxResult.Yes Then
 
             ' The range-voiding section sits below y 434, so the form moves to the top and grows
             ' to 591 to show it. The letter controls are hidden to make room.
