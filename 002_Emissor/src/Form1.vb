@@ -665,7 +665,7 @@ Public Class Form1
         Dim Route As New NFE.NFeRoute.NFeRoute
 
         ' Distribution runs per filial, not per invoice.
-        Route.Distribuir(CInt(Geral.CodFilial))
+        Route.Distribuir(Geral.CodFilial)
 
         txtResultado.Text = Route.Retorno
 
@@ -1059,7 +1059,7 @@ Public Class Form1
         Dim Route As New NFE.NFeRoute.NFeRoute
 
         ' Unlike Distribuir, the returned text is not shown.
-        Route.Distribuir(CInt(Geral.CodFilial))
+        Route.Distribuir(Geral.CodFilial)
 
     End Sub
 End Class
