@@ -1936,7 +1936,7 @@ Namespace ValmeNo
             ''' Same flow as Encerramento for the cancellation event (tpEvento 110111), with a fixed
             ''' justification text and StatusMDFE 4 at the end.
             ''' </summary>
-            Public Sub CancelarMDFe(ByVal nCertificado As String, ByVal iCodigo As Integer, ByVal nProtocolo As String, ByVal ChaveMDF As String) Implements iMDFeNFe.CancelarMdfe
+            Public Sub CancelarMDFe(ByVal nCertificado As String, ByVal iCodigo As Integer, ByVal nProtocolo As String, ByVal ChaveMDF As String) Implements iMDFeNFe.CancelarMDFe
 
                 Dim CaminhoDeGravacaoMDFe As String = "C:\Program Files\VALMENO\MDFe\NFe\cancelados"
                 If Not System.IO.Directory.Exists(CaminhoDeGravacaoMDFe) Then
