@@ -2251,15 +2251,15 @@ Public Class MDFE
         CabRodape = "</enviMDFe>"
 
         Dim _Cabecalho As Xml.XmlNode
-        Dim __CabCabecalho_ As System.Xml.XmlDocument
-        __CabCabecalho_ = New Xml.XmlDocument
-        __CabCabecalho_.PreserveWhitespace = True
+        Dim doc As System.Xml.XmlDocument
+        doc = New Xml.XmlDocument
+        doc.PreserveWhitespace = True
         ' The file text is spliced inside enviMDFe, so it must contain only the MDFe element. An
         ' XML declaration in it makes LoadXml throw. Whitespace is preserved so that the signed
         ' content is sent unchanged.
-        __CabCabecalho_.LoadXml(CabCabecalho & Dados & CabRodape)
+        doc.LoadXml(CabCabecalho & Dados & CabRodape)
 
-        _Cabecalho = __CabCabecalho_.DocumentElement
+        _Cabecalho = doc.DocumentElement
 
         Dim certificado As New System.Security.Cryptography.X509Certificates.X509Certificate2
         certificado = CertificadoDigital.SelecionarCertificado(nCertificado)
