@@ -2272,15 +2272,15 @@ Public Class MDFE
             CabMsg.versaoDados = "3.00"
             _mdfeservico.mdfeCabecMsgValue = CabMsg
 
-            Dim testeMdfe As System.Xml.XmlElement
+            Dim Ret As System.Xml.XmlElement
             _mdfeservico.ClientCertificates.Add(certificado)
 
             ' The response elements are walked as direct children. nRec may appear at the top
             ' level or inside infRec, and both are handled.
-            testeMdfe = _mdfeservico.mdfeRecepcaoLote(_Cabecalho)
+            Ret = _mdfeservico.mdfeRecepcaoLote(_Cabecalho)
             ' The receipt is cleared before parsing, so a response without nRec leaves it empty.
             SefazNumeroRecibo = ""
-            For Each node As Xml.XmlNode In testeMdfe
+            For Each node As Xml.XmlNode In Ret
                 If node.Name = "xMotivo" Then SefazMotivo = node.InnerText
                 If node.Name = "cStat" Then Me.SefazStatus = node.InnerText
                 If node.Name = "nRec" Then SefazNumeroRecibo = node.InnerText
@@ -2578,7 +2578,7 @@ Public Class MDFE
         certificado = CertificadoDigital.SelecionarCertificado(nCertificado)
         Dim sSitMDFe As String
 
-        Dim testeMdfe As System.Xml.XmlElement
+        Dim Ret As System.Xml.XmlElement
 
         Dim _mdfeservico As New mdfeConsultaMDF.MDFeConsulta
 
@@ -2594,23 +2594,23 @@ Public Class MDFE
         ' The Timeout is in milliseconds, so the call waits up to 200 seconds.
         _mdfeservico.Timeout = 200000
 
-        testeMdfe = _mdfeservico.mdfeConsultaMDF(Cabecalho)
+        Ret = _mdfeservico.mdfeConsultaMDF(Cabecalho)
 
         ' The situation is read by position from the concatenated text of the whole response. The
         ' match therefore depends on the exact length of the text that comes before it, and any
         ' change in those lengths shifts it.
-        If Mid(testeMdfe.InnerText, 21, 12) = "Cancelamento" Then
+        If Mid(Ret.InnerText, 21, 12) = "Cancelamento" Then
             sSitMDFe = "Cancelado"
-        ElseIf Mid(testeMdfe.InnerText, 21, 12) = "Encerramento" Then
+        ElseIf Mid(Ret.InnerText, 21, 12) = "Encerramento" Then
             sSitMDFe = "Encerrado"
-        ElseIf Mid(testeMdfe.InnerText, 21, 10) = "Autorizado" Then
+        ElseIf Mid(Ret.InnerText, 21, 10) = "Autorizado" Then
             sSitMDFe = "Autorizado"
         Else
             sSitMDFe = ""
         End If
 
         ' Each protMDFe resets the Sefaz fields, so with several protocols the last one wins.
-        For Each node As System.Xml.XmlNode In testeMdfe
+        For Each node As System.Xml.XmlNode In Ret
             sXmlProtMDFe = ""
             sArquivoXml = ""
             If node.Name = "protMDFe" Then
@@ -2678,7 +2678,7 @@ Public Class MDFE
             End If
         Next
         If Me.SefazMotivo = "" Then
-            For Each node As System.Xml.XmlNode In testeMdfe
+            For Each node As System.Xml.XmlNode In Ret
                 If node.Name = "xMotivo" Then Me.SefazMotivo = "Situação Atual: " + node.InnerText
             Next
         End If
