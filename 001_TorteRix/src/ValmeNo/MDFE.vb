@@ -1840,8 +1840,8 @@ Public Class MDFE
         ' Loading supplies the issuer UF, environment and CNPJ, plus the destination state and
         ' municipality used as closing place.
         Me.CarregaCampos(iCodigo)
-        Dim rodovia As String
-        rodovia = "C:\Program Files\VALMENO"
+        Dim Diretorio As String
+        Diretorio = "C:\Program Files\VALMENO"
 
         chave = endArquivoAssinado & "\enc" & ChaveMDF & ".xml"
         Dim ID As String
@@ -1917,7 +1917,7 @@ Public Class MDFE
             root = doc.DocumentElement
 
             ' Validation must be the last thing to set Retorno before the comparison below.
-            Me.ValidarMDFe(chave, rodovia & "\MDFe\Schemas\eventoMDFe_v3.00.xsd")
+            Me.ValidarMDFe(chave, Diretorio & "\MDFe\Schemas\eventoMDFe_v3.00.xsd")
 
             ' Only a file that passed the schema is sent.
             If Me.Retorno = "Arquivo Validado Com Sucesso!" Then
@@ -1977,8 +1977,8 @@ Public Class MDFE
         Dim endArquivoAssinado As String
         endArquivoAssinado = "C:\Program Files\VALMENO\MDFe\encerrados"
         If Not System.IO.Directory.Exists(endArquivoAssinado) Then System.IO.Directory.CreateDirectory(endArquivoAssinado)
-        Dim rodovia As String
-        rodovia = "C:\Program Files\VALMENO"
+        Dim Diretorio As String
+        Diretorio = "C:\Program Files\VALMENO"
 
         chave = endArquivoAssinado & "\enc" & ChaveMDF & ".xml"
         Dim ID As String
@@ -2043,7 +2043,7 @@ Public Class MDFE
             Dim root As XmlNode
             root = doc.DocumentElement
 
-            Me.ValidarMDFe(chave, rodovia & "\MDFe\Schemas\eventoMDFe_v3.00.xsd")
+            Me.ValidarMDFe(chave, Diretorio & "\MDFe\Schemas\eventoMDFe_v3.00.xsd")
 
             If Me.Retorno = "Arquivo Validado Com Sucesso!" Then
                 'Aqui vai o codigo de envio para Transmissão.
@@ -2097,10 +2097,10 @@ Public Class MDFE
         endArquivoAssinado = "C:\Program Files\VALMENO\MDFe\cancelados"
         If Not System.IO.Directory.Exists(endArquivoAssinado) Then System.IO.Directory.CreateDirectory(endArquivoAssinado)
         Me.CarregaCampos(iCodigo)
-        Dim rodovia As String
+        Dim Diretorio As String
         ' Windows paths ignore case, so this is the same folder as the VALMENO paths used
         ' elsewhere.
-        rodovia = "C:\Program Files\Valmeno"
+        Diretorio = "C:\Program Files\Valmeno"
 
         chave = endArquivoAssinado & "\can" & ChaveMDF & ".xml"
         Dim ID As String
@@ -2165,7 +2165,7 @@ Public Class MDFE
             Dim root As XmlNode
             root = doc.DocumentElement
 
-            Me.ValidarMDFe(chave, rodovia & "\MDFe\Schemas\eventoMDFe_v3.00.xsd")
+            Me.ValidarMDFe(chave, Diretorio & "\MDFe\Schemas\eventoMDFe_v3.00.xsd")
 
             If Me.Retorno = "Arquivo Validado Com Sucesso!" Then
                 'Aqui vai o codigo de envio para Transmissão.

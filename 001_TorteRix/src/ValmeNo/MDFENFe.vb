@@ -1865,10 +1865,10 @@ Namespace ValmeNo
 
                     Dim el As XmlNode
                     el = doci.DocumentElement
-                    Dim schema = "C:\Program Files\VALMENO"
+                    Dim Diretorio = "C:\Program Files\VALMENO"
 
                     'Torna as Validações Necessárias
-                    ValidarMDFe(arquivo, schema & "\MDFe\Schemas\eventoMDFe_v3.00.xsd")
+                    ValidarMDFe(arquivo, Diretorio & "\MDFe\Schemas\eventoMDFe_v3.00.xsd")
 
                     ' Only the exact success text from ValidarMDFe lets the event be sent; any
                     ' other text goes to MsgErro.
@@ -2021,10 +2021,10 @@ Namespace ValmeNo
 
                     Dim el As XmlNode
                     el = doci.DocumentElement
-                    Dim schema = "C:\Program Files\Valmeno"
+                    Dim Diretorio = "C:\Program Files\Valmeno"
 
                     'Torna as Validações Necessárias
-                    ValidarMDFe(arquivo, schema & "\MDFe\Schemas\eventoMDFe_v3.00.xsd")
+                    ValidarMDFe(arquivo, Diretorio & "\MDFe\Schemas\eventoMDFe_v3.00.xsd")
 
                     If Retorno = "Arquivo Validado Com Sucesso!" Then
                         Dim x509 As New X509Certificate2
