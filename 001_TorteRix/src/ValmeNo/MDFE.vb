@@ -1907,12 +1907,9 @@ Public Class MDFE
             Dim str_ArquivoXml As String = arquivoXmlAssinado.ReadToEnd()
             arquivoXmlAssinado.Close()
 
-            Dim teste As String
-            teste = str_ArquivoXml
-
             Dim doc As New System.Xml.XmlDocument()
             doc.PreserveWhitespace = True ' isso aqui é muito importante para validacao
-            doc.LoadXml(teste)
+            doc.LoadXml(str_ArquivoXml)
             Dim root As XmlNode
             root = doc.DocumentElement
 
@@ -2034,12 +2031,9 @@ Public Class MDFE
             Dim str_ArquivoXml As String = arquivoXmlAssinado.ReadToEnd()
             arquivoXmlAssinado.Close()
 
-            Dim teste As String
-            teste = str_ArquivoXml
-
             Dim doc As New System.Xml.XmlDocument()
             doc.PreserveWhitespace = True ' isso aqui é muito importante para validacao
-            doc.LoadXml(teste)
+            doc.LoadXml(str_ArquivoXml)
             Dim root As XmlNode
             root = doc.DocumentElement
 
@@ -2156,12 +2150,9 @@ Public Class MDFE
             Dim str_ArquivoXml As String = arquivoXmlAssinado.ReadToEnd()
             arquivoXmlAssinado.Close()
 
-            Dim teste As String
-            teste = str_ArquivoXml
-
             Dim doc As New System.Xml.XmlDocument()
             doc.PreserveWhitespace = True ' isso aqui é muito importante para validacao
-            doc.LoadXml(teste)
+            doc.LoadXml(str_ArquivoXml)
             Dim root As XmlNode
             root = doc.DocumentElement
 
@@ -2225,7 +2216,6 @@ Public Class MDFE
         Dim ds As New DataSet
 
         Dim cUF As String
-        Dim Dados As String
 
         Dim sEndArquivoServico As String = ""
 
@@ -2239,8 +2229,6 @@ Public Class MDFE
         Dim sXml As String
         sXml = fs.ReadToEnd()
         fs.Close()
-
-        Dados = sXml
 
         Dim CabCabecalho As String = "<?xml version=""1.0"" encoding=""utf-8""?><soap12:Envelope xmlns:xsi=""http://www.w3.org/2001/XMLSchema-instance"" xmlns:xsd=""http://www.w3.org/2001/XMLSchema"" xmlns:soap12=""http://www.w3.org/2003/05/soap-envelope""><soap12:Header><mdfeCabecMsg xmlns=""http://www.portalfiscal.inf.br/mdfe/wsdl/MdfeRecepcao""><cUF>" & cUF & "</cUF><versaoDados>3.00</versaoDados></mdfeCabecMsg></soap12:Header><soap12:Body><mdfeDadosMsg xmlns=""http://www.portalfiscal.inf.br/mdfe/wsdl/MdfeRecepcao""><enviMDFe versao=""3.00"" xmlns=""http://www.portalfiscal.inf.br/mdfe"">"
         Dim CabRodape As String = "</enviMDFe></mdfeDadosMsg></soap12:Body></soap12:Envelope>"
@@ -2257,7 +2245,7 @@ Public Class MDFE
         ' The file text is spliced inside enviMDFe, so it must contain only the MDFe element. An
         ' XML declaration in it makes LoadXml throw. Whitespace is preserved so that the signed
         ' content is sent unchanged.
-        doc.LoadXml(CabCabecalho & Dados & CabRodape)
+        doc.LoadXml(CabCabecalho & sXml & CabRodape)
 
         _Cabecalho = doc.DocumentElement
 

@@ -1853,15 +1853,12 @@ Namespace ValmeNo
                     lerXML = objStreamReader.ReadToEnd()
                     objStreamReader.Close()
 
-                    Dim VerXML As String
-                    VerXML = lerXML
-
                     'Monta o Nó a ser enviado
                     Dim doci As New xmlDocument()
                     ' Whitespace is preserved so the signed content is sent exactly as written.
                     ' Reformatting it would change the bytes the signature covers.
                     doci.PreserveWhitespace = True
-                    doci.LoadXml(VerXML)
+                    doci.LoadXml(lerXML)
 
                     Dim el As XmlNode
                     el = doci.DocumentElement
@@ -2011,13 +2008,10 @@ Namespace ValmeNo
                     lerXML = objStreamReader.ReadToEnd()
                     objStreamReader.Close()
 
-                    Dim VerXML As String
-                    VerXML = lerXML
-
                     'Monta o Nó a ser enviado
                     Dim doci As New xmlDocument()
                     doci.PreserveWhitespace = True
-                    doci.LoadXml(VerXML)
+                    doci.LoadXml(lerXML)
 
                     Dim el As XmlNode
                     el = doci.DocumentElement
@@ -2102,9 +2096,6 @@ Namespace ValmeNo
                 lerXML = objStreamReader.ReadToEnd()
                 objStreamReader.Close()
 
-                Dim VerXML As String
-                VerXML = lerXML
-
                 'Monta o Nó a ser enviado
                 Dim cabecMsg As String = "<?xml version=""1.0"" encoding=""utf-8""?><soap12:Envelope xmlns:xsi=""http://www.w3.org/2001/XMLSchema-instance"" xmlns:xsd=""http://www.w3.org/2001/XMLSchema"" xmlns:soap12=""http://www.w3.org/2003/05/soap-envelope""><soap12:Header><mdfeCabecMsg xmlns=""http://www.portalfiscal.inf.br/mdfe/wsdl/MdfeRecepcao""><cUF>" & UFCodigo & "</cUF><versaoDados>1.00</versaoDados></mdfeCabecMsg></soap12:Header><soap12:Body><mdfeDadosMsg xmlns=""http://www.portalfiscal.inf.br/mdfe/wsdl/MdfeRecepcao""><enviMDFe versao=""1.00"" xmlns=""http://www.portalfiscal.inf.br/mdfe"">"
                 Dim cabecMsg2 As String = "</enviMDFe></mdfeDadosMsg></soap12:Body></soap12:Envelope>"
@@ -2121,7 +2112,7 @@ Namespace ValmeNo
                 ' The file text is spliced between the wrapper tags, so it must hold only the MDFe
                 ' element. An XML declaration at its start would land mid-document, and LoadXml
                 ' would throw.
-                doci.LoadXml(cabecMsg & VerXML & cabecMsg2)
+                doci.LoadXml(cabecMsg & lerXML & cabecMsg2)
 
                 el = doci.DocumentElement
 
