@@ -1765,23 +1765,22 @@ Public Class MDFE
     ''' through Retorno, and callers compare it with the exact success text below.
     ''' </summary>
     Public Sub ValidarMDFe(ByVal arquivo As String, ByVal SchemaNf As String) Implements iMDFe.ValidarMDFe
-        Dim objCte As XmlDocument = New XmlDocument
-        Dim strRetPathXML As String = arquivo
+        Dim doc As XmlDocument = New XmlDocument
         ' With no resolver, loading does not fetch external DTDs or entities.
-        objCte.XmlResolver = Nothing
-        objCte.Load(strRetPathXML)
+        doc.XmlResolver = Nothing
+        doc.Load(arquivo)
         ' The document is copied to a memory stream, so validation reads the parsed content and
         ' not the file handle.
-        Dim strmCTE As System.IO.Stream = New System.IO.MemoryStream
-        objCte.Save(strmCTE)
-        strmCTE.Flush()
-        strmCTE.Position = 0
+        Dim stm As System.IO.Stream = New System.IO.MemoryStream
+        doc.Save(stm)
+        stm.Flush()
+        stm.Position = 0
 
         Dim Erro As String = ""
-        If Not objCte Is Nothing Then
+        If Not doc Is Nothing Then
             If System.IO.File.Exists(SchemaNf) = True Then
 
-                Dim readerLeitor As New System.IO.StreamReader(strmCTE)
+                Dim readerLeitor As New System.IO.StreamReader(stm)
                 Dim readerTexto As New Xml.XmlTextReader(readerLeitor)
                 ' XmlValidatingReader is obsolete in .NET but still validates against the schema
                 ' collection added below.
