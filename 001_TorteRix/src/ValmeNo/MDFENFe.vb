@@ -2227,10 +2227,10 @@ Namespace ValmeNo
                 Dim Ws As New mdfeRetRecepcao.MDFeRetRecepcao
                 Ws.Url = "https://mdfe.svrs.rs.gov.br/ws/MDFeRetRecepcao/MDFeRetRecepcao.asmx"
 
-                Dim CTeCabec As New mdfeRetRecepcao.mdfeCabecMsg
-                CTeCabec.cUF = UFCodigo
-                CTeCabec.versaoDados = "3.00"
-                Ws.mdfeCabecMsgValue = CTeCabec
+                Dim cabec As New mdfeRetRecepcao.mdfeCabecMsg
+                cabec.cUF = UFCodigo
+                cabec.versaoDados = "3.00"
+                Ws.mdfeCabecMsgValue = cabec
 
                 Ws.ClientCertificates.Add(x509)
                 ' The timeout is in milliseconds: 200000 is 200 seconds.
@@ -2405,10 +2405,10 @@ Namespace ValmeNo
                 Dim Ws As New mdfeConsultaMDF.MDFeConsulta
                 Ws.Url = "https://mdfe.svrs.rs.gov.br/ws/MDFeConsulta/MDFeConsulta.asmx"
 
-                Dim CTeCabec As New mdfeConsultaMDF.mdfeCabecMsg
-                CTeCabec.cUF = UFCodigo
-                CTeCabec.versaoDados = "3.00"
-                Ws.mdfeCabecMsgValue = CTeCabec
+                Dim cabec As New mdfeConsultaMDF.mdfeCabecMsg
+                cabec.cUF = UFCodigo
+                cabec.versaoDados = "3.00"
+                Ws.mdfeCabecMsgValue = cabec
                 Ws.ClientCertificates.Add(x509)
                 ' 200000 milliseconds is 200 seconds.
                 Ws.Timeout = 200000
