@@ -1832,7 +1832,7 @@ Public Class MDFE
     ''' data loaded from manifest iCodigo. Errors go to MsgErro and are not rethrown.
     ''' </summary>
     Public Sub Encerramento(ByVal nCertificado As String, iCodigo As Integer, ByVal nProtocolo As String, ByVal ChaveMDF As String) Implements iMDFe.Encerramento
-        Dim chave As String
+        Dim arquivo As String
         Dim endArquivoAssinado As String
         endArquivoAssinado = "C:\Program Files\VALMENO\MDFe\encerrados"
         If Not System.IO.Directory.Exists(endArquivoAssinado) Then System.IO.Directory.CreateDirectory(endArquivoAssinado)
@@ -1842,14 +1842,14 @@ Public Class MDFE
         Dim Diretorio As String
         Diretorio = "C:\Program Files\VALMENO"
 
-        chave = endArquivoAssinado & "\enc" & ChaveMDF & ".xml"
+        arquivo = endArquivoAssinado & "\enc" & ChaveMDF & ".xml"
         Dim ID As String
         ' The Id is "ID", then tpEvento, then the 44-character key, then nSeqEvento. It must match
         ' the tpEvento and nSeqEvento elements written below.
         ID = "ID" & "110112" & ChaveMDF & "01"
 
         ' The writer is created before the Try, so a failure to open the file reaches the caller.
-        Dim objGravaXML As New Xml.XmlTextWriter(chave, Nothing)
+        Dim objGravaXML As New Xml.XmlTextWriter(arquivo, Nothing)
         Try
             Me.Retorno = ""
             objGravaXML.WriteStartDocument()
@@ -1897,12 +1897,12 @@ Public Class MDFE
 
             ' The code then expects the signer to have written the signed copy as
             ' enc<key>_Assinado.xml in the same folder.
-            Call CertificadoDigital.AssinarMDFeEncerramento(chave, CertificadoDigital.SelecionarCertificado(nCertificado), "infEvento", iCodigo)
+            Call CertificadoDigital.AssinarMDFeEncerramento(arquivo, CertificadoDigital.SelecionarCertificado(nCertificado), "infEvento", iCodigo)
 
-            ' From here on chave holds the signed file path, not a key.
-            chave = endArquivoAssinado + "\enc" + ChaveMDF + "_Assinado.xml"
+            ' From here on arquivo holds the signed file path.
+            arquivo = endArquivoAssinado + "\enc" + ChaveMDF + "_Assinado.xml"
 
-            Dim arquivoXmlAssinado As System.IO.StreamReader = System.IO.File.OpenText(chave)
+            Dim arquivoXmlAssinado As System.IO.StreamReader = System.IO.File.OpenText(arquivo)
             Dim str_ArquivoXml As String = arquivoXmlAssinado.ReadToEnd()
             arquivoXmlAssinado.Close()
 
@@ -1913,7 +1913,7 @@ Public Class MDFE
             root = doc.DocumentElement
 
             ' Validation must be the last thing to set Retorno before the comparison below.
-            Me.ValidarMDFe(chave, Diretorio & "\MDFe\Schemas\eventoMDFe_v3.00.xsd")
+            Me.ValidarMDFe(arquivo, Diretorio & "\MDFe\Schemas\eventoMDFe_v3.00.xsd")
 
             ' Only a file that passed the schema is sent.
             If Me.Retorno = "Arquivo Validado Com Sucesso!" Then
@@ -1969,18 +1969,18 @@ Public Class MDFE
     Public Sub Encerramento2(ByVal nCertificado As String, CNPJ As String, codIBGEEstado As String,
                              codIBGEOrgao As String, codIBGEMunicipio As String, ByVal nProtocolo As String, ByVal ChaveMDF As String) Implements iMDFe.Encerramento2
 
-        Dim chave As String
+        Dim arquivo As String
         Dim endArquivoAssinado As String
         endArquivoAssinado = "C:\Program Files\VALMENO\MDFe\encerrados"
         If Not System.IO.Directory.Exists(endArquivoAssinado) Then System.IO.Directory.CreateDirectory(endArquivoAssinado)
         Dim Diretorio As String
         Diretorio = "C:\Program Files\VALMENO"
 
-        chave = endArquivoAssinado & "\enc" & ChaveMDF & ".xml"
+        arquivo = endArquivoAssinado & "\enc" & ChaveMDF & ".xml"
         Dim ID As String
         ID = "ID" & "110112" & ChaveMDF & "01"
 
-        Dim objGravaXML As New Xml.XmlTextWriter(chave, Nothing)
+        Dim objGravaXML As New Xml.XmlTextWriter(arquivo, Nothing)
         Try
             Me.Retorno = ""
             objGravaXML.WriteStartDocument()
@@ -2022,11 +2022,11 @@ Public Class MDFE
             Me.Retorno = "MDFe Encerrado"
 
             ' The signed copy is expected next to the unsigned file with the _Assinado suffix.
-            Call CertificadoDigital.AssinarMDFeEncerramento2(chave, CertificadoDigital.SelecionarCertificado(nCertificado), "infEvento")
+            Call CertificadoDigital.AssinarMDFeEncerramento2(arquivo, CertificadoDigital.SelecionarCertificado(nCertificado), "infEvento")
 
-            chave = endArquivoAssinado + "\enc" + ChaveMDF + "_Assinado.xml"
+            arquivo = endArquivoAssinado + "\enc" + ChaveMDF + "_Assinado.xml"
 
-            Dim arquivoXmlAssinado As System.IO.StreamReader = System.IO.File.OpenText(chave)
+            Dim arquivoXmlAssinado As System.IO.StreamReader = System.IO.File.OpenText(arquivo)
             Dim str_ArquivoXml As String = arquivoXmlAssinado.ReadToEnd()
             arquivoXmlAssinado.Close()
 
@@ -2036,7 +2036,7 @@ Public Class MDFE
             Dim root As XmlNode
             root = doc.DocumentElement
 
-            Me.ValidarMDFe(chave, Diretorio & "\MDFe\Schemas\eventoMDFe_v3.00.xsd")
+            Me.ValidarMDFe(arquivo, Diretorio & "\MDFe\Schemas\eventoMDFe_v3.00.xsd")
 
             If Me.Retorno = "Arquivo Validado Com Sucesso!" Then
                 'Aqui vai o codigo de envio para Transmissão.
@@ -2085,7 +2085,7 @@ Public Class MDFE
     ''' then sets StatusMDFE to 4 when the event is registered.
     ''' </summary>
     Public Sub CancelarMDFe(ByVal nCertificado As String, iCodigo As Integer, ByVal nProtocolo As String, ByVal ChaveMDF As String) Implements iMDFe.CancelarMDFe
-        Dim chave As String
+        Dim arquivo As String
         Dim endArquivoAssinado As String
         endArquivoAssinado = "C:\Program Files\VALMENO\MDFe\cancelados"
         If Not System.IO.Directory.Exists(endArquivoAssinado) Then System.IO.Directory.CreateDirectory(endArquivoAssinado)
@@ -2095,12 +2095,12 @@ Public Class MDFE
         ' elsewhere.
         Diretorio = "C:\Program Files\Valmeno"
 
-        chave = endArquivoAssinado & "\can" & ChaveMDF & ".xml"
+        arquivo = endArquivoAssinado & "\can" & ChaveMDF & ".xml"
         Dim ID As String
         ' The Id format is the same as in the closing event, with 110111 as the event type.
         ID = "ID" & "110111" & ChaveMDF & "01"
 
-        Dim objGravaXML As New Xml.XmlTextWriter(chave, Nothing)
+        Dim objGravaXML As New Xml.XmlTextWriter(arquivo, Nothing)
         Try
             Me.Retorno = ""
             objGravaXML.WriteStartDocument()
@@ -2141,11 +2141,11 @@ Public Class MDFE
             Me.MsgErro = String.Empty
             Me.Retorno = "MDFe Encerrado"
 
-            Call CertificadoDigital.AssinarMDFeEncerramento(chave, CertificadoDigital.SelecionarCertificado(nCertificado), "infEvento", 849)
+            Call CertificadoDigital.AssinarMDFeEncerramento(arquivo, CertificadoDigital.SelecionarCertificado(nCertificado), "infEvento", 849)
 
-            chave = endArquivoAssinado + "\can" + ChaveMDF + "_Assinado.xml"
+            arquivo = endArquivoAssinado + "\can" + ChaveMDF + "_Assinado.xml"
 
-            Dim arquivoXmlAssinado As System.IO.StreamReader = System.IO.File.OpenText(chave)
+            Dim arquivoXmlAssinado As System.IO.StreamReader = System.IO.File.OpenText(arquivo)
             Dim str_ArquivoXml As String = arquivoXmlAssinado.ReadToEnd()
             arquivoXmlAssinado.Close()
 
@@ -2155,7 +2155,7 @@ Public Class MDFE
             Dim root As XmlNode
             root = doc.DocumentElement
 
-            Me.ValidarMDFe(chave, Diretorio & "\MDFe\Schemas\eventoMDFe_v3.00.xsd")
+            Me.ValidarMDFe(arquivo, Diretorio & "\MDFe\Schemas\eventoMDFe_v3.00.xsd")
 
             If Me.Retorno = "Arquivo Validado Com Sucesso!" Then
                 'Aqui vai o codigo de envio para Transmissão.
