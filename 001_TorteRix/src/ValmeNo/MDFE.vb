@@ -1573,14 +1573,14 @@ Public Class MDFE
             sql = sql & "WHERE cteChave is not null AND len(cteChave)>40 AND dManifestoCTE.manCodigo = " & Codigo
             da = db.ExecutaSelect(sql)
             da.Fill(ds)
-            Dim tot2 As Integer
-            Dim c2 As Integer
-            tot2 = ds.Tables(0).Rows.Count - 1
+            Dim ultimoCTe As Integer
+            Dim nCTe As Integer
+            ultimoCTe = ds.Tables(0).Rows.Count - 1
 
-            ' With no rows, tot2 is -1 and the loop body never runs.
-            For c2 = 0 To tot2
+            ' With no rows, ultimoCTe is -1 and the loop body never runs.
+            For nCTe = 0 To ultimoCTe
                 objGravaXML.WriteStartElement("infCTe")
-                objGravaXML.WriteElementString("chCTe", ds.Tables(0).Rows(c2).Item("cteChave"))
+                objGravaXML.WriteElementString("chCTe", ds.Tables(0).Rows(nCTe).Item("cteChave"))
                 objGravaXML.WriteStartElement("infUnidTransp")
                 objGravaXML.WriteElementString("tpUnidTransp", "7")
                 objGravaXML.WriteElementString("idUnidTransp", "0")
@@ -1617,24 +1617,24 @@ Public Class MDFE
             sql3 = sql3 & "AND len(cteChave)>40 AND dManifestoCTE.manCodigo = " & Codigo
             da3 = db3.ExecutaSelect(sql3)
             da3.Fill(ds3)
-            Dim tot4 As Integer
-            Dim c4 As Integer
-            tot4 = ds3.Tables(0).Rows.Count - 1
-            c4 = 0
-            Do Until c4 > tot4
-                objGravaXML.WriteElementString("nAver", ds3.Tables(0).Rows(c4).Item("ctrAverbacao"))
-                c4 = c4 + 1
+            Dim ultimaAverbacao As Integer
+            Dim nAverbacao As Integer
+            ultimaAverbacao = ds3.Tables(0).Rows.Count - 1
+            nAverbacao = 0
+            Do Until nAverbacao > ultimaAverbacao
+                objGravaXML.WriteElementString("nAver", ds3.Tables(0).Rows(nAverbacao).Item("ctrAverbacao"))
+                nAverbacao = nAverbacao + 1
             Loop
-            ' c4 is still 0 only when no CT-e has an averbacao number. In that case the fixed
+            ' nAverbacao is still 0 only when no CT-e has an averbacao number. In that case the fixed
             ' value "999" is written so that nAver is never absent.
-            If c4 = 0 Then objGravaXML.WriteElementString("nAver", "999")
+            If nAverbacao = 0 Then objGravaXML.WriteElementString("nAver", "999")
 
             objGravaXML.WriteEndElement()
 
             objGravaXML.WriteStartElement("tot")
-            ' After the For loop, c2 holds one past the last index, which is the number of infCTe
-            ' written. Three rows run 0 to 2 and leave c2 at 3, and no rows leave it at 0.
-            objGravaXML.WriteElementString("qCTe", c2)
+            ' After the For loop, nCTe holds one past the last index, which is the number of infCTe
+            ' written. Three rows run 0 to 2 and leave nCTe at 3, and no rows leave it at 0.
+            objGravaXML.WriteElementString("qCTe", nCTe)
             ' Two decimals with a point separator, so 1234.5 becomes "1234.50".
             objGravaXML.WriteElementString("vCarga", FormataNumero(Me.ValorCarga, 2))
             objGravaXML.WriteElementString("cUnid", "01")
