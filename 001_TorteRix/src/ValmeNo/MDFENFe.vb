@@ -1240,7 +1240,7 @@ Namespace ValmeNo
                 ' in the declaration. An existing file for the same key is overwritten.
                 Dim writer As New XmlTextWriter(CaminhoDeGravacaoMDFe & "\MDFe" & chave & ".xml", Nothing)
 
-                Dim qtdCtes As Integer
+                Dim qtdNFe As Integer
 
 
                 Try
@@ -1514,9 +1514,9 @@ Namespace ValmeNo
                             writer.WriteElementString("qtdRat", "0")
                             writer.WriteEndElement()
                             writer.WriteEndElement()
-                            ' qtdCtes counts only the keys actually written and becomes qNFe, so
+                            ' qtdNFe counts only the keys actually written and becomes qNFe, so
                             ' it always equals the number of infNFe elements.
-                            qtdCtes = qtdCtes + 1
+                            qtdNFe = qtdNFe + 1
                         End If
                     Next c
 
@@ -1526,7 +1526,7 @@ Namespace ValmeNo
 
 
                     writer.WriteStartElement("tot")
-                    writer.WriteElementString("qNFe", qtdCtes)
+                    writer.WriteElementString("qNFe", qtdNFe)
                     ' Two decimals with a dot, so 1234.5 becomes "1234.50".
                     writer.WriteElementString("vCarga", FormataNumero(mvarValorCarga, 2))
                     writer.WriteElementString("cUnid", "01")
