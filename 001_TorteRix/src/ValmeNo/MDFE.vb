@@ -1640,7 +1640,7 @@ Public Class MDFE
             objGravaXML.WriteElementString("cUnid", "01")
             ' Four decimals, so 850 kg becomes "850.0000". cUnid "01" above is written as a fixed
             ' literal.
-            objGravaXML.WriteElementString("qCarga", FormataNumero(Me.PesoTotal.ToString, 4))
+            objGravaXML.WriteElementString("qCarga", FormataNumero(Me.PesoTotal, 4))
             objGravaXML.WriteEndElement()
 
             objGravaXML.WriteStartElement("infAdic")

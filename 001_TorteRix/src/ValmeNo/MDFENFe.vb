@@ -1531,7 +1531,7 @@ Namespace ValmeNo
                     writer.WriteElementString("vCarga", FormataNumero(mvarValorCarga, 2))
                     writer.WriteElementString("cUnid", "01")
                     ' Four decimals, so a weight of 350.25 becomes "350.2500".
-                    writer.WriteElementString("qCarga", FormataNumero(CDbl(PesoTotal.ToString), 4))
+                    writer.WriteElementString("qCarga", FormataNumero(PesoTotal, 4))
                     writer.WriteEndElement()
 
 
