@@ -1307,11 +1307,11 @@ Public Class MDFE
     ''' check MsgErro.
     ''' </summary>
     Public Sub GerarXML(ByVal Codigo As Integer) Implements iMDFe.GerarXML
-        Dim endArquivoAssinado As String
+        Dim CaminhoDeGravacaoMDFe As String
         ' Generated files go to this fixed folder, one file per key, named MDFe<key>.xml.
         ' Generating again with the same key overwrites the earlier file.
-        endArquivoAssinado = "C:\Program Files\VALMENO\MDFe\xmlgerados"
-        If Not System.IO.Directory.Exists(endArquivoAssinado) Then System.IO.Directory.CreateDirectory(endArquivoAssinado)
+        CaminhoDeGravacaoMDFe = "C:\Program Files\VALMENO\MDFe\xmlgerados"
+        If Not System.IO.Directory.Exists(CaminhoDeGravacaoMDFe) Then System.IO.Directory.CreateDirectory(CaminhoDeGravacaoMDFe)
         ' Loading must come before GeraChave, because the key is built from the loaded UF,
         ' emission date, CNPJ, series and number.
         Me.CarregaCampos(Codigo)
@@ -1323,7 +1323,7 @@ Public Class MDFE
 
         ' The writer is created before the Try, so a failure to create the file reaches the caller
         ' instead of MsgErro. Passing Nothing as encoding makes XmlTextWriter write UTF-8.
-        Dim objGravaXML As New Xml.XmlTextWriter(endArquivoAssinado & "\MDFe" & chave & ".xml", Nothing)
+        Dim objGravaXML As New Xml.XmlTextWriter(CaminhoDeGravacaoMDFe & "\MDFe" & chave & ".xml", Nothing)
         Try
             Me.MDFeChave = chave
             ' This discards the not-found message CarregaCampos may have set.
@@ -1673,7 +1673,7 @@ Public Class MDFE
             Me.Retorno = Me.MDFeChave
             Dim objmdfe As New Xml.XmlDocument
             ' The file is read back, so the database gets exactly what was written to disk.
-            objmdfe.Load(endArquivoAssinado & "\MDFe" & chave & ".xml")
+            objmdfe.Load(CaminhoDeGravacaoMDFe & "\MDFe" & chave & ".xml")
             Dim dbc As New Banco.DB
             Dim _dataHoraAutorizado As Date
             Dim sqlgrava As String
@@ -1833,16 +1833,16 @@ Public Class MDFE
     ''' </summary>
     Public Sub Encerramento(ByVal nCertificado As String, iCodigo As Integer, ByVal nProtocolo As String, ByVal ChaveMDF As String) Implements iMDFe.Encerramento
         Dim arquivo As String
-        Dim endArquivoAssinado As String
-        endArquivoAssinado = "C:\Program Files\VALMENO\MDFe\encerrados"
-        If Not System.IO.Directory.Exists(endArquivoAssinado) Then System.IO.Directory.CreateDirectory(endArquivoAssinado)
+        Dim CaminhoDeGravacaoMDFe As String
+        CaminhoDeGravacaoMDFe = "C:\Program Files\VALMENO\MDFe\encerrados"
+        If Not System.IO.Directory.Exists(CaminhoDeGravacaoMDFe) Then System.IO.Directory.CreateDirectory(CaminhoDeGravacaoMDFe)
         ' Loading supplies the issuer UF, environment and CNPJ, plus the destination state and
         ' municipality used as closing place.
         Me.CarregaCampos(iCodigo)
         Dim Diretorio As String
         Diretorio = "C:\Program Files\VALMENO"
 
-        arquivo = endArquivoAssinado & "\enc" & ChaveMDF & ".xml"
+        arquivo = CaminhoDeGravacaoMDFe & "\enc" & ChaveMDF & ".xml"
         Dim ID As String
         ' The Id is "ID", then tpEvento, then the 44-character key, then nSeqEvento. It must match
         ' the tpEvento and nSeqEvento elements written below.
@@ -1900,7 +1900,7 @@ Public Class MDFE
             Call CertificadoDigital.AssinarMDFeEncerramento(arquivo, CertificadoDigital.SelecionarCertificado(nCertificado), "infEvento", iCodigo)
 
             ' From here on arquivo holds the signed file path.
-            arquivo = endArquivoAssinado + "\enc" + ChaveMDF + "_Assinado.xml"
+            arquivo = CaminhoDeGravacaoMDFe + "\enc" + ChaveMDF + "_Assinado.xml"
 
             Dim arquivoXmlAssinado As System.IO.StreamReader = System.IO.File.OpenText(arquivo)
             Dim str_ArquivoXml As String = arquivoXmlAssinado.ReadToEnd()
@@ -1970,13 +1970,13 @@ Public Class MDFE
                              codIBGEOrgao As String, codIBGEMunicipio As String, ByVal nProtocolo As String, ByVal ChaveMDF As String) Implements iMDFe.Encerramento2
 
         Dim arquivo As String
-        Dim endArquivoAssinado As String
-        endArquivoAssinado = "C:\Program Files\VALMENO\MDFe\encerrados"
-        If Not System.IO.Directory.Exists(endArquivoAssinado) Then System.IO.Directory.CreateDirectory(endArquivoAssinado)
+        Dim CaminhoDeGravacaoMDFe As String
+        CaminhoDeGravacaoMDFe = "C:\Program Files\VALMENO\MDFe\encerrados"
+        If Not System.IO.Directory.Exists(CaminhoDeGravacaoMDFe) Then System.IO.Directory.CreateDirectory(CaminhoDeGravacaoMDFe)
         Dim Diretorio As String
         Diretorio = "C:\Program Files\VALMENO"
 
-        arquivo = endArquivoAssinado & "\enc" & ChaveMDF & ".xml"
+        arquivo = CaminhoDeGravacaoMDFe & "\enc" & ChaveMDF & ".xml"
         Dim ID As String
         ID = "ID" & "110112" & ChaveMDF & "01"
 
@@ -2024,7 +2024,7 @@ Public Class MDFE
             ' The signed copy is expected next to the unsigned file with the _Assinado suffix.
             Call CertificadoDigital.AssinarMDFeEncerramento2(arquivo, CertificadoDigital.SelecionarCertificado(nCertificado), "infEvento")
 
-            arquivo = endArquivoAssinado + "\enc" + ChaveMDF + "_Assinado.xml"
+            arquivo = CaminhoDeGravacaoMDFe + "\enc" + ChaveMDF + "_Assinado.xml"
 
             Dim arquivoXmlAssinado As System.IO.StreamReader = System.IO.File.OpenText(arquivo)
             Dim str_ArquivoXml As String = arquivoXmlAssinado.ReadToEnd()
@@ -2086,16 +2086,16 @@ Public Class MDFE
     ''' </summary>
     Public Sub CancelarMDFe(ByVal nCertificado As String, iCodigo As Integer, ByVal nProtocolo As String, ByVal ChaveMDF As String) Implements iMDFe.CancelarMDFe
         Dim arquivo As String
-        Dim endArquivoAssinado As String
-        endArquivoAssinado = "C:\Program Files\VALMENO\MDFe\cancelados"
-        If Not System.IO.Directory.Exists(endArquivoAssinado) Then System.IO.Directory.CreateDirectory(endArquivoAssinado)
+        Dim CaminhoDeGravacaoMDFe As String
+        CaminhoDeGravacaoMDFe = "C:\Program Files\VALMENO\MDFe\cancelados"
+        If Not System.IO.Directory.Exists(CaminhoDeGravacaoMDFe) Then System.IO.Directory.CreateDirectory(CaminhoDeGravacaoMDFe)
         Me.CarregaCampos(iCodigo)
         Dim Diretorio As String
         ' Windows paths ignore case, so this is the same folder as the VALMENO paths used
         ' elsewhere.
         Diretorio = "C:\Program Files\Valmeno"
 
-        arquivo = endArquivoAssinado & "\can" & ChaveMDF & ".xml"
+        arquivo = CaminhoDeGravacaoMDFe & "\can" & ChaveMDF & ".xml"
         Dim ID As String
         ' The Id format is the same as in the closing event, with 110111 as the event type.
         ID = "ID" & "110111" & ChaveMDF & "01"
@@ -2143,7 +2143,7 @@ Public Class MDFE
 
             Call CertificadoDigital.AssinarMDFeEncerramento(arquivo, CertificadoDigital.SelecionarCertificado(nCertificado), "infEvento", 849)
 
-            arquivo = endArquivoAssinado + "\can" + ChaveMDF + "_Assinado.xml"
+            arquivo = CaminhoDeGravacaoMDFe + "\can" + ChaveMDF + "_Assinado.xml"
 
             Dim arquivoXmlAssinado As System.IO.StreamReader = System.IO.File.OpenText(arquivo)
             Dim str_ArquivoXml As String = arquivoXmlAssinado.ReadToEnd()
