@@ -1556,8 +1556,8 @@ Namespace ValmeNo
                     writer.WriteStartElement("qrCodMDFe")
                     ' The QR code text carries the key and a fixed tpAmb of 1. WriteCData keeps
                     ' the ampersand unescaped.
-                    Dim inf As String = "https://dfe-portal.svrs.rs.gov.br/mdfe/qrCode?chMDFe=" & chave & "&tpAmb=1"
-                    writer.WriteCData(inf)
+                    Dim sChaveQrcode As String = "https://dfe-portal.svrs.rs.gov.br/mdfe/qrCode?chMDFe=" & chave & "&tpAmb=1"
+                    writer.WriteCData(sChaveQrcode)
                     writer.WriteEndElement()
                     writer.WriteEndElement()
                     writer.WriteEndElement()
