@@ -2357,7 +2357,7 @@ Public Class MDFE
         Dim sRetWS As String = ""
         Dim sXmlRetorno As String = ""
         Dim sXmlProtMDFe As String = ""
-        Dim sProtMDFe As String = ""
+        Dim sChaveMDFe As String = ""
         sEndArquivoServico = "https://mdfe.svrs.rs.gov.br/ws/MDFeRetRecepcao/MDFeRetRecepcao.asmx"
         cUF = CodigoEstado
         ' The environment is fixed at 1 in the request.
@@ -2405,12 +2405,12 @@ Public Class MDFE
                     Me.SefazNumeroProtocolo = ""
                     Me.SefazStatus = ""
                     Me.SefazMotivo = ""
-                    sProtMDFe = ""
+                    sChaveMDFe = ""
                     For Each childnode As System.Xml.XmlNode In node.ChildNodes
                         ' infProt
                         If childnode.Name = "infProt" Then
                             For Each childnode2 As System.Xml.XmlNode In childnode.ChildNodes
-                                If childnode2.Name = "chMDFe" Then sProtMDFe = childnode2.InnerText
+                                If childnode2.Name = "chMDFe" Then sChaveMDFe = childnode2.InnerText
                                 If childnode2.Name = "dhRecbto" Then Me.SefazDataHoraRecibo = childnode2.InnerText
                                 If childnode2.Name = "nProt" Then Me.SefazNumeroProtocolo = childnode2.InnerText
                                 If childnode2.Name = "xMotivo" Then Me.SefazMotivo = childnode2.InnerText
@@ -2548,7 +2548,7 @@ Public Class MDFE
         Dim sRetWS As String = ""
         Dim sXmlRetorno As String = ""
         Dim sXmlProtMDFe As String = ""
-        Dim sProtMDFe As String = ""
+        Dim sChaveMDFe As String = ""
         sEndArquivoServico = "https://mdfe.svrs.rs.gov.br/ws/MDFeConsulta/MDFeConsulta.asmx"
         cUF = CodigoEstado
         ' The environment is fixed at 1 in the request.
@@ -2606,12 +2606,12 @@ Public Class MDFE
                 Me.SefazNumeroProtocolo = ""
                 Me.SefazStatus = ""
                 Me.SefazMotivo = ""
-                sProtMDFe = ""
+                sChaveMDFe = ""
                 For Each childnode As System.Xml.XmlNode In node.ChildNodes
                     ' infProt
                     If childnode.Name = "infProt" Then
                         For Each childnode2 As System.Xml.XmlNode In childnode.ChildNodes
-                            If childnode2.Name = "chMDFe" Then sProtMDFe = childnode2.InnerText
+                            If childnode2.Name = "chMDFe" Then sChaveMDFe = childnode2.InnerText
                             If childnode2.Name = "dhRecbto" Then Me.SefazDataHoraRecibo = childnode2.InnerText
                             If childnode2.Name = "nProt" Then Me.SefazNumeroProtocolo = childnode2.InnerText
                             If childnode2.Name = "xMotivo" Then Me.SefazMotivo = childnode2.InnerText
