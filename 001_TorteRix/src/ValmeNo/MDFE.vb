@@ -1729,7 +1729,7 @@ Public Class MDFE
     ''' culture. Only 1 to 4 decimals are mapped to a pattern.
     ''' </summary>
     Public Function FormataNumero(ByVal Numero As Double, ByVal QtdeCasas As Integer) As String
-        Dim Fmt$
+        Dim fmt$
         Dim strNumero$
         fmt = ""
         If QtdeCasas = 1 Then

@@ -1854,7 +1854,7 @@ Namespace ValmeNo
                     objStreamReader.Close()
 
                     'Monta o Nó a ser enviado
-                    Dim doci As New xmlDocument()
+                    Dim doci As New XmlDocument()
                     ' Whitespace is preserved so the signed content is sent exactly as written.
                     ' Reformatting it would change the bytes the signature covers.
                     doci.PreserveWhitespace = True
@@ -2009,7 +2009,7 @@ Namespace ValmeNo
                     objStreamReader.Close()
 
                     'Monta o Nó a ser enviado
-                    Dim doci As New xmlDocument()
+                    Dim doci As New XmlDocument()
                     doci.PreserveWhitespace = True
                     doci.LoadXml(lerXML)
 
@@ -2107,7 +2107,7 @@ Namespace ValmeNo
 
                 Dim el As XmlNode
 
-                Dim doci As New xmlDocument()
+                Dim doci As New XmlDocument()
                 doci.PreserveWhitespace = True
                 ' The file text is spliced between the wrapper tags, so it must hold only the MDFe
                 ' element. An XML declaration at its start would land mid-document, and LoadXml
@@ -2214,7 +2214,7 @@ Namespace ValmeNo
 
                 Dim el As XmlNode
 
-                Dim doci As New xmlDocument()
+                Dim doci As New XmlDocument()
 
                 doci.PreserveWhitespace = True
                 doci.LoadXml(cabecMsg)
@@ -2393,7 +2393,7 @@ Namespace ValmeNo
                 Dim cabecMsg As String = "<consSitMDFe xmlns=""http://www.portalfiscal.inf.br/mdfe"" versao=""3.00""><tpAmb>1</tpAmb><xServ>CONSULTAR</xServ><chMDFe>" & ChaveMdfe & "</chMDFe></consSitMDFe>"
 
                 Dim el As XmlNode
-                Dim doci As New xmlDocument()
+                Dim doci As New XmlDocument()
                 doci.PreserveWhitespace = True
 
                 doci.LoadXml(cabecMsg)
